@@ -22,7 +22,7 @@ Namespace My.Resources
         Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("LORVAVEX.MINETRA.Satelites.NorlaVik.Resources", GetType(Resources).Assembly)
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("LORVAVEX.MINETRA.Satelites.Guardata.Core.Resources", GetType(Resources).Assembly)
                     resourceMan = temp
                 End If
                 Return resourceMan
@@ -100,6 +100,23 @@ Namespace My.Resources
             End Get
         End Property
         
+        Friend ReadOnly Property CatalogosSAT() As Byte()
+            Get
+                Dim obj As Object = ResourceManager.GetObject("CatalogosSAT", resourceCulture)
+                Return CType(obj,Byte())
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property cfdi() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("cfdi", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
         '''<summary>
         '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
         '''</summary>
@@ -137,9 +154,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Compras_Producto_80_20_05_Zalrevik() As Byte()
+        Friend ReadOnly Property Compras_Producto_80_20_05_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Compras_Producto_80_20_05_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Compras_Producto_80_20_05_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -151,9 +168,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Compras_Proveedores_80_20_Zalrevik() As Byte()
+        Friend ReadOnly Property Compras_Proveedores_80_20_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Compras_Proveedores_80_20_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Compras_Proveedores_80_20_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -165,9 +182,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Compras_Totales02_Zalrevik() As Byte()
+        Friend ReadOnly Property Compras_Totales02_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Compras_Totales02_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Compras_Totales02_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -195,6 +212,60 @@ Namespace My.Resources
         Friend ReadOnly Property Dash_EmpresaVsSATAnual() As String
             Get
                 Return ResourceManager.GetString("Dash_EmpresaVsSATAnual", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visor_General_Totalizado_Versus_Anual() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visor_General_Totalizado_Versus_Anual", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visor_SAT() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visor_SAT", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visor_SAT_Detail() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visor_SAT_Detail", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visor_SAT_Versus() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visor_SAT_Versus", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visores_Emitidas_Recibidas_Detalle_Mensual_Ingreso_Egreso() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visores_Emitidas_Recibidas_Detalle_Mensual_Ingreso_Egreso", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visores_Emitidas_Recibidas_Detalle_Mensual_Pago() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visores_Emitidas_Recibidas_Detalle_Mensual_Pago", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visores_Emitidas_Recibidas_Ingreso_Egreso() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visores_Emitidas_Recibidas_Ingreso_Egreso", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visores_Emitidas_Recibidas_Pago() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visores_Emitidas_Recibidas_Pago", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Dashboard_Visores_Monitor_Global() As String
+            Get
+                Return ResourceManager.GetString("Dashboard_Visores_Monitor_Global", resourceCulture)
             End Get
         End Property
         
@@ -264,9 +335,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property EquivalenciasZalrevik() As String
+        Friend ReadOnly Property EquivalenciasGuardata() As String
             Get
-                Return ResourceManager.GetString("EquivalenciasZalrevik", resourceCulture)
+                Return ResourceManager.GetString("EquivalenciasGuardata", resourceCulture)
             End Get
         End Property
         
@@ -283,10 +354,40 @@ Namespace My.Resources
         '''<summary>
         '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property FondoZalrevik() As System.Drawing.Bitmap
+        Friend ReadOnly Property FondoGuardata() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("FondoZalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("FondoGuardata", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Function_SQL_DateFromParts() As String
+            Get
+                Return ResourceManager.GetString("Function_SQL_DateFromParts", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Function_SQL_EOMonth() As String
+            Get
+                Return ResourceManager.GetString("Function_SQL_EOMonth", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Function_SQL_Limit_Precision() As String
+            Get
+                Return ResourceManager.GetString("Function_SQL_Limit_Precision", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Function_SQL_Round_SAT() As String
+            Get
+                Return ResourceManager.GetString("Function_SQL_Round_SAT", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Function_SQL_String_Split() As String
+            Get
+                Return ResourceManager.GetString("Function_SQL_String_Split", resourceCulture)
             End Get
         End Property
         
@@ -311,6 +412,78 @@ Namespace My.Resources
         Friend ReadOnly Property g_query_valorimpuestos() As String
             Get
                 Return ResourceManager.GetString("g_query_valorimpuestos", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_Visor_General_Totalizado_Versus() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_Visor_General_Totalizado_Versus", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_Visor_Versus() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_Visor_Versus", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Detail() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Detail", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Generate_RFC_Regimenes() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Generate_RFC_Regimenes", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Master() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Master", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Monitor() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Monitor", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Regimenes_Aplicables() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Regimenes_Aplicables", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisoresSAT_Versus() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisoresSAT_Versus", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisorSAT() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisorSAT_Detail() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT_Detail", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Dashboard_VisorSAT_Master() As String
+            Get
+                Return ResourceManager.GetString("Get_Dashboard_VisorSAT_Master", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property Get_Portal_Visor_SAT() As String
+            Get
+                Return ResourceManager.GetString("Get_Portal_Visor_SAT", resourceCulture)
             End Get
         End Property
         
@@ -351,16 +524,66 @@ Namespace My.Resources
         '''<summary>
         '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
         '''</summary>
-        Friend ReadOnly Property zalrevik_02() As System.Drawing.Bitmap
+        Friend ReadOnly Property guardata_02() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("zalrevik_02", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("guardata_02", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
             End Get
         End Property
         
-        Friend ReadOnly Property Zalrevik_ComprobanteConPagoLineal() As String
+        Friend ReadOnly Property Guardata_ComprobanteConPagoLineal() As String
             Get
-                Return ResourceManager.GetString("Zalrevik_ComprobanteConPagoLineal", resourceCulture)
+                Return ResourceManager.GetString("Guardata_ComprobanteConPagoLineal", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property internet() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("internet", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property open() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("open", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property pdf_v() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("pdf_v", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property sync() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("sync", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Busca un recurso localizado de tipo System.Drawing.Bitmap.
+        '''</summary>
+        Friend ReadOnly Property xml() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("xml", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
             End Get
         End Property
         
@@ -385,9 +608,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property ZalrevikRPTver14() As Byte()
+        Friend ReadOnly Property GuardataRPTver14() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("ZalrevikRPTver14", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("GuardataRPTver14", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -449,9 +672,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property ResumenIngresoVsEgreso03_Zalrevik() As Byte()
+        Friend ReadOnly Property ResumenIngresoVsEgreso03_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("ResumenIngresoVsEgreso03_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("ResumenIngresoVsEgreso03_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -473,9 +696,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property RPT_DalvatixPagos_11() As Byte()
+        Friend ReadOnly Property RPT_FacturakPagos_11() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("RPT_DalvatixPagos_11", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("RPT_FacturakPagos_11", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -517,15 +740,15 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property scr_Zalrevik_ResumenMensual() As String
+        Friend ReadOnly Property scr_Guardata_ResumenMensual() As String
             Get
-                Return ResourceManager.GetString("scr_Zalrevik_ResumenMensual", resourceCulture)
+                Return ResourceManager.GetString("scr_Guardata_ResumenMensual", resourceCulture)
             End Get
         End Property
         
-        Friend ReadOnly Property scr_Zalrevik_ResumenMensualCancelados() As String
+        Friend ReadOnly Property scr_Guardata_ResumenMensualCancelados() As String
             Get
-                Return ResourceManager.GetString("scr_Zalrevik_ResumenMensualCancelados", resourceCulture)
+                Return ResourceManager.GetString("scr_Guardata_ResumenMensualCancelados", resourceCulture)
             End Get
         End Property
         
@@ -547,9 +770,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property scr_ResumenAnualZalrevik() As String
+        Friend ReadOnly Property scr_ResumenAnualGuardata() As String
             Get
-                Return ResourceManager.GetString("scr_ResumenAnualZalrevik", resourceCulture)
+                Return ResourceManager.GetString("scr_ResumenAnualGuardata", resourceCulture)
             End Get
         End Property
         
@@ -565,9 +788,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property sp_FacturasDIOT_TALDEDOR() As String
+        Friend ReadOnly Property sp_FacturasDIOT_AUDITANET() As String
             Get
-                Return ResourceManager.GetString("sp_FacturasDIOT_TALDEDOR", resourceCulture)
+                Return ResourceManager.GetString("sp_FacturasDIOT_AUDITANET", resourceCulture)
             End Get
         End Property
         
@@ -583,9 +806,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property sp_PagosDIOT_TALDEDOR() As String
+        Friend ReadOnly Property sp_PagosDIOT_AUDITANET() As String
             Get
-                Return ResourceManager.GetString("sp_PagosDIOT_TALDEDOR", resourceCulture)
+                Return ResourceManager.GetString("sp_PagosDIOT_AUDITANET", resourceCulture)
             End Get
         End Property
         
@@ -664,9 +887,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Ventas_Cliente_80_20_Zalrevik() As Byte()
+        Friend ReadOnly Property Ventas_Cliente_80_20_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Ventas_Cliente_80_20_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Ventas_Cliente_80_20_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -678,9 +901,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Ventas_Producto_80_20_Zalrevik() As Byte()
+        Friend ReadOnly Property Ventas_Producto_80_20_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Ventas_Producto_80_20_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Ventas_Producto_80_20_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
@@ -692,9 +915,9 @@ Namespace My.Resources
             End Get
         End Property
         
-        Friend ReadOnly Property Ventas_Totales03_Zalrevik() As Byte()
+        Friend ReadOnly Property Ventas_Totales03_Guardata() As Byte()
             Get
-                Dim obj As Object = ResourceManager.GetObject("Ventas_Totales03_Zalrevik", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Ventas_Totales03_Guardata", resourceCulture)
                 Return CType(obj,Byte())
             End Get
         End Property
