@@ -21,7 +21,7 @@ Namespace BusinessLayer
             ' With no header table name, nothing is looked up or created and 0 is returned.
             If Not String.IsNullOrEmpty(TableNameMaestra) Then
 
-                Dim oBookBll As New CoreFoundation.eBook.DataLayer.CLS_HELP
+                Dim oBookBll As New CoreFoundation.eBook.BusinessLayer.CLS_HELP
                 Dim objhelp As New CoreFoundation.eBook.EntityObjects.CLS_TabEstInfo With {.Description = "AYUDA-OrigenComprobante"}
                 Dim lst As New List(Of CoreFoundation.eBook.EntityObjects.CLS_TabEstInfo)
                 lst = oBookBll.FindBy(objhelp)
@@ -290,15 +290,15 @@ Namespace BusinessLayer
             '(1)Obtener book de año
             Dim oBllBook As New CoreFoundation.eBOOK.BusinessLayer.CLS_Book
             '(2)Obtención de Libros por los cuales se obtienen los datos
-            Dim objBookDoctoRel = oBllBook.GetBook(New Facturak.Data.CLS_ComplementosPagosDAL().BookName3) 'C_ComplementosPago_Emitidos
+            Dim objBookDoctoRel = oBllBook.GetBook(New DataLayer.CLS_ComplementosPagosDAL().BookName3) 'C_ComplementosPago_Emitidos
             ' Only this book is checked before its HeaderTableName is read.
             If Object.Equals(objBookDoctoRel, Nothing) Then
-                Throw New Exception(String.Format("No fue posible encontrar el book [{0}]. Verifique si tiene instalado AuditaNet en este proyecto.", New Facturak.Data.CLS_ComplementosPagosDAL().BookName3))
+                Throw New Exception(String.Format("No fue posible encontrar el book [{0}]. Verifique si tiene instalado AuditaNet en este proyecto.", New DataLayer.CLS_ComplementosPagosDAL().BookName3))
             End If
             Dim TableDoctoRelacionado As String = objBookDoctoRel.HeaderTableName
 
-            Dim TablePago As String = oBllBook.GetBook(New Facturak.Data.CLS_ComplementosPagosDAL().BookName2).HeaderTableName 'C_PaymentComp_Repece
-            Dim TableMaestra As String = oBllBook.GetBook(New Facturak.Data.CLS_gMaestraDAL().BookName).HeaderTableName 'GD_gMaesttra
+            Dim TablePago As String = oBllBook.GetBook(New DataLayer.CLS_ComplementosPagosDAL().BookName2).HeaderTableName 'C_PaymentComp_Repece
+            Dim TableMaestra As String = oBllBook.GetBook(New DataLayer.CLS_gMaestraDAL().BookName).HeaderTableName 'GD_gMaesttra
             Dim SQLSTATEMENT As String = My.Resources.Guardata_ComprobanteConPagoLineal
 
             ' String.Replace is case-sensitive, so the placeholders in the resource must be

@@ -6,6 +6,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.Utils
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
 Imports LORVAVEX.PROCNASA.BusinessLayer
 Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.PROCNASA.Progress
@@ -494,7 +495,7 @@ Partial Public Class CLS_ComplementosPagosDAL
         End If
         TemplateFieldLetter = CLS_AlphaNumericCodes.GetNextLetter(TemplateFieldLetter)
         Dim ConfBL As New CLS_GeneralConfigBAL
-        Dim oGralConfig As CLS_GeneralConfig = ConfBL.GetGeneralConfig()
+        Dim oGralConfig As CLS_GeneralConfigInfo = ConfBL.GetGeneralConfig()
         If TableSchema IsNot Nothing AndAlso TableSchema.Columns.Count > 0 AndAlso TemplateId > 0 Then
 
 

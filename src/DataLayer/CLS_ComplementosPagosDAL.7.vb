@@ -56,7 +56,7 @@ Namespace DataLayer
 
 			Dim oBalGeneral As New CLS_GeneralConfigBAL
 
-			Dim gc As CLS_GeneralConfigGRL01 = oBalGeneral.GetGeneralConfig
+			Dim gc As EntityObjects.CLS_GeneralConfigInfo = oBalGeneral.GetGeneralConfig
 
 			' Nothing is registered when the schema could not be read, has no columns, or
 			' TemplateId is not positive; the method still returns 0.
@@ -452,7 +452,7 @@ Namespace DataLayer
 
 			Dim oBalGeneral As New CLS_GeneralConfigBAL
 
-			Dim gc As CLS_GeneralConfigGRL01 = oBalGeneral.GetGeneralConfig
+			Dim gc As EntityObjects.CLS_GeneralConfigInfo = oBalGeneral.GetGeneralConfig
 
 			' Nothing is registered when the schema could not be read, has no columns, or
 			' TemplateId is not positive.

@@ -2,6 +2,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports FieldType = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace DataLayer

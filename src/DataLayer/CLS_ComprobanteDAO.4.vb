@@ -14,7 +14,7 @@ Partial Public Class CLS_ComprobanteDAO
     ''' reports nothing changed. ValInterna, Listanegra, IsCancelled, CancelledOn and SendToHub are
     ''' not in this list; they are written only by the targeted methods below.
     ''' </summary>
-    Public Function Update(ComprobanteInfo As EntityObjects.CLS_ComprobanteInfo, Book_Name As String) As Integer
+    Public Overloads Function Update(ComprobanteInfo As EntityObjects.CLS_ComprobanteInfo, Book_Name As String) As Integer
         Dim result As Integer
         Try
 
@@ -124,7 +124,7 @@ Partial Public Class CLS_ComprobanteDAO
     ''' Writes only ValInterna. It returns 1 whatever UpdateinBook reports, so a caller cannot tell
     ''' from the result whether a row changed.
     ''' </summary>
-    Public Function Update(Valor As String, Id As Long, Book_Name As String) As Integer
+    Public Overloads Function Update(Valor As String, Id As Long, Book_Name As String) As Integer
         Try
 
 

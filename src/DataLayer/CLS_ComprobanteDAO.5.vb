@@ -4,6 +4,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports FieldType = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType
 
 Namespace DataLayer
 Partial Public Class CLS_ComprobanteDAO

@@ -4,6 +4,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+Imports FieldType = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType
 
 Namespace DataLayer
 ''' <summary>

@@ -5,6 +5,7 @@ Namespace EntityObjects
 ''' Nothing, numbers are 0, Booleans are False and dates are Date.MinValue.
 ''' </summary>
 Public Class CLS_gMaestraInfo
+    Public Const BookName As String = "gMaestra"
     Private m_ID As Integer
     ''' <summary>
     ''' Date is a value type, so an unset date reads as Date.MinValue rather than Nothing. Assigning

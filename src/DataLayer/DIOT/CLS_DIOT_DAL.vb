@@ -53,7 +53,7 @@ Public Class CLS_DIOT_DAL
             Dim bal As New CLS_ReportBAL With {
                 .ConnectionString = ConnectionString
             }
-            Dim uReport As Report = bal.GetReport(ReportDIOT)
+            Dim uReport As CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bal.GetReport(ReportDIOT)
             Return SqlHelper.ExecuteDatatable(uReport.SQLStatement.Replace("@ANIO", Year).Replace("@MES", Month), ConnectionString, 0)
         Catch ex As Exception
             Throw New Exception($"GetDIOT: {ex.Message}")
@@ -65,7 +65,7 @@ Public Class CLS_DIOT_DAL
             Dim bal As New CLS_ReportBAL With {
                 .ConnectionString = ConnectionString
             }
-            Dim uReport As Report = bal.GetReport(ReportFacturas)
+            Dim uReport As CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bal.GetReport(ReportFacturas)
             Return SqlHelper.ExecuteDatatable(uReport.SQLStatement.Replace("@ANIO", Year).Replace("@MES", Month), ConnectionString, 0)
         Catch ex As Exception
             Throw New Exception($"GetFacturas: {ex.Message}")
@@ -77,7 +77,7 @@ Public Class CLS_DIOT_DAL
             Dim bal As New CLS_ReportBAL With {
                 .ConnectionString = ConnectionString
             }
-            Dim uReport As Report = bal.GetReport(ReportPagos)
+            Dim uReport As CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bal.GetReport(ReportPagos)
             Return SqlHelper.ExecuteDatatable(uReport.SQLStatement.Replace("@ANIO", Year).Replace("@MES", Month), ConnectionString, 0)
         Catch ex As Exception
             Throw New Exception($"GetPagos: {ex.Message}")
@@ -89,7 +89,7 @@ Public Class CLS_DIOT_DAL
             Dim bal As New CLS_ReportBAL With {
                 .ConnectionString = ConnectionString
             }
-            Dim uReport As Report = bal.GetReport(ReporteDIOT)
+            Dim uReport As CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bal.GetReport(ReporteDIOT)
             Return SqlHelper.ExecuteDatatable(uReport.SQLStatement.Replace("@ANIO", Year).Replace("@MES", Month), ConnectionString, 0)
         Catch ex As Exception
             Throw New Exception($"GetReporteDIOT: {ex.Message}")
@@ -101,7 +101,7 @@ Public Class CLS_DIOT_DAL
             Dim bal As New CLS_ReportBAL With {
                 .ConnectionString = ConnectionString
             }
-            Dim uReport As Report = bal.GetReport(ReportePedimentosPartidas)
+            Dim uReport As CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bal.GetReport(ReportePedimentosPartidas)
             Return SqlHelper.ExecuteDatatable(uReport.SQLStatement.Replace("@ANIO", Year).Replace("@MES", Month).Replace("@TIPO", $"'{If(Type, "").Replace("'", "''")}'"), ConnectionString, 0)
         Catch ex As Exception
             Throw New Exception($"GetReportePartidasPedimentos: {ex.Message}")

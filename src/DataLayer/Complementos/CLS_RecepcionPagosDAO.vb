@@ -1,10 +1,10 @@
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core
-Imports LORVAVEX.MINETRA.Satelites.NorlaVik.EntityObjects.Complementos
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos
 Imports System.Text
 Imports LORVAVEX.MINETRA.CoreFoundation
 
 
-Namespace Global.LORVAVEX.MINETRA.Satelites.NorlaVik.DataLayer.Complementos
+Namespace DataLayer.Complementos
 Public Class CLS_RecepcionPagosDAO
     Inherits CoreFoundation.eBOOK.DataLayer.CLS_BaseDataObject
 
@@ -1700,7 +1700,7 @@ Public Class CLS_RecepcionPagosDAO
         End Try
     End Function
 
-    Public Function GetStoredProcedurePagAntZalrevik(ByVal Anio As String, ByVal Mes As String, RFCEMISOR As String) As DataTable
+    Public Function GetStoredProcedurePagAntGuardata(ByVal Anio As String, ByVal Mes As String, RFCEMISOR As String) As DataTable
         'RFCEMISOR distingue pagos recibidos (RFC completo) de pagos emitidos (11 digitos)
 
         Try
