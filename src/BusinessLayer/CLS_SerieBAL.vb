@@ -189,7 +189,7 @@ Public Class CLS_SerieBAL
                 If Not Directory.Exists(gSystemConfig.TempDirectory) Then
                     Directory.CreateDirectory(gSystemConfig.TempDirectory)
                 End If
-                Dim EmpresaInfo As CLS_CompaniaInfo = (New CLS_CompaniaBAL).GetCompaniaInfo()
+                Dim EmpresaInfo As DefaultBooks.CLS_CompaniaInfo = (New CLS_CompaniaBAL).GetCompaniaInfo()
 
                 Dim SFile As New Text.StringBuilder
                 SFile.Append("<?xml version = ""1.0"" encoding = ""UTF-8""?>")
@@ -335,7 +335,7 @@ Public Class CLS_SerieBAL
             ' repeated calls on the same day send nothing.
             If projvar Is Nothing OrElse FechaCtrl <> New Date(Now.Year, Now.Month, Now.Day) Then 'si el registro no existe o si no es de este dia NOTIFICA
                 Try
-                    Dim EmpresaInfo As CLS_CompaniaInfo = (New CLS_CompaniaBAL).GetCompaniaInfo()
+                    Dim EmpresaInfo As DefaultBooks.CLS_CompaniaInfo = (New CLS_CompaniaBAL).GetCompaniaInfo()
 
                     Dim toList As String() = {GeneralCfg.AdministratorEmail, "soporte@folios-cfdi.example"}
                     ' The remaining count is LastFolio - NextFolio, for example 1000 - 850 = 150.

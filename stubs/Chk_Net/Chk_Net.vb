@@ -1,4 +1,4 @@
-' Stands in for the host's licence and project library (Chk_Net): the licence service always refuses,
+' Stands in for the host's licence and project library (Chk_Net, LTR): the licence service and the series activation keys always refuse,
 ' and installed satellites are rows of the stand-in's host_satelites table.
 Imports LORVAVEX.PROCNASA.DataAccess
 
@@ -45,4 +45,17 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.CHK_NET.BusinessLayer
             Return New EntityObjects.CLS_SatelliteInfo With {.ProgramCode = CStr(dt.Rows(0)("programcode")), .IsActive = CBool(dt.Rows(0)("isactive"))}
         End Function
     End Class
+End Namespace
+
+Namespace LORVAVEX.Minetra.LTR.BusinessLayer
+    ''' <summary>The maker's series activation keys: the stand-in makes and reads none.</summary>
+    Public Module MOD_SerialKeys
+        Public Function Codifica_(Text As String) As String
+            Throw New InvalidOperationException("La generación de claves de activación no está disponible.")
+        End Function
+
+        Public Function Decodifica_(Key As String) As String
+            Throw New InvalidOperationException("La lectura de claves de activación no está disponible.")
+        End Function
+    End Module
 End Namespace

@@ -32,6 +32,8 @@ Namespace LORVAVEX.PROCNASA.[GLOBAL]
         Public Property ProjectCode As String
         ''' <summary>Always empty on the stand-in: the licence-gated parts stay off.</summary>
         Public Property CONN_STRING_LICENSE As String = ""
+        ''' <summary>Every key=value line read, for the other host settings (mail, client configuration).</summary>
+        Public ReadOnly Property Settings As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New(FileSysName As String, Optional Path As String = Nothing)
             m_File = IO.Path.Combine(If(String.IsNullOrWhiteSpace(Path), Directory.GetCurrentDirectory, Path), FileSysName & ".config")
@@ -39,10 +41,12 @@ Namespace LORVAVEX.PROCNASA.[GLOBAL]
 
         ''' <summary>Reads SystemConnectionString, EstuderConnectionString, PassConnectionString and ProjectCode.</summary>
         Public Sub Read()
+            Settings.Clear()
             For Each sLine As String In File.ReadAllLines(m_File)
                 Dim i As Integer = sLine.IndexOf("="c)
                 If i < 1 OrElse sLine.TrimStart.StartsWith("#") Then Continue For
                 Dim sValue As String = sLine.Substring(i + 1).Trim
+                Settings(sLine.Substring(0, i).Trim) = sValue
                 Select Case sLine.Substring(0, i).Trim.ToLowerInvariant
                     Case "systemconnectionstring" : SystemConnectionString = sValue
                     Case "estuderconnectionstring" : EstuderConnectionString = sValue
