@@ -228,7 +228,7 @@ Partial Public Class CLS_IoXMLBAL
 				If ActualDataSet.Tables.Contains("TimbreFiscalDigital") Then
 
 					' Only the first stamp row is read.
-					UUID = ActualDataSet.Tables("TimbreFiscalDigital")(0)("UUID")
+					UUID = ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("UUID")
 
 				Else
 					Throw New Exception("El XML no tiene Timbre Fiscal Digital")

@@ -66,7 +66,7 @@ Namespace BusinessLayer
             End Set
         End Property
 
-        Public Property FacturakInfo As CLS_CompaniaInfo = New CLS_CompaniaInfo()
+        Public Property FacturakInfo As CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo = New CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_CompaniaInfo()
         Public Property CompanyList As List(Of CLS_CompConInfo) = New List(Of CLS_CompConInfo)()
         Public Property ListXMLImport As List(Of String)
         Public Property ListXMLError As List(Of String)
@@ -266,7 +266,7 @@ Namespace BusinessLayer
                             ' IsValid = 2 with this message.
                             If ActualDataSet.Tables.Contains("TimbreFiscalDigital") Then
                                 dr("FechaTimbrado") = Me.ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado")
-                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital")(0)("UUID")
+                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("UUID")
                             Else
                                 Throw New Exception("El XML no tiene Timbre Fiscal Digital")
                             End If
@@ -366,7 +366,7 @@ Namespace BusinessLayer
 
                             If ActualDataSet.Tables.Contains("TimbreFiscalDigital") Then
                                 dr("FechaTimbrado") = Me.ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado")
-                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital")(0)("UUID")
+                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("UUID")
                             Else
                                 Throw New Exception("El XML no tiene Timbre Fiscal Digital")
                             End If
@@ -426,7 +426,7 @@ Namespace BusinessLayer
 
                             If ActualDataSet.Tables.Contains("TimbreFiscalDigital") Then
                                 dr("FechaTimbrado") = Me.ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("FechaTimbrado")
-                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital")(0)("UUID")
+                                dr("UUID") = ActualDataSet.Tables("TimbreFiscalDigital").Rows(0)("UUID")
                             Else
                                 Throw New Exception("El XML no tiene Timbre Fiscal Digital")
                             End If

@@ -22,7 +22,7 @@ Namespace BusinessLayer
         ''' Callers get a plain Exception that carries only the message. The original type, stack
         ''' trace and inner exception are not kept. The wrappers below follow the same pattern.
         ''' </summary>
-        Public Overridable Function GetEntityObjects() As List(Of CLS_gMaestraInfo)
+        Public Overridable Overloads Function GetEntityObjects() As List(Of CLS_gMaestraInfo)
             Try
                 Return m_gMaestraDAL.GetEntityObjects()
             Catch ex As Exception

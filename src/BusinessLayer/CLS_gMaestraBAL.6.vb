@@ -10,7 +10,7 @@ Namespace BusinessLayer
         ''' Returns the Id of the help entry described "AYUDA-OrigenComprobante", creating it on the
         ''' gOrigen header table when absent.
         ''' </summary>
-        Private Function GetOrCreateReportHelp() As Integer
+        Friend Function GetOrCreateReportHelp() As Integer
             Dim oBookBAl As New CoreFoundation.eBOOK.BusinessLayer.CLS_Book
             Dim bookid As Integer = oBookBAl.GetBookId("gOrigen")
 
