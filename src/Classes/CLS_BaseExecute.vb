@@ -105,7 +105,7 @@ Namespace Classes
                 SateliteProductName = ProductName
                 SateliteProductVersion = FileVersionInfo.GetVersionInfo(Reflection.Assembly.GetExecutingAssembly.Location).FileVersion
 
-                If CONFIG IsNot Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
+                If CONFIG Is Nothing OrElse String.IsNullOrEmpty(CONFIG.SystemConnectionString) Then
                     'Leer el archivo de configuracion que solicita la consola
                     If String.IsNullOrWhiteSpace(Path) Then
                         CONFIG = New CLS_Config99(FileSysName)

@@ -33,7 +33,7 @@ Namespace Classes
                 If ParameterList Is Nothing OrElse ParameterList.Count <= 0 Then Throw New Exception("No se recibió el Id de la sucursal.")
                 ' The branch Id must be the first extra argument, numeric and greater than zero.
                 ' Example: "ana pw GAV 12" imports branch 12.
-                If Not IsNumeric(ParameterList(0)) OrElse (IsNumeric(ParameterList(0)) AndAlso CDbl(ParameterList(0)) <= 0) Then Throw New Exception("El Id de sucursal no es válido: [ParameterList(0)]")
+                If Not IsNumeric(ParameterList(0)) OrElse (IsNumeric(ParameterList(0)) AndAlso CDbl(ParameterList(0)) <= 0) Then Throw New Exception($"El Id de sucursal no es válido: [{ParameterList(0)}]")
 
                 'Instanciar la clase encargada de hacer la importación
                 ImportLayoutTxt = New CLS_ImportLayoutTxt With {
