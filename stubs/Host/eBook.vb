@@ -1,9 +1,9 @@
-' Stands in for the host's company book (eBook DefaultBooks CLS_CompaniaBAL/CLS_CompaniaInfo, table host_compania) and its file attachments (CLS_FileAttach, table host_fileattach).
+' Stands in for the host's company book (eBook DefaultBooks CLS_CompaniaBAL/CLS_CompaniaInfo, book eFact_CompanyInfo) and its file attachments (CLS_FileAttach, table host_fileattach).
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks
 
-    ''' <summary>The company of the database: Id is 0 when none is recorded.</summary>
+    ''' <summary>The company of the database.</summary>
     Public Class CLS_CompaniaInfo
         Public Property Id As Integer
         Public Property Rfc As String = ""
@@ -31,22 +31,36 @@ End Namespace
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
 
     Public Class CLS_CompaniaBAL
+        Public Const BookName As String = "eFact_CompanyInfo"
+
         ''' <summary>Empty means CONFIG.SystemConnectionString.</summary>
         Public Property ConnectionString As String
 
-        ''' <summary>The first company row; an empty info (Id 0) when there is none.</summary>
+        ''' <summary>The first company record of the company book; Nothing when there is none.</summary>
         Public Function GetCompaniaInfo() As EntityObjects.DefaultBooks.CLS_CompaniaInfo
-            Dim info As New EntityObjects.DefaultBooks.CLS_CompaniaInfo
-            Dim dt As DataTable = Query(ConnectionString, "SELECT * FROM host_compania ORDER BY id LIMIT 1")
-            If dt.Rows.Count = 0 Then Return info
+            Dim conn As String = If(String.IsNullOrEmpty(ConnectionString), PROCNASA.GLOBAL.CONFIG.SystemConnectionString, ConnectionString)
+            Dim table As String = New DataLayer.CLS_MAESTRA With {.ConnectionString = conn}.GetHeaderTableName(BookName)
+            If String.IsNullOrEmpty(table) Then Return Nothing
+            Dim dt As DataTable = SqlHelper.ExecuteDatatable($"SELECT * FROM {table} WHERE num_doc > 0 ORDER BY num_doc LIMIT 1", conn)
+            If dt.Rows.Count = 0 Then Return Nothing
             Dim r As DataRow = dt.Rows(0)
-            info.Id = CInt(r("id")) : info.Rfc = r("rfc").ToString : info.RazonSocial = r("razonsocial").ToString : info.NombreComercial = r("nombrecomercial").ToString
+            Dim info As New EntityObjects.DefaultBooks.CLS_CompaniaInfo With {.Id = CInt(r("num_doc")), .Rfc = r("rfc").ToString, .RazonSocial = r("razonsocial").ToString, .NombreComercial = r("nombrecomercial").ToString}
             With info.DomicilioFical
                 .Calle = r("calle").ToString : .noExterior = r("noexterior").ToString : .noInterior = r("nointerior").ToString
                 .Colonia = r("colonia").ToString : .Localidad = r("localidad").ToString : .Referencia = r("referencia").ToString
                 .Municipio = r("municipio").ToString : .Estado = r("estado").ToString : .Pais = r("pais").ToString : .CodigoPostal = r("codigopostal").ToString
             End With
             Return info
+        End Function
+
+        ''' <summary>The host's company book: one header record with the company's identity and fiscal address.</summary>
+        Public Function GetCompanyInfoBookStructure(AssemblyName As String) As CLS_BookStructure
+            Dim fields As New CLS_Template_Field_Collection
+            For Each f In {"rfc", "razonSocial", "NombreComercial", "calle", "noExterior", "noInterior", "colonia", "localidad", "referencia", "municipio", "estado", "pais", "codigoPostal", "telefono"}
+                fields.Add(New CLS_Template_Fields With {.FieldName = f, .Description = f, .FieldType = "TEXTO", .Length = 255, .SectionType = "E"})
+            Next
+            Return New CLS_BookStructure(AssemblyName, New EntityObjects.CLS_BookInfo With {.Name = BookName, .Description = "Datos de la compañía"}, "Datos de la compañía",
+                                         New CLS_Template With {.Description = BookName, .Fields = fields, .Version = "1.0.0.0"})
         End Function
     End Class
 
