@@ -444,25 +444,25 @@ Namespace BusinessLayer
                             If FieldFormat = String.Empty Or FieldFormat = "$" Or FieldFormat = "*" Then
                                 ' Only row 0 is read. A table with no rows or an unknown column
                                 ' ends in the Catch.
-                                Field.rm = Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim
+                                Field.Value = Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim
                                 Field.FieldType = Data.Tables(strValue).Rows(0)(FieldName).GetType
                                 FieldFormat = ""
                             ElseIf Mid(FieldFormat, 1, 1) = "@" Then
-                                Field.rm = Me.ParseFunction(Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim, FieldFormat)
+                                Field.Value = Me.ParseFunction(Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim, FieldFormat)
                                 Field.FieldType = Data.Tables(strValue).Rows(0)(FieldName).GetType
                             Else
-                                Field.rm = Format(Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim, FieldFormat)
+                                Field.Value = Format(Data.Tables(strValue).Rows(0)(FieldName).ToString.Trim, FieldFormat)
                                 ' Format receives the typed column value, so numeric and date
                                 ' patterns apply to it.
-                                Field.rm = Format(Data.Tables(strValue).Rows(0)(FieldName), FieldFormat)
+                                Field.Value = Format(Data.Tables(strValue).Rows(0)(FieldName), FieldFormat)
                                 Field.FieldType = Data.Tables(strValue).Rows(0)(FieldName).GetType
                             End If
                         Catch ex As Exception
                             Field.FieldName = String.Format("[{0}]", ValueTemp)
                             ' The placeholder is replaced by this marker instead of failing the
                             ' whole string.
-                            Field.rm = String.Format("[{0}::CampoInvalido]", ValueTemp)
-                            Field.FieldType = Field.rm.GetType
+                            Field.Value = String.Format("[{0}::CampoInvalido]", ValueTemp)
+                            Field.FieldType = Field.Value.GetType
                         Finally
                             ' The exchange rate comes from row 0 of the Header table. Val yields 0
                             ' for text that is not a number, which turns conversion off. A missing
@@ -476,7 +476,7 @@ Namespace BusinessLayer
                                 ' Fields of the Cfd table are never converted. A database null has
                                 ' type DBNull, so empty fields are never divided.
                                 If Field.FieldType.Name = "Int32" OrElse Field.FieldType.Name = "Double" OrElse Field.FieldType.Name = "String" Then
-                                    If IsNumeric(Field.rm) Then
+                                    If IsNumeric(Field.Value) Then
                                         ' Amounts are divided only when the rate is above 1 and
                                         ' "(*)" or "($)" appears anywhere in the text still to
                                         ' parse. A marker in one placeholder therefore also
@@ -487,7 +487,7 @@ Namespace BusinessLayer
                                             ' With "$" or "*" the format was cleared above, so the
                                             ' default "#######0.00" applies. Any other format
                                             ' string is reused here as a numeric format.
-                                            Field.rm = (Field.rm / _Paridad_).ToString(IIf(FieldFormat = String.Empty, "#######0.00", FieldFormat))
+                                            Field.Value = (Field.Value / _Paridad_).ToString(IIf(FieldFormat = String.Empty, "#######0.00", FieldFormat))
                                             Fields.Add(Field)
                                             Added = True
                                         End If
@@ -511,7 +511,7 @@ Namespace BusinessLayer
                 For Each Field In Fields
                     ' Replace changes every occurrence, so a placeholder repeated in the string is
                     ' filled everywhere from its first entry.
-                    ValueString = ValueString.Replace(Field.FieldName, Field.rm)
+                    ValueString = ValueString.Replace(Field.FieldName, Field.Value)
                 Next
 
                 ' The result is trimmed, including literal spaces at either end.

@@ -11,6 +11,7 @@ Imports System.IO
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports LORVAVEX.EVRERA.DataAccess
+Imports Text = System.Text
 Namespace BusinessLayer
 
     ''' <summary>

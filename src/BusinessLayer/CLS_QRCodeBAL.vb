@@ -103,7 +103,7 @@ Namespace BusinessLayer
             End Try
         End Function
 
-        Public Function GetEntityObject(ByVal Id As Integer) As CLS_QRCodeInfo
+        Public Overloads Function GetEntityObject(ByVal Id As Integer) As CLS_QRCodeInfo
             ' This builds a fresh DAO instead of using m_QRCodeDAL, so the ConnectionString set on
             ' this instance is not given to it.
             Dim m_QRCodeDAO As New CLS_QRCodeDAO

@@ -49,9 +49,9 @@ Public Class CLS_Dashboards_DAL
             dataInfo.ProgramName = "Minetra"
             dataInfo.ProgramSectionName = "Dashboard"
             Dim ObjectInfo = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_Button().FindBy(New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo() With {.IdConfiguracion = dataInfo.IdConfiguracion, .Prompt = dataInfo.Prompt, .ProgramName = dataInfo.ProgramName, .ProgramSectionName = dataInfo.ProgramSectionName})
-            ' On a match, the caller's data is saved under the found Id and icon. Otherwise a new
-            ' empty button is saved, carrying only the fields set below.
-            Dim process = If(ObjectInfo Is Nothing, New CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo(), dataInfo)
+            ' On a match, the caller's data is saved under the found Id and icon. Otherwise it is
+            ' saved as a new button.
+            Dim process = dataInfo
             If ObjectInfo IsNot Nothing Then
                 process.Id = ObjectInfo.First().Id
                 process.IconPath = ObjectInfo.First().IconPath

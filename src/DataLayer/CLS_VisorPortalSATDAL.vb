@@ -253,6 +253,9 @@ Public Class CLS_VisorPortalSATDAL
         If Not String.IsNullOrEmpty(DataInfo.Descuento) Then
             ReturnList.Add(New CLS_FieldValues("DESCUENTO", DataInfo.Descuento, ModEnums.FieldType.Numerico))
         End If
+        If Not String.IsNullOrEmpty(DataInfo.Total_Monetario) Then
+            ReturnList.Add(New CLS_FieldValues("TOTAL_MONETARIO", DataInfo.Total_Monetario, ModEnums.FieldType.Numerico))
+        End If
         If Not String.IsNullOrEmpty(DataInfo.Retenido_ISR) Then
             ReturnList.Add(New CLS_FieldValues("RET_ISR", DataInfo.Retenido_ISR, ModEnums.FieldType.Numerico))
         End If

@@ -991,7 +991,7 @@ Public Class CLS_VisoresSATDAL
         Try
             Dim ObjBAL As New CLS_ProjectVariableBAL
             Dim ObjInfo As CLS_ProjectVariableInfo
-            ObjInfo = ObjBAL.GetProjectVariable("Common", "Common", "TYPE_RFC_REGIMEN_GENERATION")
+            ObjInfo = ObjBAL.GetProjectVariable("Common", "Common", "TYPE_CLIENT_REGIMEN_GENERATION")
             Dim Id As Integer = 0
             ' Default generation type, written only when no stored value was found.
             Dim TypeClientRegimenGeneration As String = CLS_VisoresSATInfo.TypeClientRegimenGenerationEnum.Autogenerate.ToString

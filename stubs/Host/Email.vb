@@ -38,5 +38,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Public Shared Function XMLScape(Text As String) As String
             Return Security.SecurityElement.Escape(Text)
         End Function
+
+        ''' <summary>The first attribute of that qualified name on any element of the document; Nothing when none has it.</summary>
+        Public Function GetDocumentAttribute(Document As Xml.XmlDocument, Name As String) As Xml.XmlAttribute
+            Return Document.SelectNodes("//*").Cast(Of Xml.XmlElement).Select(Function(e) e.Attributes(Name)).FirstOrDefault(Function(a) a IsNot Nothing)
+        End Function
     End Class
 End Namespace

@@ -113,3 +113,10 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
     End Class
 
 End Namespace
+
+Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.DefaultBooks
+    ''' <summary>The same company look-up under the data layer's name.</summary>
+    Public Class CLS_CompaniaDAO
+        Inherits BusinessLayer.DefaultBooks.CLS_CompaniaBAL
+    End Class
+End Namespace

@@ -28,12 +28,27 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
         Public Property Read_Only As Boolean
         Public Property isMandatory As Boolean
         Public Property Unique As Boolean
-        Public Property BaseField As Boolean
+        Public Property BaseField As Integer
         Public Property ActualizaChecka As Boolean
         Public Property Documentation As String
         Public Property DefaultValue As String
         Public Property Formula As String
         Public Property DisplayFormat As String
+        Public Property Id As Integer
+        Public Property TemplateId As Integer
+        Public Property HelpId As Integer
+
+        ''' <summary>The stored fields of the probe's template with its FieldName and SectionType.</summary>
+        Public Shared Function FindBy(Probe As CLS_Template_Fields) As CLS_Template_Field_Collection
+            Dim found As New CLS_Template_Field_Collection
+            found.AddRange(New CLS_Template(Probe.TemplateId).Fields.Where(Function(f) String.Equals(f.FieldName, Probe.FieldName, StringComparison.OrdinalIgnoreCase) AndAlso f.SectionType = Probe.SectionType))
+            Return found
+        End Function
+
+        ''' <summary>Stores the field's help and Hide in its template's field table; returns the rows changed.</summary>
+        Public Function Save() As Integer
+            Return Use(Nothing, Nothing, Function(cn, tr) Cmd(cn, tr, $"UPDATE {FieldTables(If(UCase(FieldType) = "CLAVE", 1, If(UCase(FieldType) = "NUMERO", 2, 0)))} SET helpid = @p1, oculto = @p2 WHERE id = @p0", Id, HelpId, Hide).ExecuteNonQuery())
+        End Function
     End Class
 
     Public Class CLS_Template_Field_Collection
@@ -77,7 +92,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
                 Fields.Clear()
                 For Each r As DataRow In Fill(Cmd(cn, tr, "SELECT * FROM " & FieldsSql & " ORDER BY orden", Id)).Rows
                     Fields.Add(New CLS_Template_Fields With {.FieldName = r("nombre").ToString, .Description = r("descripcion").ToString, .Documentation = r("documentacion").ToString,
-                        .FieldType = r("tipo").ToString, .Length = CInt(r("longitud")), .SectionType = r("tipo_sec").ToString, .Letter = r("letra").ToString})
+                        .FieldType = r("tipo").ToString, .Length = CInt(r("longitud")), .SectionType = r("tipo_sec").ToString, .Letter = r("letra").ToString,
+                        .Id = CInt(r("id")), .TemplateId = Id, .HelpId = CInt(r("helpid")), .Hide = CBool(r("oculto"))})
                 Next
                 Return Id
             End Function)

@@ -1,4 +1,4 @@
-' Stands in for the host's dashboards and process buttons (eBook InternalBooks CLS_DashboardBAL, CLS_Button and their Info classes): rows of host_dashboards, host_dashboard_questions and host_buttons.
+' Stands in for the host's dashboards and process buttons (eBook InternalBooks CLS_DashboardBAL, CLS_Button and their Info classes): rows of host_dashboards, host_dashboard_questions and host_buttons; and the host's product assembly paths (Minetra.Literales).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
@@ -123,5 +123,16 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.InternalBooks
                 .ProgramSec = "Button", .IdSec = Id, .FileName = IO.Path.GetFileName(FilePath), .ContentType = "image/png", .AttachDate = Date.Now, .FileData = IO.File.ReadAllBytes(FilePath)})
         End Sub
     End Class
+
+End Namespace
+
+Namespace Minetra.Literales
+
+    Public Module MOD_Literales
+        ''' <summary>The path of a product's assembly relative to the host's folder (Product\Assembly.dll); the stand-in installs no products.</summary>
+        Public Function GetReferenceVersionDll(Product As String, AssemblyName As String) As String
+            Return IO.Path.Combine(Product, AssemblyName & ".dll")
+        End Function
+    End Module
 
 End Namespace

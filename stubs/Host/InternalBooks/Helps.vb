@@ -1,4 +1,4 @@
-' Stands in for the host's helps (look-up lists, eBook CLS_HELP and CLS_TabEstInfo) and template filters (CLS_TemplateFilters, CLS_TemplateFilters_Detail): rows of host_helps, host_filters and host_filter_details.
+' Stands in for the host's helps (look-up lists, eBook CLS_HELP and CLS_TabEstInfo) and template filters (CLS_TemplateFilters, CLS_TemplateFilters_Detail, GetOrCreateHelper/GetOrCreateFilter): rows of host_helps, host_filters and host_filter_details.
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
 
@@ -74,5 +74,35 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
         Public Property [Operator] As String
         Public Property DefValue As String
     End Class
+
+    ''' <summary>Finds or registers the helps and filters a module's prompts name.</summary>
+    Public Module MOD_Helpers
+        ''' <summary>The help "AYUDA-" + BookName + HelperName over the book's header table (fields and filter from Info), made when missing; returns its Id.</summary>
+        Public Function GetOrCreateHelper(BookName As String, Info As CLS_TabEstInfo, HelperName As String) As Integer
+            Dim help As New CLS_HELP
+            Info.Description = $"AYUDA-{BookName}{HelperName}"
+            Dim nId As Integer = help.GetHelpId(Info.Description)
+            If nId > 0 Then Return nId
+            Info.Code = HelperName
+            Info.TableName = New DataLayer.CLS_MAESTRA().GetHeaderTableName(BookName)
+            Return help.Insert(Info)
+        End Function
+
+        ''' <summary>The filter of this description, made when missing on the book's template from Fields (@ftro1.., joined by Concatena Y/O); returns its FilterId.</summary>
+        Public Function GetOrCreateFilter(FilterName As String, BookName As String, Fields As List(Of CLS_TemplateFilters_Detail)) As Integer
+            Dim found As List(Of CLS_TemplateFilters) = CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.FilterDescription = FilterName})
+            If found IsNot Nothing Then Return found(0).FilterId
+            Dim where As New Text.StringBuilder
+            For i As Integer = 0 To Fields.Count - 1
+                With Fields(i)
+                    .VariableName = "@ftro" & (i + 1)
+                    If i > 0 Then where.Append(If(.Concatena = "O", " OR ", " AND "))
+                    where.Append($"{.FieldName} {.Operator} {If(.FieldBookType = "TEXTO", "'" & .DefValue.Replace("'", "''") & "'", .DefValue)}")
+                End With
+            Next
+            Return New CLS_TemplateFilters With {.FilterDescription = FilterName, .TemplateId = If(New CLS_Book().GetBook(BookName)?.TemplateId, 0),
+                .FilterSelection = where.ToString, .FilterCollection = Fields}.Save()
+        End Function
+    End Module
 
 End Namespace

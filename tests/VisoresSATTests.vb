@@ -1,0 +1,171 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.InternalBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+
+''' <summary>Issue 8: SAT viewers, saved reports, dashboards and SQL helper functions on the stand-in.</summary>
+Public Class VisoresSATTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+
+    Private Sub Install(Structure_ As CLS_BookStructure)
+        Call New CLS_Book With {.ConnectionString = m_Conn}.CreateBook(Structure_)
+    End Sub
+
+    Private Shared Function Visor(Direccion As String, Tipo As String, Ejercicio As Integer) As CLS_VisoresSATInfo
+        Return New CLS_VisoresSATInfo With {.FacturaDireccion = Direccion, .CFDITipo = Tipo, .Regimen = "Todos", .MetodoDePago = "PUE", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = Ejercicio, .Periodo = "Enero"}
+    End Function
+
+    <Fact>
+    Public Sub VisoresSATAreSavedFoundDeletedAndDestroyed()
+        Dim bal As New CLS_VisoresSATBAL
+        Install(bal.GetBookStructure("Guardata"))
+        Dim v As CLS_VisoresSATInfo = Visor("Emitidas", "Ingreso", 2023)
+        v.Vigentes = 3 : v.Total = 1500.5
+        Dim id As Integer = bal.Save(v), id2 As Integer = bal.Save(Visor("Recibidas", "Egreso", 2024))
+        Dim found As CLS_VisoresSATInfo = bal.FindBy(New CLS_VisoresSATInfo With {.FacturaDireccion = "Emitidas"}).Single
+        Assert.Equal({id, 3}, {found.Id, found.Vigentes.Value})
+        Assert.Equal(1500.5, found.Total)
+        Assert.Equal(2, bal.GetEntityObjects.Count)
+
+        Assert.Equal(1, bal.Delete(id))
+        Assert.Equal(id2, bal.GetEntityObjects.Single.Id)
+        Assert.Equal(1, bal.DeleteByYear(2024))
+        Assert.Equal(-2024, bal.GetEntityObjects.Single.Ejercicio)
+        Assert.Equal(1, bal.Destroy(-id))
+        Assert.Equal(1, bal.DestroyByYear(-2024))
+        bal.Save(Visor("Emitidas", "Pago", 2025))
+        bal.DestroyAll()
+        Assert.Empty(bal.GetEntityObjects)
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() bal.DestroyBeforeLastUpdate(Date.Today))
+        Assert.StartsWith("CLS_VisoresSATBAL.DestroyBeforeLastUpdate: CLS_VisoresSATDAL.DestroyBeforeLastUpdate:", ex.Message)
+    End Sub
+    <Fact>
+    Public Sub VisoresSATSettingsAndEjerciciosAreKept()
+        Dim bal As New CLS_VisoresSATBAL
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("CREATE TABLE ANIOS (NUM_DOC int, NUMEROANIO int); INSERT INTO ANIOS VALUES (1, 2021), (2, 2022), (3, 2023), (-4, 2024)", m_Conn)
+        Assert.Equal({2022, 2023}, bal.GetEjercicios(2022, 2024).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("EJERCICIO"))).ToArray)
+
+        Dim ids As Integer() = {bal.CreateVarEnvLastUpdate, bal.CreateVarEnvLimitDecimals, bal.CreateVarEnvStyleOfRound, bal.CreateVarEnvTyperRFCRegimenesGeneration, bal.CreateVarEnvYearInitGeneration, bal.CreateVarEnvModuleGeneration}
+        Assert.Equal(6, ids.Distinct.Count)
+        Assert.Equal(ids(0), bal.SetVarEnvLastUpdate(#2024-05-31#))
+        Assert.Equal(#2024-05-31#, bal.GetVarEnvLastUpdate)
+        bal.SetVarEnvLimitDecimals(4) : bal.SetVarEnvStyleOfRound(CLS_VisoresSATInfo.RoundSATEnum.Up)
+        bal.SetVarEnvTypeClientRegimenesGeneration(CLS_VisoresSATInfo.TypeClientRegimenGenerationEnum.Book)
+        bal.SetVarEnvYearInitGeneration(2022) : bal.SetVarEnvModuleGeneration("Guardata")
+        Assert.Equal({"4", "Up", "Book", "2022", "Guardata"}, {CStr(bal.GetVarEnvLimitDecimals), bal.GetVarEnvStyleOfRound, bal.GetVarEnvTypeClientRegimenesGeneration, CStr(bal.GetVarEnvYearInitGeneration), bal.GetVarEnvModuleGeneration})
+        Assert.Equal(ids, {bal.CreateVarEnvLastUpdate, bal.CreateVarEnvLimitDecimals, bal.CreateVarEnvStyleOfRound, bal.CreateVarEnvTyperRFCRegimenesGeneration, bal.CreateVarEnvYearInitGeneration, bal.CreateVarEnvModuleGeneration})
+    End Sub
+
+    <Fact>
+    Public Sub VisoresSATDataIsFoundAndSavedOnce()
+        Dim bal As New CLS_VisoresSATDataBAL
+        Install(bal.GetBookStructure("Guardata"))
+        Dim key As New CLS_VisoresSATDataInfo With {.FacturaDireccion = "Emitidas", .CFDITipo = "Ingreso", .Regimen = "Todos", .MetodoDePago = "PUE", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = 2024, .VisorTipo = "RSC"}
+        Dim id As Integer = bal.FindAndSave(key, New CLS_VisoresSATDataInfo With {.FechaDeCorte = #2024-06-30#})
+        Assert.Equal(id, bal.FindAndSave(key, New CLS_VisoresSATDataInfo With {.FechaDeCorte = #2024-07-31#}))
+        Dim row As CLS_VisoresSATDataInfo = bal.GetEntityObjects.Single
+        Assert.Equal(#2024-07-31#, row.FechaDeCorte.Value)
+        Dim id2 As Integer = bal.Save(New CLS_VisoresSATDataInfo With {.FacturaDireccion = "Recibidas", .CFDITipo = "Egreso", .Regimen = "Todos", .MetodoDePago = "PPD", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = 2023, .VisorTipo = "RSC"})
+        Assert.Equal(2, bal.GetEntityObjects.Count)
+        Assert.Equal(1, bal.Delete(id))
+        Assert.Equal(1, bal.DeleteByYear(2023))
+        Assert.Equal(-2023, bal.GetEntityObjects.Single.Ejercicio)
+        Assert.Equal(1, bal.DeleteAll)
+        Assert.Empty(bal.GetEntityObjects)
+        Assert.Equal(1, bal.Destroy(-id2))
+    End Sub
+
+    <Fact>
+    Public Sub VisorPortalSATIsSavedFoundAndSoftDeleted()
+        Dim bal As New CLS_VisorPortalSATBAL
+        Install(bal.GetBookStructure("Guardata"))
+        Dim id As Integer = bal.Save(New CLS_VisorPortalSATInfo With {.Ejercicio = 2024, .Periodo = "Marzo", .Vigentes = 10, .Cancelados = 1, .Total = 11, .Subtotal = 1000, .Total_Monetario = 1160, .Traslado_IVA = 160})
+        Dim info As CLS_VisorPortalSATInfo = bal.GetEntityObject(id)
+        Assert.Equal({"Marzo", "10", "160"}, {info.Periodo, CStr(info.Vigentes), CStr(info.Traslado_IVA)})
+        info.Vigentes = 12
+        Assert.Equal(id, bal.Save(info))
+        Assert.Equal(12, bal.FindBy(info).Single.Vigentes)
+        Assert.True(bal.Delete(id))
+        Assert.Empty(bal.FindBy(info))
+        Dim varId As Integer = bal.CreateVarEnvLastUpdate
+        Assert.Equal(varId, bal.SetVarEnvLastUpdate(#2024-04-01#))
+        Assert.Equal(#2024-04-01#, bal.GetVarEnvLastUpdate)
+    End Sub
+    <Fact>
+    Public Sub SavedReportsAreRegisteredOnceAndRun()
+        Dim rpt As New CLS_ReportsBAL, host As New CLS_ReportBAL
+        Dim names As String() = {CLS_ReportsBAL.ReportDashboardVisorSATMaster, CLS_ReportsBAL.ReportDashboardVisorSAT, CLS_ReportsBAL.ReportDashboardVisorVersus, CLS_ReportsBAL.ReportDashboardPortalSAT,
+            CLS_ReportsBAL.ReportDashboardVisorDetail, CLS_ReportsBAL.ReportDashboardVisorGeneralVersus, CLS_ReportsBAL.ReportDashboardVisorGeneralSATLastUpdate, CLS_ReportsBAL.ReportDashboardVisoresSATMaster,
+            CLS_ReportsBAL.ReportDashboardVisoresSATVersus, CLS_ReportsBAL.ReportDashboardVisoresSATDetail, CLS_ReportsBAL.ReportDashboardVisoresSATMonitor, CLS_ReportsBAL.ReportDashboardVisoresSATLastUpdate,
+            CLS_ReportsBAL.ReportDashboardVisoresSATRegimenesAplicables, CLS_ReportsBAL.ReportDashboardVisoresSATCGenerateRFCRegimenes}
+        rpt.GetOrCreateGroupReportsDashboardVisorSAT() : rpt.CreateGroupReportsDashboardVisoresSAT()
+        Dim ids As Integer() = names.Select(Function(n) host.GetId(n)).ToArray
+        Assert.DoesNotContain(0, ids)
+        rpt.GetOrCreateGroupReportsDashboardVisorSAT() : rpt.CreateGroupReportsDashboardVisoresSAT()
+        Assert.Equal(ids, names.Select(Function(n) host.GetId(n)).ToArray)
+        Dim master As CLS_ReportInfo = host.GetReport(CLS_ReportsBAL.ReportDashboardVisorSATMaster)
+        Assert.Equal({"usp_RPT_RPT_VISOR_SAT_COMMON", "(v1.0.0) Reporte para el dashboard de VisorVersus (SAT vs Auditanet / Guardata) & VisorSAT"}, {master.StoredProcedure, master.Description})
+        Assert.Equal(0, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM VISORESSAT_RFC_REGIMEN", m_Conn)))
+
+        Dim visores As New CLS_VisoresSATBAL
+        Install(visores.GetBookStructure("Guardata"))
+        visores.Save(Visor("Emitidas", "Ingreso", 2023)) : visores.Save(Visor("Recibidas", "Ingreso", 2023)) : visores.Save(Visor("Emitidas", "Ingreso", 2025))
+        Dim versus = visores.GetEntityObjectsVersusVisoresSAT(2022, 2024, CLS_VisoresSATInfo.OrigenSATEnum.Clientes, CLS_VisoresSATInfo.CFDITipoEnum.Ingreso)
+        Assert.Equal({"Emitidas", "2023"}, {versus.Single.FacturaDireccion, CStr(versus.Single.Ejercicio)})
+        Assert.Equal(2, visores.GetSimpleDatatableMonitorOfVisoresSAT(2022, 2024).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub HelpersThePromptsNameAreRegisteredOnce()
+        Dim rpt As New CLS_ReportsBAL, help As New CLS_HELP
+        Dim names As String() = {"AYUDA-gOrigenFiltradoSinNomina", "AYUDA-gTipoComprobanteFiltradoIEP", "AYUDA-gTipoComprobanteFiltradoIE", "AYUDA-AniosFiltradoVisorER_IE", "AYUDA-AniosFiltradoVisorER_P"}
+        rpt.CreateGroupHelpers()
+        Dim ids As Integer() = names.Select(Function(n) help.GetHelpId(n)).ToArray
+        Assert.DoesNotContain(0, ids)
+        rpt.CreateGroupHelpers()
+        Assert.Equal(ids, names.Select(Function(n) help.GetHelpId(n)).ToArray)
+        Assert.Equal(5, help.FindBy(New CLS_TabEstInfo).Count)
+        Dim f As CLS_TemplateFilters = CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.FilterDescription = "FiltroAAnioEntreVisorER_IE"}).Single
+        Assert.Equal("NumeroAnio >= 2022 AND NumeroAnio <= YEAR(GETDATE())", f.FilterSelection)
+        Assert.Equal(f.FilterId, help.FindBy(New CLS_TabEstInfo With {.Description = "AYUDA-AniosFiltradoVisorER_IE"}).Single.FilterId)
+        Assert.Equal("Nombre = 'Clientes' OR Nombre = 'Proveedores'", CLS_TemplateFilters.FindBy(New CLS_TemplateFilters With {.FilterDescription = "FiltroAOrigenSN"}).Single.FilterSelection)
+    End Sub
+
+    <Fact>
+    Public Sub DashboardsStopAtTheAbsentTemplatesAndButtonsAreKeptOnce()
+        Dim dash As New CLS_DashboardsBAL
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() dash.CreateGroupDashboardsVisorSAT())
+        Assert.StartsWith("CLS_DashboardsBAL.GetOrCreateDashVisorSAT: Object reference not set", ex.Message)
+        ex = Assert.Throws(Of Exception)(Sub() dash.CreateGroupDashboardsVisoresSAT())
+        Assert.StartsWith("CLS_DashboardsBAL.GetOrCreateDashVisoresSATMonitor: Object reference not set", ex.Message)
+        Assert.Equal(0, New CLS_DashboardBAL().GetId(CLS_DashboardsBAL.DashboardVisoresSATMonitor))
+
+        Dim dir As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gdt_icons_" & Guid.NewGuid.ToString("N"))).FullName
+        Try
+            dash.CreateGroupProcessesDashboardsVisoresSAT()
+            Dim buttons As List(Of CLS_ButtonInfo) = New CLS_Button().FindBy(New CLS_ButtonInfo With {.ProgramSectionName = "Dashboard"})
+            dash.CreateGroupProcessesDashboardsVisoresSAT()
+            Assert.Equal(buttons.Select(Function(b) b.Id), New CLS_Button().FindBy(New CLS_ButtonInfo With {.ProgramSectionName = "Dashboard"}).Select(Function(b) b.Id))
+            Dim openVisor As CLS_ButtonInfo = buttons.Single(Function(b) b.Code = "OPENVISORRSC")
+            Assert.Equal(Path.Combine("AuditaNet", "AuditaNetWinForms.dll"), openVisor.ExeFullPath)
+            Assert.StartsWith("&USR &PASS AN_OPEN_ELEMENT", openVisor.ExeParameters)
+            Assert.True(File.Exists(openVisor.IconPath))
+        Finally
+            Environment.CurrentDirectory = dir
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SqlFunctionsDecideCreateOrAlterAndRunTheirScript()
+        Dim fixes As New CLS_FixesBAL
+        For Each job As KeyValuePair(Of String, Func(Of Integer)) In New Dictionary(Of String, Func(Of Integer)) From {
+                {"StringSplit", AddressOf fixes.CreateSQLFunctionStringSplit}, {"DateFromParts", AddressOf fixes.CreateSQLFunctionDateFromParts},
+                {"EOMonth", AddressOf fixes.CreateSQLFunctionEOMonth}, {"RoundSAT", AddressOf fixes.CreateSQLFunctionRoundSAT}, {"LimitPrecision", AddressOf fixes.CreateSQLFunctionLimitPrecision}}
+            Dim ex As Exception = Assert.Throws(Of Exception)(Function() job.Value.Invoke())
+            Assert.StartsWith($"CLS_FixesBAL.CreateSQLFunction{job.Key}: CLS_FixesDAL.CreateOrAlterSQLFunction: 42601: syntax error at or near ""@""", ex.Message)
+        Next
+    End Sub
+End Class
