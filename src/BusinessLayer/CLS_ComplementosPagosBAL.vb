@@ -362,8 +362,8 @@ Public Class CLS_ComplementosPagosBAL
         Pago.IsGenerated = 0
         ' This path stores the receptor's RFC, while GetListPagosFromXML stores the issuer's RFC.
         Pago.RFC = Operation.Receptor.RFC
-        Pago.ComprobanteId = Operation.CfdBookId
-        Pago.ComprobanteBookId = Operation.CfdId
+        Pago.ComprobanteId = Operation.CfdId
+        Pago.ComprobanteBookId = Operation.CfdBookId
 
         ' The value Insert2 returns becomes the document's OperacionId. The payment must therefore
         ' be inserted before its document.

@@ -341,7 +341,7 @@ Namespace BusinessLayer
             ' current directory.
             Dim filename = Path.Combine(Directory.GetCurrentDirectory(), String.Format("{0}.xml", Rnd()))
             doc.Save(filename)
-            Dim obj = CreategComprobanteObject(filename, Id)
+            Dim obj = CreategComprobanteObject(filename, Id, doc.DocumentElement.GetAttribute("Version") & doc.DocumentElement.GetAttribute("version"))
             If File.Exists(filename) Then
                 File.Delete(filename)
             End If

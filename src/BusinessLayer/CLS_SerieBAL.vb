@@ -76,7 +76,7 @@ Public Class CLS_SerieBAL
     ''' Delegates to the DAO without assigning a return value, so the Integer result is always 0.
     ''' </summary>
     Public Function SetNextFolioTo(ByVal SerieInfo As CLS_SerieInfo, ByVal NextFolio As Long) As Integer
-        m_SerieDAO.SetNextFolioTo(SerieInfo, NextFolio)
+        Return m_SerieDAO.SetNextFolioTo(SerieInfo, NextFolio)
     End Function
 
     ''' <summary>
@@ -85,7 +85,7 @@ Public Class CLS_SerieBAL
     ''' </summary>
     Public Function SetNextFolioToWithTransact(ByVal SerieInfo As CLS_SerieInfo, ByVal NextFolio As Integer,
                                                ByVal CLS_SQLCommandWithTransaction As CLS_SqlCommandWithTransaction) As Integer
-        m_SerieDAO.SetNextFolioTo(SerieInfo, NextFolio, CLS_SQLCommandWithTransaction)
+        Return m_SerieDAO.SetNextFolioTo(SerieInfo, NextFolio, CLS_SQLCommandWithTransaction)
     End Function
 
 

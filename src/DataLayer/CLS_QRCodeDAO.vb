@@ -326,7 +326,7 @@ Namespace DataLayer
             Try
                 Dim TableQRCode As String = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA() With {.ConnectionString = ConnectionString}.GetHeaderTableName(BookName)
 
-                Dim table As DataTable = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("select * from {0} where {1}={2} and {3}={4} and {5}={6};", TableQRCode, "ComprobanteId", ComprobanteId, "ComprobanteBookId", ComprobanteBookId, "Direction", Direction), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Dim table As DataTable = LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.DataAccess.SQL.SQLDisconectedSchema.ExecuteDatatable(String.Format("select * from {0} where {1}={2} and {3}={4} and {5}={6};", TableQRCode, "ComprobanteId", ComprobanteId, "ComprobanteBookId", ComprobanteBookId, "Direction", CInt(Direction)), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
                 Dim QRCodeInfo As CLS_QRCodeInfo = Nothing
                 If Not table Is Nothing Then
                     If table.Rows.Count > 0 Then

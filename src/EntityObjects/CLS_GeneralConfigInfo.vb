@@ -85,6 +85,11 @@ Namespace EntityObjects
 
 #Region "Enumeraciones"
 
+        Public Enum eCFDVersion
+            v3_2 = 2
+            v3_3 = 3
+        End Enum
+
         ''' <summary>
         ''' Values stored in ImportSource. XML is 0, so an instance whose ImportSource was never set
         ''' reads as XML.

@@ -8,6 +8,8 @@ Namespace LORVAVEX.PROCNASA.BackgroundTask
         Public Property StrValue As String
         Public Property BoolValue As Boolean
         Public Property Obj As Object
+        Public Property TableValue As DataTable
+        Public Property MssgError As String
     End Class
 
     Public Class CLS_BackgroundCallBack

@@ -126,6 +126,7 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
             Using rd = cmd.ExecuteReader()
                 dt.Load(rd)
             End Using
+            For Each c As DataColumn In dt.Columns : c.ReadOnly = False : Next
             Return dt
         End Function
 

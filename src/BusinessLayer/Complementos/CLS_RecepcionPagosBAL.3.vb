@@ -8,6 +8,12 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Facturak
 Imports CFDLib.Entities.Cfd33
+Imports CLS_Pago = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Pago
+Imports CLS_DoctoRelacionado = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_DoctoRelacionado
+Imports CLS_Impuestos = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Impuestos
+Imports CLS_Retencion = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Retencion
+Imports CLS_Traslado = LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos.CLS_Traslado
+Imports CLS_CompaniaInfo = LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.DefaultBooks.CLS_CompaniaInfo
 
 Namespace BusinessLayer.Complementos
 
@@ -395,9 +401,9 @@ Partial Public Class CLS_RecepcionPagosBAL
                 End If
                 ' Amounts are rounded to two decimals with Math.Round's default to-even midpoint
                 ' rule, so 10.125 becomes 10.12 and not 10.13.
-                DoctoRelacionado.ImpSaldoAnt = Math.Round(Documento.ImpSaldoAnt, 2)
-                DoctoRelacionado.ImpPagado = Math.Round(Documento.ImpPagado, 2)
-                DoctoRelacionado.ImpSaldoInsoluto = Math.Round(Documento.ImpSaldoInsoluto, 2)
+                DoctoRelacionado.ImpSaldoAnt = Math.Round(CDec(Documento.ImpSaldoAnt), 2)
+                DoctoRelacionado.ImpPagado = Math.Round(CDec(Documento.ImpPagado), 2)
+                DoctoRelacionado.ImpSaldoInsoluto = Math.Round(CDec(Documento.ImpSaldoInsoluto), 2)
                 LPago.Documentos.Add(DoctoRelacionado)
             Next
             LPago.Impuestos = New List(Of CFDLib.Entities.Complementos.RecepcionPagos.CLS_Impuestos)

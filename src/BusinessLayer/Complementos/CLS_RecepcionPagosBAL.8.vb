@@ -976,6 +976,13 @@ Namespace BusinessLayer.Complementos
             End Try
         End Function
 
+        ''' <summary>
+        ''' The retention template: tax and amount, with the hidden OperacionID link.
+        ''' </summary>
+        Private Function GetTemplateFieldCollection5() As CLS_Template_Field_Collection
+            Return AddFields(New CLS_Template_Field_Collection, "Impuesto:TEXTO:50", "Importe:TEXTO:50", "OperacionID:NUMERO:100")
+        End Function
+
 #End Region
 
     End Class

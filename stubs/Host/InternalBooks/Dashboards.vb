@@ -66,6 +66,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
         Public Property Order As Short
         Public Property IconPath As String
         Public Property Enabled As Boolean
+        Public Property UpdateAfterExecution As Boolean
     End Class
 
 End Namespace

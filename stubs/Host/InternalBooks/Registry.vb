@@ -15,7 +15,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
             {GetType(CLS_DashboardInfo), "host_dashboards"}, {GetType(CLS_DashboardQuestionInfo), "host_dashboard_questions"},
             {GetType(CLS_ButtonInfo), "host_buttons"}, {GetType(CLS_TabEstInfo), "host_helps"},
             {GetType(CLS_TemplateFilters), "host_filters"}, {GetType(CLS_TemplateFilters_Detail), "host_filter_details"},
-            {GetType(CLS_ProjectVariableInfo), "host_project_variables"}, {GetType(CLS_OLAPCubeInfo), "host_olapcubes"}}
+            {GetType(CLS_ProjectVariableInfo), "host_project_variables"}, {GetType(CLS_OLAPCubeInfo), "host_olapcubes"},
+            {GetType(CLS_SubsetInfo), "host_subsets"}, {GetType(CLS_SubsetProcessInfo), "host_subset_processes"}, {GetType(CLS_AccountingSystemInfo), "host_accounting_systems"}}
 
         ''' <summary>The key property: Id, or FilterId for filters.</summary>
         Private Function Key(t As Type) As PropertyInfo

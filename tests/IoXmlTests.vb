@@ -1,0 +1,139 @@
+Imports System.Reflection
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
+
+''' <summary>Issue 5: CFDI XML import, the host-to-Guardata interface, payment complements, additional components.</summary>
+Public Class IoXmlTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+
+    Private Shared Function Data(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(IoXmlTests).Assembly.CodeBase).LocalPath), "data", name)
+    End Function
+
+    ''' <summary>The company book with the company AAA010101AAA, plus the given module books.</summary>
+    Private Sub Install(ParamArray Books() As CLS_BookStructure)
+        Dim book As New CLS_Book With {.ConnectionString = m_Conn}
+        book.CreateBook(New CLS_CompaniaBAL().GetCompanyInfoBookStructure("Guardata"))
+        Functions.InsertinBook(CLS_CompaniaBAL.BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("rfc", "AAA010101AAA"), New CLS_FieldValues("razonSocial", "Comercializadora Ejemplo SA de CV")}, Nothing, m_Conn)
+        For Each b In Books : book.CreateBook(b) : Next
+    End Sub
+
+    Private Function SourceTable(bal As CLS_IoXMLBAL) As DataTable
+        Return GetType(CLS_IoXMLBAL).GetMethod("CreateSourceTableAndStatus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(bal, Nothing)
+    End Function
+
+    <Fact>
+    Public Sub ReadsOneCfdiFile()
+        Install(New CLS_BitacoraBAL().GetBookStructure("Guardata"))
+        Dim bal As New CLS_IoXMLBAL, dt As DataTable = SourceTable(bal)
+        Dim row As DataRow = bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/nomina33.xml"), "", dt, Nothing)
+        Assert.Equal({"1", "Recibos de Nómina", "11111111-2222-4333-8444-555555555504", "PEPJ800101AB1", "4500.00"},
+                     {row("IsValid"), row("Origen"), row("uuid"), row("RFCReceptor"), row("Total")})
+        Assert.Equal("0F1E2D3C-4B5A-4978-8695-A4B3C2D1E0F9", bal.GetUUID(Data("cfdi32.xml")))
+    End Sub
+
+    ''' <summary>Rules: origin classification (issued, received, payroll, another company's file) and invalid files.</summary>
+    <Fact>
+    Public Sub OriginAndInvalidFileRules()
+        Install(New CLS_BitacoraBAL().GetBookStructure("Guardata"))
+        Dim bal As New CLS_IoXMLBAL, dt As DataTable = SourceTable(bal)
+        Dim origen = Function(f As String) bal.GetXmlFileInfo("Fecha de Facturación", Data(f), "", dt, Nothing)("Origen")
+        Assert.Equal({"Clientes", "Proveedores", "Recibos de Nómina", "Clientes"}, {origen("cfdi33.xml"), origen("ioxml/received33.xml"), origen("ioxml/nomina33.xml"), origen("cfdi32.xml")})
+        Assert.Equal("Proveedores", bal.GetComprobanteOrigen3_3(Data("ioxml/received33.xml")))
+        Assert.Equal("Clientes", bal.GetComprobanteOrigen(Data("cfdi32.xml")))
+        Const Ajeno As String = "Este comprobante no fue emitido por, ni para esta empresa."
+        Assert.Equal(Ajeno, bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/other33.xml"), "", dt, Nothing)("ResultMessage"))
+        Assert.Equal(Ajeno, Assert.ThrowsAny(Of Exception)(Function() bal.GetComprobanteOrigen3_3(Data("ioxml/other33.xml"))).Message)
+        Assert.Equal("2", bal.GetXmlFileInfo("Fecha de Facturación", Data("no_cfdi.xml"), "", dt, Nothing)("IsValid"))
+        Assert.True(String.IsNullOrEmpty(bal.GetUUID(Data("no_cfdi.xml"))))
+    End Sub
+
+    <Fact>
+    Public Sub CleansTheXml()
+        Dim bal As New CLS_IoXMLBAL
+        Dim info As New CLS_ComprobanteInfo With {.CFDXML = bal.ReadTextFile(Data("ioxml/pago33.xml"))}
+        Assert.Contains("<cfdi:Addenda>", info.CFDXML)
+        Assert.True(bal.RemoveAddendaNode(info))
+        Assert.DoesNotContain("Addenda", info.CFDXML)
+        Dim pagos As New CLS_ComprobanteInfo With {.CFDXML = info.CFDXML}
+        bal.RemoveComplementosNode(info)
+        Assert.DoesNotContain("pago10:Pagos ", info.CFDXML)
+        Assert.Contains("tfd:TimbreFiscalDigital", info.CFDXML)
+        Assert.True(bal.ConservarPagos(pagos))
+        Assert.Contains("pago10:DoctoRelacionado", pagos.CFDXML)
+    End Sub
+    <Fact>
+    Public Sub BuildsObjectsFromFilesAndRows()
+        Install(New CLS_BitacoraBAL().GetBookStructure("Guardata"), New CLS_AgrupacionesBAL().GetBookStructure("Guardata"))
+        Dim bal As New CLS_IoXMLBAL
+        Dim m As CLS_gMaestraInfo = CLS_IoXMLBAL.CreategMaestraObject(bal.GetXmlFileInfo("Fecha de Facturación", Data("cfdi33.xml"), "", SourceTable(bal), Nothing))
+        Assert.Equal({"A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF", "Clientes", "XAXX010101000"}, {m.uuid, m.Origen, m.RFCReceptor})
+        Dim got As New List(Of String)
+        For Each v In {"3.3|cfdi33.xml", "3.2|cfdi32.xml", "2.2|cfd22.xml"}
+            Dim ver As String = v.Split("|"c)(0), f As String = Data(v.Split("|"c)(1))
+            Dim c As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(f, 5, ver)
+            Dim t = CLS_IoXMLBAL.ImpuestosTrasladosComprobante(f, 5, ver), r = CLS_IoXMLBAL.ImpuestosRetencionesComprobante(f, 5, ver)
+            got.Add($"{c.Total} {c.Detalle.Count} {t.Sum(Function(x) x.importe)} {r.Sum(Function(x) x.importe)}")
+        Next
+        Assert.Equal({"1640 2 240 100", "1102 1 152 0", "232 1 32 0"}, got)
+        Assert.Equal("A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF", CLS_IoXMLBAL.CreategComprobanteObject(7, File.ReadAllText(Data("cfdi33.xml"))).UUID)
+    End Sub
+End Class
+
+''' <summary>Issue 5: payment complements (ComplementosPagos) and payment reception (RecepcionPagos).</summary>
+Public Class PagosTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+
+    Private Shared Function Data(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(PagosTests).Assembly.CodeBase).LocalPath), "data", name)
+    End Function
+
+    Private Function InstallComplementosPagos() As CLS_ComplementosPagosBAL
+        Dim bal As New CLS_ComplementosPagosBAL With {.ConnectionString = m_Conn}
+        Dim book As New CLS_Book With {.ConnectionString = m_Conn}
+        For Each s In {bal.GetBookStructure("Guardata"), bal.GetBookStructure2("Guardata"), bal.GetBookStructure3("Guardata"), bal.GetBookStructure4("Guardata"),
+                       bal.GetBookStructure5("Guardata"), bal.GetBookStructure6("Guardata"), bal.GetBookStructure7("Guardata"), New CLS_gMaestraBAL().GetBookStructure("Guardata")}
+            book.CreateBook(s)
+        Next
+        Return bal
+    End Function
+
+    <Fact>
+    Public Sub ComplementosPagosInsertUpdateAndGet()
+        Dim bal As CLS_ComplementosPagosBAL = InstallComplementosPagos()
+        Dim out As New List(Of String)
+        Dim maestraId As Integer = Functions.InsertinBook("gMaestra", New List(Of CLS_FieldValues) From {New CLS_FieldValues("UUID", "UUID-P")}, Nothing, m_Conn)
+        Dim maestraBook As Integer = New CLS_Book With {.ConnectionString = m_Conn}.GetId("gMaestra")
+        Dim pago As New CLS_Pago With {.FechaPago = "2019-05-01T11:00:00", .FormaDePagoP = "03", .MonedaP = "MXN", .Monto = "1740.00", .RFC = "XAXX010101000", .ComprobanteId = maestraId, .ComprobanteBookId = maestraBook, .IsGenerated = "0"}
+        pago.Id = bal.Insert2(pago)
+        For Each d In {New CLS_DoctoRelacionado With {.IdDocumento = "UUID-A", .Serie = "A", .Folio = "101", .ImpPagado = "580.00", .OperacionId = pago.Id},
+                       New CLS_DoctoRelacionado With {.IdDocumento = "UUID-B", .Serie = "B", .Folio = "9", .ImpPagado = "1160.00", .OperacionId = pago.Id}}
+            d.Id = bal.Insert3(d)
+        Next
+        Dim imp As New CLS_Impuestos With {.TotalImpuestosTrasladados = "240.00", .OperacionId = pago.Id}
+        imp.Id = bal.Insert4(imp)
+        bal.Insert6(New CLS_Traslado With {.Impuesto = "002", .TipoFactor = "Tasa", .TasaOCuota = "0.16", .Importe = "240.00", .Base = "1500.00", .OperacionId = imp.Id})
+        bal.Insert5(New CLS_Retencion With {.Impuesto = "001", .Importe = "100.00", .OperacionId = imp.Id})
+        pago.Monto = "1800.00" : bal.Update2(pago)
+        Assert.Equal("1800.00", bal.GetComplementoByNumDoc(pago.Id).Monto)
+        Assert.Equal({2, 1, 1, 1}, {bal.GetComplementoByOperationId3(pago.Id).Count, bal.GetComplementoByOperationId4(pago.Id).Count, bal.GetComplementoByOperationId6(imp.Id).Count, bal.GetComplementoByOperationId5(imp.Id).Count})
+        Assert.Equal("9", bal.GetDocumentsByUUID("UUID-B").Single.Folio)
+        Assert.Equal({"UUID-A", "UUID-P", "580.00"}, bal.GetComprobantesByUUID("UUID-A").Rows(0).ItemArray)
+        Assert.True(bal.GetCompPagoByOperationID("UUID-P", m_Conn))
+        Assert.False(bal.GetCompPagoByOperationID("UUID-A", m_Conn))
+        ' GetPagos reads the SAT variant's columns (OPERACIONIDSAT ...), which the plain books lack.
+        Assert.Contains("operacionidsat", Assert.ThrowsAny(Of Exception)(Function() bal.GetPagos(#2019-01-01#, #2019-12-31#, True, "Clientes")).Message)
+        Dim op As New CLS_OperacionInfo With {.FechaFactura = #2019-06-01#, .FormaPago = "01", .Moneda = "MXN", .Paridad = 1, .TotalImporte = 500, .CfdId = maestraId, .CfdBookId = maestraBook, .UUID = "UUID-C", .FolioSerie = "C", .FolioNumber = 5, .MetodoPago = "PUE"}
+        op.Receptor = New CLS_CompaniaInfo With {.Rfc = "XAXX010101000"}
+        Dim inmediato As CLS_Pago = bal.GetComplementoByNumDoc(bal.InsPagoInmediato(op))
+        Assert.Equal({maestraId.ToString, maestraBook.ToString}, {inmediato.ComprobanteId, inmediato.ComprobanteBookId})
+        Assert.Equal({"UUID-C", "UUID-P", "500"}, bal.GetComprobantesByUUID("UUID-C").Rows(0).ItemArray)
+        Dim xmlPagos = bal.GetListPagosFromXML(Data("ioxml/pago33.xml"), True)
+        Assert.Equal("1740.00", xmlPagos.Single.Monto)
+        Assert.Equal({"1640.00", "1160.00"}, xmlPagos.Single.Documentos.Select(Function(d) d.ImpSaldoAnt))
+    End Sub
+End Class
