@@ -136,10 +136,11 @@ Public Class ComprobanteTests
         Dim opId As Integer = New CLS_OperacionBAL().Save(s, op)
         Dim c As CLS_ComprobanteInfo = Cfdi(7, Uuid1)
         c.OperationBookId = opBook : c.OperationId = opId
-        Call New CLS_ComprobanteBAL().Save(c)
+        Call New CLS_ComprobanteBAL().Save(Cfdi(6, Uuid2))
+        Dim id As Integer = New CLS_ComprobanteBAL().Save(c)
         c.IsPaid = True : c.EstadoPagado = 2
-        Assert.Equal(1, New CLS_ComprobanteBAL().PagaComprobante(c))
-        Assert.True(New CLS_ComprobanteBAL().GetComprobante(New CLS_ComprobanteInfo With {.Id = c.Id, .ComprobanteBookId = bookId}).IsPaid)
+        Assert.Equal(1, New CLS_ComprobanteBAL().PagaComprobante(c))   ' the rows the second update changed, also put into c.Id
+        Assert.True(New CLS_ComprobanteBAL().GetComprobante(New CLS_ComprobanteInfo With {.Id = id, .ComprobanteBookId = bookId}).IsPaid)
         Dim paid As CLS_OperacionInfo = New CLS_OperacionBAL().GetOperacion(s, opId)
         Assert.True(paid.IsPaid)
         Assert.Equal(2, paid.EstadoPagado)

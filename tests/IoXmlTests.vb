@@ -136,4 +136,45 @@ Public Class PagosTests
         Assert.Equal("1740.00", xmlPagos.Single.Monto)
         Assert.Equal({"1640.00", "1160.00"}, xmlPagos.Single.Documentos.Select(Function(d) d.ImpSaldoAnt))
     End Sub
+
+    <Fact>
+    Public Sub RecepcionPagosSaveGetUpdateExport()
+        Dim bal As New Complementos.CLS_RecepcionPagosBAL
+        Dim book As New CLS_Book With {.ConnectionString = m_Conn}
+        For Each st In {bal.GetBookStructure("Guardata"), bal.GetBookStructure2("Guardata"), bal.GetBookStructure3("Guardata"), bal.GetBookStructure4("Guardata"), bal.GetBookStructure5("Guardata")}
+            book.CreateBook(st)
+        Next
+        Dim cfdBook As Integer = book.CreateBook(New CLS_BookStructure("Guardata", New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.CLS_BookInfo With {.Name = "eCFDPagos"}, "", New CLS_Template With {.Fields = New CLS_Template_Field_Collection From {
+            New CLS_Template_Fields With {.FieldName = "CFDXML", .Length = 4000}, New CLS_Template_Fields With {.FieldName = "UUID"}}}))
+        Dim cfdId As Integer = Functions.InsertinBook("eCFDPagos", New List(Of CLS_FieldValues) From {New CLS_FieldValues("CFDXML", File.ReadAllText(Data("ioxml/pago33.xml"))), New CLS_FieldValues("UUID", "11111111-2222-4333-8444-555555555505")}, Nothing, m_Conn)
+        Dim pagos = bal.GetListPagosFromXML(File.ReadAllText(Data("ioxml/pago33.xml")))
+        Assert.Equal({"1740.00", "2"}, {pagos.Single.Monto, pagos.Single.Documentos.Count.ToString})
+        pagos(0).NoDeControl = "NC-1" : pagos(0).RFC = "XAXX010101000"
+        Dim first As Integer = bal.Save(pagos)
+        Dim got = bal.GetComplementoByNumDoc(first)
+        Assert.Equal({"1740.00", "2"}, {got.Monto, got.Documentos.Count.ToString})
+        Assert.Equal(1, bal.UpdatePagoGen(first, cfdId, cfdBook, 0))
+        Dim dir As String = Path.Combine(Path.GetTempPath, "gdt_rp_" & Guid.NewGuid.ToString("N")) : Directory.CreateDirectory(dir)
+        Assert.Equal("P3.xml", bal.ExportToXML(first, dir))
+        Assert.True(File.Exists(Path.Combine(dir, "P3.xml")))
+        ' SuprimirPago's DAO runs a T-SQL batch (DECLARE ...) the stand-in does not interpret: it reports 0.
+        Assert.Equal(0, bal.SuprimirPago(first, False))
+    End Sub
+
+    ''' <summary>Rules: a payment whose NoDeControl is stored already is not stored again (RecepcionPagos).</summary>
+    <Fact>
+    Public Sub DuplicatePaymentRules()
+        Dim bal As New Complementos.CLS_RecepcionPagosBAL
+        Dim book As New CLS_Book With {.ConnectionString = m_Conn}
+        For Each st In {bal.GetBookStructure2("Guardata"), bal.GetBookStructure3("Guardata"), bal.GetBookStructure4("Guardata"), bal.GetBookStructure5("Guardata")}
+            book.CreateBook(st)
+        Next
+        Dim xml As String = File.ReadAllText(Data("ioxml/pago33.xml"))
+        Dim first = bal.GetListPagosFromXML(xml), second = bal.GetListPagosFromXML(xml), other = bal.GetListPagosFromXML(xml)
+        first(0).NoDeControl = "NC-1" : second(0).NoDeControl = "NC-1" : other(0).NoDeControl = "NC-2"
+        Dim id As Integer = bal.Save(first)
+        Assert.Equal(id, bal.Save(second))
+        Assert.NotEqual(id, bal.Save(other))
+        Assert.Equal(2, bal.GetDocumentsByUUID("A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF").Count)
+    End Sub
 End Class

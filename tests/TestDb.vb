@@ -7,6 +7,7 @@ Public Module TestDb
     Public Function NewDatabase() As String
         Dim admin As New Npgsql.NpgsqlConnectionStringBuilder(If(Environment.GetEnvironmentVariable("GUARDATA_PG"),
             "Host=127.0.0.1;Username=guardata;Password=guardata;Database=guardata"))
+        Npgsql.NpgsqlConnection.ClearAllPools()
         Dim name As String = "gdt_" & Guid.NewGuid.ToString("N").Substring(0, 16)
         Using cn As New Npgsql.NpgsqlConnection(admin.ConnectionString)
             cn.Open()

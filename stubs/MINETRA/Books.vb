@@ -134,7 +134,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
                 For Each f In Fields
                     Dim t As String = UCase(f.FieldType)
                     sql.AppendFormat("ALTER TABLE {0} ADD COLUMN IF NOT EXISTS {1} {2};", b(If(UCase(f.SectionType) = "D", "tab_det", "tab_enc")), Q(f.FieldName),
-                        If(t = "NUMERO", "float" & If(IsNumeric(f.DefaultValue), " DEFAULT " & CDbl(f.DefaultValue).ToString(Globalization.CultureInfo.InvariantCulture), ""), If(t = "FECHA", "timestamp", If(t = "SINO", "smallint", "citext"))))
+                        If(t = "NUMERO", "float" & If(IsNumeric(f.DefaultValue), " DEFAULT " & CDbl(f.DefaultValue).ToString(Globalization.CultureInfo.InvariantCulture), ""), If(t = "FECHA", "timestamp", If(t = "SINO", "smallint", "citext DEFAULT ''"))))
                 Next
                 Return Cmd(cn, tr, sql.ToString).ExecuteNonQuery()
             End Function)
