@@ -178,3 +178,125 @@ Public Class PagosTests
         Assert.Equal(2, bal.GetDocumentsByUUID("A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF").Count)
     End Sub
 End Class
+
+''' <summary>Issue 5: additional components fill the host's catalog books from CFDI files.</summary>
+Public Class AdditionalComponentsTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+
+    Private Shared Function Data(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(AdditionalComponentsTests).Assembly.CodeBase).LocalPath), "data", name)
+    End Function
+
+    ''' <summary>The host's catalog books with the columns the module writes (as the host would have them), and the general configuration.</summary>
+    Public Shared Sub InstallCatalogs(Conn As String)
+        Dim cols As String() = {"Referencia", "RFC", "RazonSocial", "NombreComercial", "Calle", "NoExterior", "NoInterior", "Colonia", "Localidad", "Municipio", "Estado", "Pais", "CodigoPostal",
+            "CveCtaContable", "DescCtaContable", "Departamento", "DescDepartamento", "Clave", "Descripcion", "Medida", "ValorUnitario", "CodigoProducto", "RFCProveedor", "RazonSocialProveedor", "RFCEmpresa",
+            "EstatusMigracionEspirit", "NumEmpleado", "Curp", "Puesto", "Antiguedad", "NumSeguridadSocial", "RiesgoPuesto", "TipoRegimen", "TipoJornada", "TipoContrato", "Sindicalizado",
+            "FechaInicioRelLaboral", "PeriodicidadPago", "SalarioBaseCotApor", "SalarioDiarioIntegrado", "CuentaBancaria", "Banco", "ClaveEntFed", "RegistroPatronal", "MetodoDePago", "Nombre"}
+        Dim book As New CLS_Book With {.ConnectionString = Conn}
+        For Each name In {"eClient", "eSupplier", "eTrabajador", "eProduct", "eProductSupplier", "eProductTrabajador", "eEmployee"}
+            Dim t As New CLS_Template
+            For Each c In cols : t.Fields.Add(New CLS_Template_Fields With {.FieldName = c}) : Next
+            book.CreateBook(New CLS_BookStructure("Host", New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.CLS_BookInfo With {.Name = name}, name, t))
+        Next
+        book.CreateBook(New CLS_GeneralConfigBAL().GetBookStructure("Guardata"))
+    End Sub
+
+    <Fact>
+    Public Sub FillsCatalogBooksFromCfdis()
+        InstallCatalogs(m_Conn)
+        Dim bal As New CLS_AdditionalComponentsBAL
+        bal.FillAdditionalBooks("Proveedores", Data("ioxml/received33.xml"))
+        bal.FillAdditionalBooks("Clientes", Data("cfdi33.xml"))
+        bal.FillAdditionalBooks("Clientes", Data("cfdi33.xml"))
+        Dim rows = Function(b As String, c As String) String.Join(",", New CLS_BookDataset(b, "", Nothing, m_Conn).HeaderTable.Rows.Cast(Of DataRow).Select(Function(r) r(c).ToString))
+        Assert.Equal({"BBB020202BBB", "MON-7", "XAXX010101000", "LAP-01,Sin clasificar"}, {rows("eSupplier", "RFC"), rows("eProductSupplier", "Clave"), rows("eClient", "RFC"), rows("eProduct", "Clave")})
+        Call New CLS_AdditionalComponentsBAL.eClient With {.ConnectionString = m_Conn}.SaveClient(Data("ioxml/issued33b.xml"))
+        Call New CLS_AdditionalComponentsBAL.eSupplier With {.ConnectionString = m_Conn}.SaveSupplier(Data("cfdi32.xml"))
+        Call New CLS_AdditionalComponentsBAL.eProduct With {.ConnectionString = m_Conn}.SaveProduct(Data("ioxml/issued33b.xml"))
+        Assert.Equal({"BBB020202BBB,AAA010101AAA", "XAXX010101000", "LAP-01,Sin clasificar,MON-9"}, {rows("eSupplier", "RFC"), rows("eClient", "RFC"), rows("eProduct", "Clave")})
+    End Sub
+End Class
+
+''' <summary>Issue 5: bulk import of CFDI files into the module's books.</summary>
+Public Class BulkImportTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+    Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath, "gdt_bulk_" & Guid.NewGuid.ToString("N"))
+
+    Private Shared Function Data(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(BulkImportTests).Assembly.CodeBase).LocalPath), "data", name)
+    End Function
+
+    ''' <summary>The company, the catalogs and every book the import writes.</summary>
+    Public Shared Sub InstallImportBooks(Conn As String)
+        AdditionalComponentsTests.InstallCatalogs(Conn)
+        Dim book As New CLS_Book With {.ConnectionString = Conn}
+        Dim company As New CLS_CompaniaBAL
+        book.CreateBook(company.GetCompanyInfoBookStructure("Guardata"))
+        Functions.InsertinBook(CLS_CompaniaBAL.BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("rfc", "AAA010101AAA"), New CLS_FieldValues("razonSocial", "Comercializadora Ejemplo SA de CV")}, Nothing, Conn)
+        Dim cp As New CLS_ComplementosPagosBAL, ce As New CLS_gComercioExteriorBAL
+        For Each s In {New CLS_gMaestraBAL().GetBookStructure("Guardata"), New CLS_gComprobanteBAL().GetBookStructure("Guardata"), New CLS_gTrasladosBAL().GetBookStructure("Guardata"),
+                       New CLS_gRetencionesBAL().GetBookStructure("Guardata"), New CLS_BitacoraBAL().GetBookStructure("Guardata"), New CLS_ReciboBAL().GetBookStructure("Guardata"),
+                       cp.GetBookStructure("Guardata"), cp.GetBookStructure2("Guardata"), cp.GetBookStructure3("Guardata"), cp.GetBookStructure4("Guardata"), cp.GetBookStructure5("Guardata"),
+                       cp.GetBookStructure6("Guardata"), cp.GetBookStructure7("Guardata"), ce.GetBookStructure("Guardata"), ce.GetBookStructure2("Guardata"), ce.GetBookStructure3("Guardata"),
+                       New CLS_ImpuestoProducto_BAL().GetBookStructure("Guardata"), New CLS_AgrupacionesBAL().GetBookStructure("Guardata"), New CLS_ComConBAL().GetBookStructure("Guardata"),
+                       New Multiempresa.CLS_BitacoraMultiempresa_BAL().GetBookStructure("Guardata")}
+            book.CreateBook(s)
+        Next
+    End Sub
+
+    ''' <summary>Copies of the files in a new folder (the import may move or delete what it reads).</summary>
+    Private Function Folder(ParamArray Files() As String) As List(Of FileInfo)
+        Directory.CreateDirectory(m_Dir)
+        Return Files.Select(Function(f) New FileInfo(Data(f)).CopyTo(Path.Combine(m_Dir, Path.GetFileName(f)))).ToList
+    End Function
+
+    <Fact>
+    Public Sub ImportsAFolderOfCfdis()
+        InstallImportBooks(m_Conn)
+        Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
+        bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Folder("cfdi33.xml", "ioxml/pago33.xml", "ioxml/nomina33.xml", "no_cfdi.xml"), False)
+        Assert.Equal({"cfdi33.xml", "pago33.xml", "nomina33.xml"}, bal.ListXMLImport.Select(Function(f) Path.GetFileName(f)))
+        Assert.Empty(bal.ListXMLError)
+        Assert.Equal("3 3 1 1 1 2 2", String.Join(" ", {"gMaestra", "gComprobanteENC", "gTraslados", "gRetenciones", "ComplementosPagosPago", "ComplementosPagosDoctoRelacionado", "gRecibos"}.Select(Function(b) Count(b))))
+        Assert.Equal("Recibos de Nómina", Rows("gMaestra", "Origen").Last)
+    End Sub
+
+    Private Function Rows(Book As String, Column As String) As List(Of String)
+        Return New CLS_BookDataset(Book, "num_doc > 0 ORDER BY num_doc", Nothing, m_Conn).HeaderTable.Rows.Cast(Of DataRow).Select(Function(r) r(Column).ToString).ToList
+    End Function
+
+    Private Function Count(Book As String) As Integer
+        Return Rows(Book, "num_doc").Count
+    End Function
+
+    <Fact>
+    Public Sub ImportsWithStatusAndMultiCompanyLog()
+        InstallImportBooks(m_Conn)
+        Dim files = Folder("cfdi33.xml", "ioxml/received33.xml")
+        Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
+        bal.ImportarXMLBULKAndStatus(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, New Dictionary(Of FileInfo, String) From {{files(0), "1"}, {files(1), "0"}}, False)
+        Assert.Equal(2, bal.ListXMLImport.Count)
+        Assert.Equal({"1", "0"}, Rows("gMaestra", "Cancelado"))
+        Assert.Equal({"Clientes", "Proveedores"}, Rows("gMaestra", "Origen"))
+        Dim multi As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
+        multi.ImportarXMLBULKAndStatusMultiEmpresa(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, New Dictionary(Of FileInfo, String) From {{Folder("ioxml/issued33b.xml").Single, "0"}}, False)
+        Assert.Equal(3, Count("gMaestra"))
+        Assert.Equal({"AAA010101AAA", "AAA010101AAA"}, Rows("BitacoraMultiempresa", "RFC"))
+        Assert.Equal({"2", "1"}, Rows("BitacoraMultiempresa", "NumImportados"))
+    End Sub
+
+    ''' <summary>Rules: a UUID already imported is not imported again; a file that is no CFDI is skipped.</summary>
+    <Fact>
+    Public Sub DuplicateUuidAndInvalidFileRules()
+        InstallImportBooks(m_Conn)
+        Dim files = Folder("cfdi33.xml", "no_cfdi.xml")
+        For Each expected In {1, 0}
+            Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
+            bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, files, False)
+            Assert.Equal(expected, bal.ListXMLImport.Count)
+            Assert.Empty(bal.ListXMLError)
+            Assert.Equal(1, Count("gMaestra"))
+        Next
+    End Sub
+End Class

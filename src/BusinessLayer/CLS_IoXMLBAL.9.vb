@@ -23,7 +23,7 @@ Namespace BusinessLayer
         ''' </summary>
         Public Function ImportarXMLBULK(Callback As PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Files As List(Of FileInfo), MoveXML As Boolean, Optional ShowAll As Boolean = True) As String
 
-            Dim lstDocumentos As DataTable = Me.CreateSourceTable
+            Dim lstDocumentos As DataTable = Me.CreateSourceTableAndStatus
             Try
                 Dim uuid As String = String.Empty
                 Dim TrasladoINFO As New CLS_gTrasladosInfo

@@ -30,6 +30,7 @@ DO $$ DECLARE t text; BEGIN
   END IF;
  END LOOP;
 END $$;
+CREATE TABLE IF NOT EXISTS dbFILESATTACH (num_doc int, cve_bloq int, programsec citext, idsec int, filename citext, filedata bytea);
 CREATE OR REPLACE FUNCTION tsql_texteqnum(citext, int) RETURNS bool LANGUAGE sql IMMUTABLE AS 'SELECT coalesce(nullif(trim($1::text), ''''), ''0'')::numeric = $2';
 DO $$ BEGIN IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'citext'::regtype AND oprright = 'int'::regtype) THEN
  CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = int, FUNCTION = tsql_texteqnum); END IF; END $$;
