@@ -261,7 +261,7 @@ Public Class ComprobanteTests
 
     <Fact>
     Public Sub SendFoliosRequestMailsTheRequest()
-        LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.MOD_SystemGlobals.gSystemConfig.TempDirectory = m_Temp & Path.DirectorySeparatorChar
+        LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.MOD_General.gSystemConfig.TempDirectory = m_Temp & Path.DirectorySeparatorChar
         Company()
         Dim s As New CLS_SerieInfo With {.Serie = "A", .Rfc = "AAA010101AAA", .ApprovalNumber = 11, .ApprovalYear = 2024, .FirstFolio = 1, .LastFolio = 100}
         Assert.Equal(1, New CLS_SerieBAL().SendFoliosRequest(s))

@@ -538,7 +538,7 @@ Public Class CLS_Guardata
             ' the name is empty and the DELETE statement fails. Rows are grouped by DESCRIPCION
             ' and every row after the first in each group is deleted. For example, three rows
             ' described "Ventas" leave one.
-            Dim sqlDeleteMenu As New Text.StringBuilder
+            Dim sqlDeleteMenu As New System.Text.StringBuilder
             sqlDeleteMenu.AppendFormat("DELETE FROM {0} ", objMenKey)
             sqlDeleteMenu.AppendLine("WHERE NUM_DOC IN ")
             sqlDeleteMenu.AppendLine("(SELECT NWGP.NUM_DOC  ")
@@ -551,7 +551,7 @@ Public Class CLS_Guardata
             SqlHelper.ExecuteNonQuery(sqlDeleteMenu.ToString, CONFIG.CONN_STRING_BOOK)
 
             'Arreglar Departaentos Contables ADB-3115 
-            Dim sqlUpdateDptoContable As New Text.StringBuilder
+            Dim sqlUpdateDptoContable As New System.Text.StringBuilder
             ' Both statements run as one batch on EstuderConnectionString, not the book connection
             ' used above. Each matches only rows still holding the old parameter, so repeated runs
             ' change nothing further.

@@ -4,7 +4,7 @@ Imports LORVAVEX.PROCNASA.[GLOBAL]
 
 Module HostConsole
     Private Const Usage As String = "usage: HostConsole ID LOGIN PASSWORD OPTION [EXTRAS...] | HostConsole --add-user LOGIN PASSWORD NAME..." &
-        " (reads LORVAVEX.config in the current directory)"
+        " | HostConsole --install (reads LORVAVEX.config in the current directory)"
 
     Function Main(Args As String()) As Integer
         Try
@@ -14,6 +14,10 @@ Module HostConsole
             If Args.Length >= 4 AndAlso Args(0) = "--add-user" Then
                 LORVAVEX.PROCNASA.Classes.CLS_USUARIO.AddUsuario_(Args(1), Args(2), String.Join(" ", Args.Skip(3)))
                 Console.WriteLine($"User {Args(1)} saved.")
+                Return 0
+            End If
+            If Args.Length = 1 AndAlso Args(0) = "--install" Then
+                Console.WriteLine($"Install: {New BusinessLayer.CLS_Guardata().ExecuteAssemblyBookStructure()}")
                 Return 0
             End If
             If Args.Length < 2 OrElse Args(0).StartsWith("--") Then Console.Error.WriteLine(Usage) : Return 1

@@ -22,3 +22,10 @@ Namespace DevExpress.XtraSplashScreen
         End Sub
     End Class
 End Namespace
+
+Namespace DevExpress.XtraWaitForm
+    ''' <summary>A wait form: only its type is used, to name the form SplashScreenManager shows.</summary>
+    Public Class WaitForm
+        Inherits System.Windows.Forms.Form
+    End Class
+End Namespace

@@ -26,6 +26,8 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
         Public Property TabIndex As Integer
         Public Property Hide As Boolean
         Public Property Read_Only As Boolean
+        Public Property MultiLine As Boolean
+        Public Property IsEmail As Boolean
         Public Property isMandatory As Boolean
         Public Property Unique As Boolean
         Public Property BaseField As Integer

@@ -79,9 +79,11 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
             Return b.ConnectionString
         End Function
 
-        ''' <summary>Opens a connection; the first one per connection string prepares the database.</summary>
-        Public Function OpenConnection(connectionString As String) As NpgsqlConnection
+        ''' <summary>Opens a connection (the first one per connection string prepares the database), or lends the install's (SqlHelper.CHKConnections) while it serves this database.</summary>
+        Public Function OpenConnection(connectionString As String) As PgConnection
             Dim cs As String = MapConnectionString(connectionString)
+            Dim chk As CLS_CHKConnections = SqlHelper.CHKConnections
+            If chk?.Transaction?.Connection IsNot Nothing AndAlso chk.MappedConnectionString = cs Then Return New PgConnection(chk.Connection, chk.Transaction)
             Dim cn As New NpgsqlConnection(cs)
             cn.Open()
             SyncLock mPrepared
@@ -99,7 +101,7 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
                     mPrepared.Add(cs)
                 End If
             End SyncLock
-            Return cn
+            Return New PgConnection(cn, Nothing)
         End Function
 
         ''' <summary>A command on the connection with the T-SQL translated and the @parameters bound.</summary>
@@ -121,6 +123,7 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
             Dim p As New NpgsqlParameter(name.TrimStart("@"c), If(value, DBNull.Value))
             If TypeOf value Is String OrElse TypeOf value Is Char Then p.NpgsqlDbType = NpgsqlTypes.NpgsqlDbType.Unknown : p.Value = value.ToString
             If TypeOf value Is Boolean Then p.Value = CShort(If(CBool(value), 1, 0))
+            If value IsNot Nothing AndAlso value.GetType.IsEnum Then p.Value = Convert.ToInt32(value)
             cmd.Parameters.Add(p)
         End Sub
 
@@ -334,5 +337,44 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
         End Function
 
     End Module
+
+    ''' <summary>A connection OpenConnection lends: its own, closed on Dispose, or the install's, left open with the work done under a
+    ''' savepoint that a failed statement rolls back (as a SQL Server transaction stays usable after a failed statement).</summary>
+    Public NotInheritable Class PgConnection
+        Implements IDisposable
+        Private Shared mCount As Integer
+        Private ReadOnly mSavepoint As String
+        Public ReadOnly Property Connection As NpgsqlConnection
+        ''' <summary>The install's transaction when the connection is shared, else Nothing.</summary>
+        Public ReadOnly Property Transaction As NpgsqlTransaction
+
+        Friend Sub New(cn As NpgsqlConnection, tr As NpgsqlTransaction)
+            Connection = cn : Transaction = tr
+            If tr IsNot Nothing Then mSavepoint = "sp" & Threading.Interlocked.Increment(mCount) : tr.Save(mSavepoint)
+        End Sub
+
+        Public ReadOnly Property ConnectionString As String
+            Get
+                Return Connection.ConnectionString
+            End Get
+        End Property
+
+        Public Function BeginTransaction() As NpgsqlTransaction
+            Return Connection.BeginTransaction()
+        End Function
+
+        Public Shared Widening Operator CType(c As PgConnection) As NpgsqlConnection
+            Return c.Connection
+        End Operator
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If Transaction Is Nothing Then Connection.Dispose() : Return
+            Try
+                Transaction.Release(mSavepoint)
+            Catch ex As PostgresException
+                Transaction.Rollback(mSavepoint)
+            End Try
+        End Sub
+    End Class
 
 End Namespace

@@ -126,10 +126,16 @@ Namespace LORVAVEX.PROCNASA.DataAccess
     Public Class CLS_CHKConnections
         Public Property Connection As NpgsqlConnection
         Public Property Transaction As NpgsqlTransaction
+        ''' <summary>The database whose connections OpenConnection lends from here while SqlHelper.CHKConnections is this.</summary>
+        Friend MappedConnectionString As String
 
+        ''' <summary>Makes the stand-in's registry tables (committed), then opens the connection and its transaction.</summary>
         Public Sub StartConnectionsAndTransactions()
-            Connection = OpenConnection([GLOBAL].CONFIG.SystemConnectionString)
+            Dim cs As String = [GLOBAL].CONFIG.SystemConnectionString
+            MINETRA.CoreFoundation.eBOOK.DataLayer.HostRegistry.Run(cs, "SELECT 1") : MINETRA.CoreFoundation.eBOOK.DataLayer.BookDb.Use(cs, Nothing, Function(c, t) 0)
+            Connection = OpenConnection(cs)
             Transaction = Connection.BeginTransaction()
+            MappedConnectionString = MapConnectionString(cs)
         End Sub
 
         Public Sub CloseWithCommit()

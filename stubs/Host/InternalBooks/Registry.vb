@@ -3,6 +3,7 @@ Imports System.Reflection
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
 Imports LORVAVEX.PROCNASA.DataAccess
 
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
@@ -16,16 +17,18 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
             {GetType(CLS_ButtonInfo), "host_buttons"}, {GetType(CLS_TabEstInfo), "host_helps"},
             {GetType(CLS_TemplateFilters), "host_filters"}, {GetType(CLS_TemplateFilters_Detail), "host_filter_details"},
             {GetType(CLS_ProjectVariableInfo), "host_project_variables"}, {GetType(CLS_OLAPCubeInfo), "host_olapcubes"},
-            {GetType(CLS_SubsetInfo), "host_subsets"}, {GetType(CLS_SubsetProcessInfo), "host_subset_processes"}, {GetType(CLS_AccountingSystemInfo), "host_accounting_systems"}}
+            {GetType(CLS_SubsetInfo), "host_subsets"}, {GetType(CLS_SubsetProcessInfo), "host_subset_processes"}, {GetType(CLS_AccountingSystemInfo), "host_accounting_systems"},
+            {GetType(CLS_MenuInfo), "dbDBFILE01"}, {GetType(CLS_RibbonConfigurationInfo), "dbRibbonConfiguration"}, {GetType(CLS_PermissionInfo), "host_permissions"},
+            {GetType(CLS_IntegradorConfigInfo), "host_integrador_config"}, {GetType(CLS_BackgroundImageInfo), "host_background_images"}}
 
         ''' <summary>The key property: Id, or FilterId for filters.</summary>
         Private Function Key(t As Type) As PropertyInfo
             Return If(t.GetProperty("Id"), t.GetProperty("FilterId"))
         End Function
 
-        ''' <summary>The stored properties: writable scalars other than the key.</summary>
+        ''' <summary>The stored properties: writable scalars other than the key (a ParentId property is column parentid).</summary>
         Private Function Columns(t As Type) As PropertyInfo()
-            Return t.GetProperties.Where(Function(p) p.CanWrite AndAlso p.Name <> Key(t)?.Name AndAlso PgType(p.PropertyType) IsNot Nothing).ToArray
+            Return t.GetProperties.Where(Function(p) p.CanWrite AndAlso p.Name <> Key(t)?.Name AndAlso p.Name <> "ParentId" AndAlso PgType(p.PropertyType) IsNot Nothing).ToArray
         End Function
 
         Private Function PgType(t As Type) As String
@@ -61,7 +64,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 
         ''' <summary>The stored properties and the key (read from column id).</summary>
         Private Function Fields(t As Type) As IEnumerable(Of PropertyInfo)
-            Return If(Key(t) Is Nothing, Columns(t), Columns(t).Append(Key(t)))
+            Return If(Key(t) Is Nothing, Columns(t), Columns(t).Append(Key(t))).Concat(t.GetProperties.Where(Function(p) p.Name = "ParentId"))
         End Function
 
         ''' <summary>The rows of T's table matching Where (ordered by id).</summary>
@@ -95,6 +98,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
         Friend Function Store(ConnectionString As String, Info As Object, Optional ParentId As Integer = 0) As Integer
             Dim t As Type = Info.GetType, cols As PropertyInfo() = Columns(t), k As PropertyInfo = Key(t)
             Dim nId As Integer = If(k Is Nothing, 0, CInt(k.GetValue(Info)))
+            If ParentId = 0 AndAlso t.GetProperty("ParentId") IsNot Nothing Then ParentId = CInt(t.GetProperty("ParentId").GetValue(Info))
             Dim args As New List(Of Object) From {"@id", nId, "@parent", ParentId}
             For i As Integer = 0 To cols.Length - 1
                 Dim v As Object = cols(i).GetValue(Info)
