@@ -300,3 +300,91 @@ Public Class BulkImportTests
         Next
     End Sub
 End Class
+
+''' <summary>A test that needs an X display (the module calls Application.DoEvents, which Mono serves through X): skipped when DISPLAY is unset.</summary>
+Public Class XFactAttribute
+    Inherits FactAttribute
+    Public Sub New()
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then Skip = "needs an X display: run the tests under xvfb-run"
+    End Sub
+End Class
+
+''' <summary>Issue 5: the host-to-Guardata interface (CLS_Interface2GuardataCore) over the host's invoice book.</summary>
+Public Class InterfaceTests
+    Private ReadOnly m_Conn As String = TestDb.NewDatabase()
+
+    Private Const Uuid1 As String = "A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF", Uuid2 As String = "11111111-2222-4333-8444-555555555503", Uuid3 As String = "11111111-2222-4333-8444-555555555505"
+
+    Private Shared Function Data(name As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(InterfaceTests).Assembly.CodeBase).LocalPath), "data", name)
+    End Function
+
+    ''' <summary>The host's book of issued CFDI, with its fields by kind.</summary>
+    Private Sub CfdBook()
+        Dim fields As New CLS_Template_Field_Collection
+        For Each g In {("FolioApprovalNumber FolioApprovalYear FolioNumber OperationType SerieId OperationBookId OperationId SubTotal Descuento TasaIVA IVA IvaRetenido IsrRetenido Total IsCancelled IsSent IsPaid " &
+                        "IsProgramado Paridad IsInGuardata IsValid IsCancelledInGuardata EstatusRelacion EstadoPagado EstatusCancelacion IDCliente AgrupacionId IsCancelledSAT SendToHub PSECFDICAN", "NUMERO"),
+                       ("InvoiceDate FechaTimbrado CancelledOn CancelledOnSAT PaidOn", "FECHA"),
+                       ("version FolioSeries CertificateSerialNumber OriginalString DigitalSeal CFDXML Email ReceptorRFC ReceptorName ReceptorResponse NoControl NoDeOrden NoRemision Pedimento FhaPedimento Aduana UUID " &
+                        "EmisorClave EmisorRFC EmisorName Moneda ClaveCliente Departamento PDFFile AcuseCancelado PSECFDI TotalEnLetras CertificadoSAT TimbreDigital LugarExpedicion FolioCancelacion Sucursal", "TEXTO")}
+            For Each f In g.Item1.Split(" "c)
+                fields.Add(New CLS_Template_Fields With {.FieldName = f, .Description = f, .FieldType = g.Item2, .Length = 255})
+            Next
+        Next
+        Call New CLS_Book With {.ConnectionString = m_Conn}.CreateBook(New CLS_BookStructure("Host", New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.CLS_BookInfo With {.Name = "eFact_Cfds201903"}, "", New CLS_Template With {.Fields = fields}))
+        Dim types As New CLS_Template
+        For Each f In {"TipoOperacion:NUMERO", "CFDType:NUMERO", "CFDDirection:NUMERO", "EsRetencion:NUMERO", "TypeDescription:TEXTO", "ReportName:TEXTO", "Report:TEXTO", "ReportType:TEXTO"}
+            types.Fields.Add(New CLS_Template_Fields With {.FieldName = f.Split(":"c)(0), .FieldType = f.Split(":"c)(1)})
+        Next
+        Call New CLS_Book With {.ConnectionString = m_Conn}.CreateBook(New CLS_BookStructure("Host", New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.CLS_BookInfo With {.Name = "eFact_OperType"}, "", types))
+        Call New LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer.CLS_TipoComprobanteDAO().VerifyDefaultCFDTypes()
+        Call New CLS_AgrupacionesBAL().FillDefaulDataBase()
+    End Sub
+
+    Private Function Cfdi(Folio As Integer, Uuid As String, Xml As String) As CLS_ComprobanteInfo
+        Return New CLS_ComprobanteInfo With {.Version = "3.3", .FolioSeries = "A", .FolioNumber = Folio, .UUID = Uuid, .InvoiceDate = New Date(2019, 3, 15, 10, 30, 0), .FechaTimbrado = New Date(2019, 3, 15, 10, 31, 2),
+            .CFDXML = File.ReadAllText(Data(Xml)), .ReceptorRfc = "XAXX010101000", .ReceptorName = "Publico en General", .EmisorRFC = "AAA010101AAA", .SubTotal = 1500, .Iva = 240, .Total = 1640,
+            .OperationType = 1, .Moneda = "MXN", .Paridad = 1, .SerieId = 1}
+    End Function
+
+    <XFact>
+    Public Sub ImportsIssuedCfdisFromTheHostAndCancelsOne()
+        BulkImportTests.InstallImportBooks(m_Conn)
+        CfdBook()
+        Dim cb As New CLS_ComprobanteBAL
+        cb.Save(Cfdi(101, Uuid1, "cfdi33.xml"))
+        cb.Save(Cfdi(9, Uuid2, "ioxml/issued33b.xml"))
+        Dim core As New CLS_IoXMLBAL.CLS_Interface2GuardataCore
+        Assert.Empty(core.StartImportation(Uuid1 & ";" & Uuid2, m_Conn, "Clientes"))
+        Assert.Equal({Uuid1, Uuid2}, Rows("gMaestra", "UUID"))
+        Assert.Equal({Uuid1, Uuid2}, Rows("gComprobanteENC", "UUID"))
+        Dim counter As Integer
+        Assert.Empty(core.StartCancelacion(Uuid1, m_Conn, Nothing, "Clientes", counter))
+        Assert.True(cb.GetComprobante(Uuid1).IsCancelledInGuardata)
+        Assert.Equal(0, counter)   ' counted only for a CFDI not yet in Guardata
+    End Sub
+
+    Private Function Rows(Book As String, Column As String) As List(Of String)
+        Return New CLS_BookDataset(Book, "num_doc > 0 ORDER BY num_doc", Nothing, m_Conn).HeaderTable.Rows.Cast(Of DataRow).Select(Function(r) r(Column).ToString).ToList
+    End Function
+
+    <XFact>
+    Public Sub SavesAPaymentFromTheHost()
+        BulkImportTests.InstallImportBooks(m_Conn)
+        CfdBook()
+        Dim rp As New Complementos.CLS_RecepcionPagosBAL, book As New CLS_Book With {.ConnectionString = m_Conn}
+        book.CreateBook(rp.GetBookStructure2("Guardata")) : book.CreateBook(rp.GetBookStructure3("Guardata"))
+        Dim c As CLS_ComprobanteInfo = Cfdi(3, Uuid3, "ioxml/pago33.xml")
+        c.OperationType = CInt(New CLS_BookDataset("eFact_OperType", "CFDType = 5", Nothing, m_Conn).HeaderTable.Rows(0)("num_doc")) : c.Total = 0
+        Call New CLS_ComprobanteBAL().Save(c)
+        Dim rpId As Integer = Functions.InsertinBook("RecepcionPagosPago", New List(Of CLS_FieldValues) From {New CLS_FieldValues("ComprobanteBookId", book.GetId("eFact_Cfds201903").ToString)}, Nothing, m_Conn)
+        Dim core As New CLS_IoXMLBAL.CLS_Interface2GuardataCore
+        Assert.Equal(1, core.Save_Pago("Clientes", m_Conn, rpId, Uuid3))
+        Dim maestraId As String = Rows("gMaestra", "num_doc").Single
+        Assert.Equal({maestraId}, Rows("ComplementosPagosPago", "ComprobanteId"))
+        Assert.Equal({Uuid1, Uuid2}, Rows("ComplementosPagosDoctoRelacionado", "IdDocumento"))
+        ' Save_Pago_Guardata looks for the payment's UUID among the related documents, so a repeat call stores the payment again.
+        Assert.Equal(1, core.Save_Pago_Guardata("Clientes", m_Conn, maestraId, Uuid3, c.CFDXML))
+        Assert.Equal({maestraId, maestraId}, Rows("ComplementosPagosPago", "ComprobanteId"))
+    End Sub
+End Class

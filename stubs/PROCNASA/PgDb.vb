@@ -34,6 +34,9 @@ CREATE TABLE IF NOT EXISTS dbFILESATTACH (num_doc int, cve_bloq int, programsec 
 CREATE OR REPLACE FUNCTION tsql_texteqnum(citext, int) RETURNS bool LANGUAGE sql IMMUTABLE AS 'SELECT coalesce(nullif(trim($1::text), ''''), ''0'')::numeric = $2';
 DO $$ BEGIN IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'citext'::regtype AND oprright = 'int'::regtype) THEN
  CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = int, FUNCTION = tsql_texteqnum); END IF; END $$;
+CREATE OR REPLACE FUNCTION tsql_numeqtext(int, citext) RETURNS bool LANGUAGE sql IMMUTABLE AS 'SELECT $2 = $1';
+DO $$ BEGIN IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'int'::regtype AND oprright = 'citext'::regtype) THEN
+ CREATE OPERATOR = (LEFTARG = int, RIGHTARG = citext, FUNCTION = tsql_numeqtext); END IF; END $$;
 CREATE OR REPLACE FUNCTION year(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT year($1::timestamp)';
 CREATE OR REPLACE FUNCTION month(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT month($1::timestamp)';
 CREATE OR REPLACE FUNCTION day(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT day($1::timestamp)';

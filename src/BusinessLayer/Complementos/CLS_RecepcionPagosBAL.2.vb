@@ -13,7 +13,6 @@ Imports DevExpress.XtraEditors
 Imports LORVAVEX.MINETRA.Core.Licencia
 Imports LORVAVEX.MINETRA.CoreFoundation.eSupervisor.EntityObjects
 Imports LORVAVEX.PROCNASA.DATALAYER
-Imports LORVAVEX.PROCNASA.[GLOBAL]
 Imports System.ServiceModel
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EF.API
 Imports GuardataCore.BAL.Modelos.eFinanciera

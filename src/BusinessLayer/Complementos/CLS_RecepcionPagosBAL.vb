@@ -1,6 +1,5 @@
 Imports LORVAVEX.PROCNASA.BusinessLayer
 Imports System.Xml
-Imports System.Windows.Forms
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer.Complementos
 Imports LORVAVEX.CFDI.V33.Lib.BusinessLayer
 Imports System.IO

@@ -56,6 +56,7 @@ Namespace BusinessLayer.Importacion
         ''' </summary>
         Public Sub New(Optional connectionString As String = "")
             ConnectionString = If(String.IsNullOrWhiteSpace(connectionString), EVRERA.GLOBAL.Config.SystemConnectionString, connectionString)
+            Me.ConnectionString = connectionString
             _MaestraDAL = New CLS_MAESTRA() With {.ConnectionString = ConnectionString}
             _gMaestraDAL = New CLS_gMaestraDAL() With {.ConnectionString = ConnectionString}
             ConfGeneralBAL = New CLS_GeneralConfigBAL With {.ConnectionString = ConnectionString}
