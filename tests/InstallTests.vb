@@ -1,4 +1,5 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA.GLOBAL
@@ -24,5 +25,28 @@ Public Class InstallTests
         Assert.Contains("dbenc5", ex.Message)   ' after four books were made
         Assert.Equal(0, CInt(SqlHelper.ExecuteScalar("SELECT count(*) FROM dbconf_bloq", m_Conn)))
         Assert.Equal(0, CInt(SqlHelper.ExecuteScalar("SELECT count(*) FROM information_schema.tables WHERE table_name LIKE 'dbenc%' AND table_type = 'BASE TABLE'", m_Conn)))
+    End Sub
+
+    <Fact>
+    Public Sub FuncionesRules()
+        Assert.Equal("AB1234", ParseRfcString(" AB-12 34 "))
+        Assert.Null(ParseRfcString(Nothing))
+        Dim id As Integer = CreateBook("gPrueba", "Prueba", True, False, 100, m_Conn)
+        Assert.True(id > 0)
+        Assert.Throws(Of Exception)(Sub() CreateBook("gPrueba", "Prueba", True, False, 100, m_Conn))
+        Dim templateId As Integer = New CLS_Book With {.ConnectionString = m_Conn}.GetBook(id).TemplateId
+        Assert.True(CheckFieldinTemplate(1, EntityObjects.FieldType.Texto, "Campo", templateId, "", 50) > 0)
+        Assert.Equal(0, CheckFieldinTemplate(1, EntityObjects.FieldType.Texto, "Campo", templateId, "", 50))   ' already in the template
+        Call New CLS_Book With {.ConnectionString = m_Conn}.CreateNormalBookTables(New CLS_Book With {.ConnectionString = m_Conn}.GetBook(id))
+        Assert.Contains("campo", GetHeaderTableSchema("gPrueba").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName.ToLower))
+        Assert.Null(GetHeaderTableSchema("gNoExiste"))
+        Dim numDoc As Integer = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("gPrueba", New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Nothing, m_Conn)
+        Using tr As New CLS_SqlCommandWithTransaction(m_Conn)
+            Assert.Equal(1, LockBookByUpdate("gPrueba", numDoc, tr))
+            tr.CommitTransaction()
+        End Using
+        AlterColumnVarchar("", "campo", 100)   ' nothing to alter
+        Assert.Equal(m_Conn, GetProjectConnectionString(0))
+        Assert.Null(GetProjectConnectionString(5))   ' refused by the licence service
     End Sub
 End Class

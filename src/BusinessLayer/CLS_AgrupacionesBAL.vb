@@ -46,6 +46,7 @@ Namespace BusinessLayer
                     If GetAgrupacionSinClasificar(Origen, Tipo) Is Nothing Then
                         Functions.InsertinBook(m_BookName, New List(Of CLS_FieldValues) From {
                             New CLS_FieldValues("Nombre", m_SinClasificar),
+                            New CLS_FieldValues("Descripcion", $"{m_SinClasificar} {Origen} {Tipo}"),
                             New CLS_FieldValues("Origen", Origen),
                             New CLS_FieldValues("TipoComprobante", Tipo)}, Nothing, ConnectionString)
                     End If
@@ -55,7 +56,7 @@ Namespace BusinessLayer
 
         Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
             Return NewBookStructure(AssemblyName, m_BookName, "Agrupaciones de comprobantes", m_Version,
-                AddFields(New CLS_Template_Field_Collection, "Nombre:TEXTO:255", "Origen:TEXTO:100", "TipoComprobante:TEXTO:100"))
+                AddFields(New CLS_Template_Field_Collection, "Nombre:TEXTO:255", "Descripcion:TEXTO:255", "Origen:TEXTO:100", "TipoComprobante:TEXTO:100"))
         End Function
 
         Private Function GetSinClasificar(Where As String, Origen As String, TipoComprobante As String) As List(Of CLS_AgrupacionesInfo)

@@ -187,7 +187,7 @@ Namespace BusinessLayer
         Inherits CLS_TipoComprobanteBAL
         Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
             Return NewBookStructure(AssemblyName, CLS_TipoComprobanteDAO.m_BookNamePrefix, "Tipos de comprobante", "1.0.0.0", AddFields(New CLS_Template_Field_Collection,
-                "TypeDescription:TEXTO:255", "CfdType:NUMERO:10", "CFDDirection:NUMERO:10", "EsRetencion:NUMERO:10", "TipoOperacion:NUMERO:10", "ReportName:TEXTO:255", "Report:TEXTO:255"))
+                "TypeDescription:TEXTO:255", "CfdType:NUMERO:10", "CFDDirection:NUMERO:10", "EsRetencion:NUMERO:10", "TipoOperacion:NUMERO:10", "ReportName:TEXTO:255", "ReportType:TEXTO:20", "Report:TEXTO:255"))
         End Function
 
         Public Sub FillDefaulDataBase()

@@ -80,7 +80,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects
     Public Class CLS_BackgroundImageInfo
         Public Property Id As Integer
         Public Property FileName As String
-        Public Property Image As Byte()
+        Public Property FileData As Byte()
     End Class
 End Namespace
 
@@ -150,7 +150,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer
         Public Sub InstallBackgroundImage(FileName As String)
             Dim cs As String = PROCNASA.GLOBAL.CONFIG.EstuderConnectionString
             Dim info As CLS_BackgroundImageInfo = If(HostRegistry.Find(cs, New CLS_BackgroundImageInfo)?.First, New CLS_BackgroundImageInfo)
-            info.FileName = IO.Path.GetFileName(FileName) : info.Image = IO.File.ReadAllBytes(FileName)
+            info.FileName = IO.Path.GetFileName(FileName) : info.FileData = IO.File.ReadAllBytes(FileName)
             HostRegistry.Store(cs, info)
         End Sub
     End Class

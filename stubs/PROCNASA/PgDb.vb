@@ -149,6 +149,7 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
                     If m.Value.StartsWith("'") Then lits.Add(m.Value) : Return ChrW(&HE000) & (lits.Count - 1) & ChrW(&HE001)
                     Return If(m.Value = "N", "", " ")
                 End Function)
+            s = Regex.Replace(s, "(?<=[^;\s])[ \t]*\r?\n(?=\s*(update|delete)\s)", ";" & vbLf, RX)
             s = Regex.Replace(s, "(\[dbo\]|\bdbo)\s*\.", "", RX)
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant & """")
             s = Regex.Replace(s, "\s+collate\s+\w+", "", RX)
