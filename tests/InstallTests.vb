@@ -19,6 +19,20 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub InstallsOnAnEmptyDatabaseAndAgainWithoutDuplicates()
+        Dim q As String = "SELECT (SELECT count(*) FROM dbconf_bloq) || ',' || (SELECT count(*) FROM dbDBFILE01) || ',' || (SELECT count(*) FROM dbRibbonConfiguration) || ',' || (SELECT count(*) FROM host_permissions) || ',' || " &
+            "(SELECT count(*) FROM host_integrador_config) || ',' || (SELECT count(*) FROM host_background_images) || ',' || (SELECT count(*) FROM host_reports) || ',' || (SELECT count(*) FROM host_subsets) || ',' || " &
+            "(SELECT count(*) FROM sysobjects WHERE xtype IN ('FN', 'P')) || ',' || (SELECT sum(array_to_string(xpath('/row/c/text()', query_to_xml('SELECT count(*) AS c FROM ' || tab_enc, false, true, '')), '')::int) FROM dbmaestra)"
+        Assert.Equal(1, New CLS_Guardata().ExecuteAssemblyBookStructure())
+        Dim first As String = SqlHelper.ExecuteScalar(q, m_Conn).ToString
+        Assert.Equal(New CLS_Guardata().GetDefaultBookStruct().Count, CInt(first.Split(","c)(0)))
+        Assert.All(first.Split(","c), Sub(n) Assert.True(CInt(n) > 0))
+        Assert.Equal(1, New CLS_Guardata().ExecuteAssemblyBookStructure())
+        Assert.Equal(first, SqlHelper.ExecuteScalar(q, m_Conn).ToString)
+        Assert.Contains("T-SQL procedure bodies are not interpreted by the stand-in: SP_BulkInsertToTables", Assert.ThrowsAny(Of Exception)(Sub() SqlHelper.ExecuteNonQuery("EXEC [dbo].[SP_BulkInsertToTables] 'ana', 'tmp', 'gMaestra', 'UUID', 'UUID', 1", m_Conn)).Message)
+    End Sub
+
+    <Fact>
     Public Sub FailureInAMiddleStepRollsEveryStepBack()
         SqlHelper.ExecuteNonQuery("CREATE VIEW dbenc5 AS SELECT 1 AS x", m_Conn)   ' the fifth book's table can't be made
         Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() Call New CLS_Guardata().ExecuteAssemblyBookStructure())

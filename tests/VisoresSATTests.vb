@@ -164,8 +164,12 @@ Public Class VisoresSATTests
         For Each job As KeyValuePair(Of String, Func(Of Integer)) In New Dictionary(Of String, Func(Of Integer)) From {
                 {"StringSplit", AddressOf fixes.CreateSQLFunctionStringSplit}, {"DateFromParts", AddressOf fixes.CreateSQLFunctionDateFromParts},
                 {"EOMonth", AddressOf fixes.CreateSQLFunctionEOMonth}, {"RoundSAT", AddressOf fixes.CreateSQLFunctionRoundSAT}, {"LimitPrecision", AddressOf fixes.CreateSQLFunctionLimitPrecision}}
-            Dim ex As Exception = Assert.Throws(Of Exception)(Function() job.Value.Invoke())
-            Assert.StartsWith($"CLS_FixesBAL.CreateSQLFunction{job.Key}: CLS_FixesDAL.CreateOrAlterSQLFunction: 42601: syntax error at or near ""@""", ex.Message)
+            Select Case job.Key   ' a scalar RETURN function becomes a PostgreSQL one; a table function's body is not interpreted
+                Case "StringSplit" : Assert.Contains("42601: syntax error at or near ""@""", Assert.Throws(Of Exception)(Function() job.Value.Invoke()).Message)
+                Case "LimitPrecision" : Assert.Contains("function round(numeric, integer, integer) does not exist", Assert.Throws(Of Exception)(Function() job.Value.Invoke()).Message)
+                Case Else : job.Value.Invoke() : job.Value.Invoke()   ' CREATE, then ALTER
+            End Select
         Next
+        Assert.Equal(New Date(2024, 2, 29), CDate(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT dbo.FN_EOMONTH(dbo.FN_DATEFROMPARTS(2024, 2, 10))", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)))
     End Sub
 End Class

@@ -194,7 +194,7 @@ Namespace BusinessLayer.Complementos
             Return lobjSubSet
         End Function
         ''' <summary>
-        ''' Satellite 0 selects the Guardata suffix for Code and Title; any other value selects
+        ''' Satellite 0 selects the Guardata suffix for the Title; any other value selects
         ''' AuditaNET.
         ''' </summary>
         Public Function GetOrCreateSubsetOperacion(ByVal Satellite As Integer, ByVal Origen As String) As CLS_SubsetInfo
@@ -213,7 +213,7 @@ Namespace BusinessLayer.Complementos
                         lobjSubSet.Processes = New List(Of CLS_SubsetProcessInfo)
                         lobjSubSet.AllowEdit = False
                         lobjSubSet.AllowNew = False
-                        lobjSubSet.Code = m_DefaultSubsetOperacion + If(Satellite = 0, "Guardata", "AuditaNET")
+                        lobjSubSet.Code = m_DefaultSubsetOperacion
                         lobjSubSet.DisplayEmailButton = False
                         lobjSubSet.DisplayExcelButton = True
                         lobjSubSet.DisplayPreviewButton = True
