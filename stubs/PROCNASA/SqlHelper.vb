@@ -39,10 +39,11 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             End Using
         End Function
 
-        ''' <summary>Reads the rows of a set-returning function, the arguments passed by name.</summary>
+        ''' <summary>Reads the rows of a set-returning function, or EXECs a T-SQL procedure the stand-in keeps, the arguments passed by name.</summary>
         Public Shared Function GetTableFromStoredProcedure(name As String, args As Hashtable, connectionString As String, Optional timeout As Integer = -1) As DataTable
             Dim names As String() = args.Keys.Cast(Of String).ToArray
             Dim sql As String = $"SELECT * FROM {name}({String.Join(", ", names.Select(Function(n) $"{n.TrimStart("@"c)} => @{n.TrimStart("@"c)}"))})"
+            If Exists("SELECT count(*) FROM tsql_procs WHERE name = @name", name, connectionString) Then sql = $"EXEC {name} {String.Join(", ", names.Select(Function(n) $"@{n.TrimStart("@"c)} = @{n.TrimStart("@"c)}"))}"
             Using cn = OpenConnection(connectionString), cmd = NewCommand(sql, cn, Nothing, names, names.Select(Function(n) args(n)), timeout)
                 Return Fill(cmd)
             End Using

@@ -40,10 +40,14 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
         ''' <summary>Empty means CONFIG.SystemConnectionString.</summary>
         Public Property ConnectionString As String
 
-        ''' <summary>Stores the report (by its Id) and replaces its questions; returns its Id.</summary>
+        ''' <summary>Stores the report (by its Id) and replaces its questions; returns its Id. A named StoredProcedure is kept (one copy)
+        ''' as a T-SQL procedure whose body is the report's SQL and whose parameters are the questions, in order.</summary>
         Public Function Save(Info As CLS_ReportInfo, Questions As List(Of CLS_ReportQuestionInfo)) As Integer
             Store(ConnectionString, Info)
             StoreChildren(ConnectionString, Info.Id, Questions)
+            If Not String.IsNullOrEmpty(Info.StoredProcedure) Then Run(ConnectionString, "INSERT INTO tsql_procs (name, definition, body, params) VALUES (@n, @s, @s, @p) " &
+                "ON CONFLICT (name) DO UPDATE SET definition = excluded.definition, body = excluded.body, params = excluded.params",
+                "@n", Info.StoredProcedure, "@s", Info.SQLStatement, "@p", String.Join(",", If(Questions, New List(Of CLS_ReportQuestionInfo)).Select(Function(q) q.FilterName.TrimStart("@"c))))
             Return Info.Id
         End Function
 
