@@ -91,8 +91,7 @@ Public Class ImportersTests
                 New CLS_AgrupacionesBAL().GetBookStructure("Guardata"), New CLS_BookStructure("Guardata", New LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.CLS_BookInfo With {.Name = "gMaestraObservaciones"}, "", obs))
         ' The host's registration of virtual book 900: its source, read as server.database.dbo.table (here: this PostgreSQL database, schema public).
         Dim db As New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_BaseDataObject With {.ConnectionString = m_Conn}
-        db.ExecuteNonQuery("CREATE TABLE dbCONF_TRANSFVIRTUAL (ucve_bloq int, proveedorbd int, uservidor text, udatabase text, utableschema text, utable text, service_name text, protocolo text, puerto text, uusuario text);
-            CREATE TABLE ventas (folio_uuid text, importe float, tipo text, origen text, fecha timestamp)")
+        db.ExecuteNonQuery("CREATE TABLE ventas (folio_uuid text, importe float, tipo text, origen text, fecha timestamp)")
         db.ExecuteNonQuery("INSERT INTO dbCONF_TRANSFVIRTUAL (ucve_bloq, proveedorbd, uservidor, udatabase, utableschema, utable) VALUES (900, 0, @s, 'public', 'dbo', 'ventas')", {"@s"}, {New SqlConnectionStringBuilder(m_Conn).InitialCatalog})
         For Each v In {({"V-1", 1160.0, "I", "CLIENTE"}), ({"V-2", 580.0, "E", "PROVEEDOR"})}
             db.ExecuteNonQuery("INSERT INTO ventas VALUES (@u, @i, @t, @o, '2024-01-10')", {"@u", "@i", "@t", "@o"}, v)

@@ -25,7 +25,7 @@ Public Class InstallTests
             "(SELECT count(*) FROM sysobjects WHERE xtype IN ('FN', 'P')) || ',' || (SELECT sum(array_to_string(xpath('/row/c/text()', query_to_xml('SELECT count(*) AS c FROM ' || tab_enc, false, true, '')), '')::int) FROM dbmaestra)"
         Assert.Equal(1, New CLS_Guardata().ExecuteAssemblyBookStructure())
         Dim first As String = SqlHelper.ExecuteScalar(q, m_Conn).ToString
-        Assert.Equal(New CLS_Guardata().GetDefaultBookStruct().Count, CInt(first.Split(","c)(0)))
+        Assert.Equal(New CLS_Guardata().GetDefaultBookStruct().Count + CLS_HostBooks.GetBookStructures().Count, CInt(first.Split(","c)(0)))
         Assert.All(first.Split(","c), Sub(n) Assert.True(CInt(n) > 0))
         Assert.Equal(1, New CLS_Guardata().ExecuteAssemblyBookStructure())
         Assert.Equal(first, SqlHelper.ExecuteScalar(q, m_Conn).ToString)

@@ -223,6 +223,9 @@ Public Class CLS_Guardata
         Dim userSerieBll As New CLS_UserSerieBAL
         ConfigBooks.Add(userSerieBll.GetBookStructure(m_AssemblyName))
 
+        Dim serieBll As New CLS_SerieBAL
+        ConfigBooks.Add(serieBll.GetSeriesBookStructure(m_AssemblyName))
+
         Dim userSucBll As New CLS_UserSucursalBAL
         ConfigBooks.Add(userSucBll.GetBookStructure(m_AssemblyName))
 
@@ -241,6 +244,13 @@ Public Class CLS_Guardata
         ConfigBooks.Add(pagosBLL.GetBookStructure5(m_AssemblyName))
         ConfigBooks.Add(pagosBLL.GetBookStructure6(m_AssemblyName))
         ConfigBooks.Add(pagosBLL.GetBookStructure7(m_AssemblyName))
+
+        Dim recepcionPagosBLL As New CLS_RecepcionPagosBAL
+        ConfigBooks.Add(recepcionPagosBLL.GetBookStructure(m_AssemblyName))
+        ConfigBooks.Add(recepcionPagosBLL.GetBookStructure2(m_AssemblyName))
+        ConfigBooks.Add(recepcionPagosBLL.GetBookStructure3(m_AssemblyName))
+        ConfigBooks.Add(recepcionPagosBLL.GetBookStructure4(m_AssemblyName))
+        ConfigBooks.Add(recepcionPagosBLL.GetBookStructure5(m_AssemblyName))
 
         Dim comConBLL As New CLS_ComConBAL
         ConfigBooks.Add(comConBLL.GetBookStructure(m_AssemblyName))
@@ -279,6 +289,9 @@ Public Class CLS_Guardata
 
         Dim addendaNumOrden_BAL As New CLS_AddendaNumOrden_BAL
         ConfigBooks.Add(addendaNumOrden_BAL.GetBookStructure(m_AssemblyName))
+
+        Dim addendaBLL As New CLS_AddendaBAL
+        ConfigBooks.Add(addendaBLL.GetBookStructure(m_AssemblyName))
         '-------------------------------------------------------------
 
         Dim DatosGenerales_BAL As New CLS_DatosGenerales_BAL
@@ -393,6 +406,15 @@ Public Class CLS_Guardata
 
         Dim RetencLocalesBLL As New CLS_RetencionesLocalesBAL
         ConfigBooks.Add(RetencLocalesBLL.GetBookStructure(m_AssemblyName))
+
+        Dim visoresSATBLL As New CLS_VisoresSATBAL
+        ConfigBooks.Add(visoresSATBLL.GetBookStructure(m_AssemblyName))
+
+        Dim visoresSATDataBLL As New CLS_VisoresSATDataBAL
+        ConfigBooks.Add(visoresSATDataBLL.GetBookStructure(m_AssemblyName))
+
+        Dim visorPortalSATBLL As New CLS_VisorPortalSATBAL
+        ConfigBooks.Add(visorPortalSATBLL.GetBookStructure(m_AssemblyName))
 
         Return ConfigBooks
 

@@ -61,14 +61,14 @@ Namespace BusinessLayer
     Public Class CLS_UserSerieBAL
         Inherits CLS_SmallBookBAL
         Public Sub New()
-            MyBase.New(CLS_UserSerieDAO.m_BookNamePrefix, "Series por usuario", GetType(CLS_UserSerieInfo))
+            MyBase.New(CLS_UserSerieDAO.m_BookNamePrefix, "Series por usuario", Nothing, "AsignadoAUsuario:TEXTO:50", "Serie:TEXTO:50")
         End Sub
     End Class
 
     Public Class CLS_UserSucursalBAL
         Inherits CLS_SmallBookBAL
         Public Sub New()
-            MyBase.New(CLS_UserSucursalDAO.m_BookNamePrefix, "Sucursales por usuario", GetType(CLS_UserSucursalInfo))
+            MyBase.New(CLS_UserSucursalDAO.m_BookNamePrefix, "Sucursales por usuario", Nothing, "AsignadoAUsuario:TEXTO:50", "Sucursal:TEXTO:50")
         End Sub
     End Class
 
@@ -181,17 +181,22 @@ Namespace BusinessLayer
     End Class
 
     ''' <summary>
-    ''' The document types (eFact_OperType) under the name the install uses.
+    ''' The CFDI types (gTipoComprobante) that the report prompts' helps list.
     ''' </summary>
     Public Class CLS_gTipoComprobante
-        Inherits CLS_TipoComprobanteBAL
-        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
-            Return NewBookStructure(AssemblyName, CLS_TipoComprobanteDAO.m_BookNamePrefix, "Tipos de comprobante", "1.0.0.0", AddFields(New CLS_Template_Field_Collection,
-                "TypeDescription:TEXTO:255", "CfdType:NUMERO:10", "CFDDirection:NUMERO:10", "EsRetencion:NUMERO:10", "TipoOperacion:NUMERO:10", "ReportName:TEXTO:255", "ReportType:TEXTO:20", "Report:TEXTO:255"))
-        End Function
+        Inherits CLS_SmallBookBAL
+        Public Sub New()
+            MyBase.New("gTipoComprobante", "Tipos de comprobante", Nothing, "Nombre:TEXTO:100", "Descripcion:TEXTO:255")
+        End Sub
 
+        ''' <summary>
+        ''' Adds the CFDI types that are missing, and the default document types of the host's
+        ''' book eFact_OperType.
+        ''' </summary>
         Public Sub FillDefaulDataBase()
-            m_TipoComprobanteDAO.VerifyDefaultCFDTypes()
+            InsertMissing({"Nombre", "Ingreso", "Descripcion", "Ingreso"}, {"Nombre", "Egreso", "Descripcion", "Egreso"}, {"Nombre", "Traslado", "Descripcion", "Traslado"},
+                          {"Nombre", "Nomina", "Descripcion", "Nómina"}, {"Nombre", "Pago", "Descripcion", "Pago"})
+            Call New CLS_TipoComprobanteDAO().VerifyDefaultCFDTypes()
         End Sub
     End Class
 

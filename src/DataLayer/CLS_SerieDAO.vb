@@ -382,7 +382,7 @@ Public Class CLS_SerieDAO
         Try
             Dim book As CLS_MAESTRA = New CLS_MAESTRA With {.ConnectionString = ConnectionString}
             Dim headerTableName As String = book.GetHeaderTableName(m_BookNamePrefix)
-            Dim headerTableSUS As String = book.GetHeaderTableName("eFact_UserSerie")
+            Dim headerTableSUS As String = book.GetHeaderTableName(CLS_UserSerieDAO.m_BookNamePrefix)
             Dim strSQL As String = String.Format("select s.* from {0} s inner join {1} us on s.series=us.serie where {2} and (s.num_doc>0) and (s.Active=1) and (ISNULL(s.IsRetencion,0)<>1)", headerTableName, headerTableSUS, Filtro)
             Dim dt As DataTable = SqlHelper.ExecuteDatatable(strSQL, ConnectionString)
             Return dt

@@ -1,5 +1,5 @@
 ' Stands in for the host's built-in help lists of years and months (eBook InternalBooks CLS_AniosBAL, CLS_MesesBAL):
-' plain tables of the stand-in, registered once as helps through CLS_HELP.
+' the year book Anios (CLS_HostBooks) and a plain table of months, registered once as helps through CLS_HELP.
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
 
@@ -17,8 +17,12 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.InternalBooks
     End Module
 
     Public Class CLS_AniosBAL
+        ''' <summary>The help over the year book Anios (made by the host install).</summary>
         Public Shared Function GetHelp_Anios() As Integer
-            Return GetOrCreate("host_anios", "AYUDA-Anios", "INSERT INTO host_anios SELECT y, y::text FROM generate_series(2000, 2100) y")
+            Dim help As New CLS_HELP
+            Dim found = help.FindBy(New CLS_TabEstInfo With {.Description = "AYUDA-Anios"})
+            If found IsNot Nothing AndAlso found.Count > 0 Then Return found(0).Id
+            Return help.Insert(New CLS_TabEstInfo With {.Description = "AYUDA-Anios", .Code = "AYUDA-Anios", .TableName = "Anios", .Field1 = "numeroanio", .Header1 = "Año"})
         End Function
     End Class
 

@@ -34,6 +34,11 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
     Public MustInherit Class CLS_CatalogBook(Of T As New)
         Public Property ConnectionString As String
         Protected MustOverride ReadOnly Property BookName As String
+        ''' <summary>The name and address columns the module writes into the client, supplier and worker books.</summary>
+        Protected Shared ReadOnly AddressFields As String() = {"Nombre:TEXTO", "NombreComercial:TEXTO", "Calle:TEXTO", "NoExterior:TEXTO", "NoInterior:TEXTO", "Colonia:TEXTO",
+            "Localidad:TEXTO", "Referencia:TEXTO", "Municipio:TEXTO", "Estado:TEXTO", "Pais:TEXTO", "CodigoPostal:TEXTO"}
+        ''' <summary>The product columns the module writes into the product books.</summary>
+        Protected Shared ReadOnly ProductFields As String() = {"Nombre:TEXTO", "Descripcion:TEXTO", "Medida:TEXTO", "ValorUnitario:NUMERO"}
 
         Private Shared Function Column(p As PropertyInfo) As String
             Return If(p.Name = "Code", "Clave", If(p.Name = "BarCode", "CodigoProducto", If(p.Name = "Id", "num_doc", p.Name)))
@@ -65,6 +70,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
     Partial Public Class Client
         Inherits CLS_CatalogBook(Of CLS_ClientInfo)
         Protected Overrides ReadOnly Property BookName As String = "eClient"
+        Protected Overrides ReadOnly Property Fields As String() = AddressFields
         ''' <summary>The client of this RFC, or Nothing.</summary>
         Public Function GetClient(RFC As String) As CLS_ClientInfo
             Return FindBy(New CLS_ClientInfo With {.RFC = RFC})?.FirstOrDefault
@@ -73,14 +79,17 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
     Public Class Trabajador
         Inherits CLS_CatalogBook(Of CLS_ClientInfo)
         Protected Overrides ReadOnly Property BookName As String = "eTrabajador"
+        Protected Overrides ReadOnly Property Fields As String() = AddressFields
     End Class
     Public Class CLS_SupplierBAL
         Inherits CLS_CatalogBook(Of CLS_SupplierInfo)
         Protected Overrides ReadOnly Property BookName As String = "eSupplier"
+        Protected Overrides ReadOnly Property Fields As String() = AddressFields
     End Class
     Public Class CLS_ProductBAL
         Inherits CLS_CatalogBook(Of CLS_ProductInfo)
         Protected Overrides ReadOnly Property BookName As String = "eProduct"
+        Protected Overrides ReadOnly Property Fields As String() = ProductFields
         ''' <summary>The products whose Clave is one of Codes.</summary>
         Public Function FindByCodes(Codes As List(Of String)) As List(Of CLS_ProductInfo)
             Return If(FindBy(New CLS_ProductInfo), New List(Of CLS_ProductInfo)).Where(Function(p) Codes.Contains(p.Code, StringComparer.OrdinalIgnoreCase)).ToList
@@ -89,14 +98,20 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.DefaultBooks
     Public Class CLS_ProductSupplier
         Inherits CLS_CatalogBook(Of CLS_ProductInfo)
         Protected Overrides ReadOnly Property BookName As String = "eProductSupplier"
+        Protected Overrides ReadOnly Property Fields As String() = ProductFields.Append("RazonSocialProveedor:TEXTO").ToArray
     End Class
     Public Class CLS_ProductTrabajadorBAL
         Inherits CLS_CatalogBook(Of CLS_ProductInfo)
         Protected Overrides ReadOnly Property BookName As String = "eProductTrabajador"
+        Protected Overrides ReadOnly Property Fields As String() = ProductFields
     End Class
     Public Class CLS_EmployeeBAL
         Inherits CLS_CatalogBook(Of CLS_EmployeeInfo)
         Protected Overrides ReadOnly Property BookName As String = "eEmployee"
+        Protected Overrides ReadOnly Property Fields As String() = {"Nombre:TEXTO", "RFC:TEXTO", "Curp:TEXTO", "Departamento:TEXTO", "Puesto:TEXTO", "Antiguedad:TEXTO",
+            "NumSeguridadSocial:TEXTO", "RiesgoPuesto:TEXTO", "TipoRegimen:TEXTO", "TipoJornada:TEXTO", "TipoContrato:TEXTO", "Sindicalizado:TEXTO", "FechaInicioRelLaboral:FECHA",
+            "PeriodicidadPago:TEXTO", "SalarioBaseCotApor:TEXTO", "SalarioDiarioIntegrado:TEXTO", "CuentaBancaria:TEXTO", "Banco:TEXTO", "ClaveEntFed:TEXTO", "RFCEmpresa:TEXTO",
+            "RazonSocial:TEXTO", "MetodoDePago:TEXTO", "EstatusMigracionEspirit:NUMERO", "RegistroPatronal:TEXTO"}
         ''' <summary>The employee of this number, or Nothing.</summary>
         Public Function GetEmployeeByNumEmpleado(NumEmpleado As String) As CLS_EmployeeInfo
             Return FindBy(New CLS_EmployeeInfo With {.NumEmpleado = NumEmpleado})?.FirstOrDefault

@@ -7,11 +7,12 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
 Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
     ''' <summary>What the host loads of a module: its books and its description.</summary>
     Public MustInherit Class CLS_AssemblyStructure
-        ''' <summary>Makes every book of GetDefaultBookStruct that does not exist and completes the tables of the ones that do; returns 1.</summary>
+        ''' <summary>Makes every book of GetDefaultBookStruct that does not exist and completes the tables of the ones that do, then the host's own books; returns 1.</summary>
         Public Overridable Function ExecuteAssemblyBookStructure() As Integer
             For Each s As CLS_BookStructure In GetDefaultBookStruct()
                 Call New CLS_Book With {.ConnectionString = PROCNASA.GLOBAL.CONFIG.SystemConnectionString}.CreateBook(s)
             Next
+            CLS_HostBooks.Create(PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Return 1
         End Function
 

@@ -49,7 +49,7 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
 
         ''' <summary>Stores the field's help and Hide in its template's field table; returns the rows changed.</summary>
         Public Function Save() As Integer
-            Return Use(Nothing, Nothing, Function(cn, tr) Cmd(cn, tr, $"UPDATE {FieldTables(If(UCase(FieldType) = "CLAVE", 1, If(UCase(FieldType) = "NUMERO", 2, 0)))} SET helpid = @p1, oculto = @p2 WHERE id = @p0", Id, HelpId, Hide).ExecuteNonQuery())
+            Return Use(Nothing, Nothing, Function(cn, tr) Cmd(cn, tr, $"UPDATE {FieldTables(If(UCase(FieldType) = "CLAVE", 1, If(UCase(FieldType) = "NUMERO", 2, 0)))} SET helpid = @p1, oculto = (@p2 <> 0) WHERE id = @p0", Id, HelpId, Hide).ExecuteNonQuery())
         End Function
     End Class
 

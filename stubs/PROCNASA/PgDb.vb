@@ -56,6 +56,8 @@ CREATE OR REPLACE FUNCTION object_id(text, text DEFAULT NULL) RETURNS int LANGUA
  'SELECT min(id) FROM sysobjects WHERE name = regexp_replace($1, ''^.*\.|[\[\]]'', '''', ''g'')::citext AND xtype = coalesce($2::citext, xtype)';
 CREATE OR REPLACE VIEW sysindexes AS SELECT indexname::citext AS name FROM pg_indexes WHERE schemaname = current_schema();
 CREATE SCHEMA IF NOT EXISTS tsql_info;
+CREATE SCHEMA IF NOT EXISTS sys;
+CREATE OR REPLACE VIEW sys.databases AS SELECT datname::citext AS name, oid::int AS database_id FROM pg_database WHERE NOT datistemplate;
 CREATE OR REPLACE VIEW tsql_info.tables AS SELECT 'dbo'::citext AS table_schema, table_name::citext AS table_name,
  (CASE table_type WHEN 'VIEW' THEN 'VIEW' ELSE 'BASE TABLE' END)::citext AS table_type FROM information_schema.tables WHERE table_schema = current_schema();
 CREATE OR REPLACE VIEW tsql_info.columns AS SELECT 'dbo'::citext AS table_schema, table_name::citext AS table_name, column_name::citext AS column_name, ordinal_position, is_nullable::citext AS is_nullable,
