@@ -57,10 +57,3 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
         Inherits Common.DataLayer.CLS_BaseDataObject
     End Class
 End Namespace
-
-Namespace LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
-    ''' <summary>The module's own name for the same base.</summary>
-    Public Class CLS_BaseDataObject
-        Inherits CoreFoundation.Common.DataLayer.CLS_BaseDataObject
-    End Class
-End Namespace
