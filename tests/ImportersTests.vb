@@ -47,10 +47,7 @@ Public Class ImportersTests
         Functions.InsertinBook(CLS_CompaniaBAL.BookName, New List(Of CLS_FieldValues) From {New CLS_FieldValues("rfc", "AAA010101AAA")}, Nothing, m_Conn)
         Call New CLS_AgrupacionesBAL With {.ConnectionString = m_Conn}.FillDefaulDataBase()
         Call New CLS_FieldsImport_BAL(m_Conn).ImportarCSV()
-        ' Host,port: SqlClient reaches the stand-in's PostgreSQL and fails at once at SQL Server's prelogin (without a port it retries for the module's 9999 s).
-        Dim sb As New SqlConnectionStringBuilder(m_Conn)
-        sb.DataSource &= ",5432"
-        Dim imp As New CLS_ImportarCFDIv2(sb.ConnectionString) With {.ActiveResume = True}
+        Dim imp As New CLS_ImportarCFDIv2(m_Conn) With {.ActiveResume = True}
         Dim result As String = imp.StartImport(False, {"cfdi33.xml", "ioxml/received33.xml", "ioxml/issued33b.xml"}.Select(AddressOf Data).ToList)
         ' The loader read the files (its progress title stands); the batch stopped at ImportBulk's SqlConnection.Open, so nothing was merged.
         Assert.StartsWith("One or more errors occurred. (Snix_PreLogin", result)

@@ -15,7 +15,7 @@ Public Module TestDb
                 cmd.ExecuteNonQuery()
             End Using
         End Using
-        Dim conn As String = $"Data Source={admin.Host};Initial Catalog={name};User ID={admin.Username};Password={admin.Password}"
+        Dim conn As String = $"Data Source={admin.Host},{admin.Port};Initial Catalog={name};User ID={admin.Username};Password={admin.Password}"
         CONFIG = New CLS_Config99("LORVAVEX") With {.SystemConnectionString = conn, .EstuderConnectionString = conn,
             .PassConnectionString = conn, .CONN_STRING_SIST = conn, .CONN_STRING_PASS = conn, .CONN_STRING_BOOK = conn}
         gUsuario = New LORVAVEX.PROCNASA.Classes.CLS_USUARIO With {.ID = 1, .Login = "test", .Iniciales = "TST", .Nombre = "Test"}

@@ -4,7 +4,7 @@ set -uo pipefail
 cd "$(dirname "$0")"
 dotnet build Tests.vbproj -c Debug -nologo -v q || exit 1
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
-export MONO_IOMAP=all GUARDATA_PG="${GUARDATA_PG:-Host=127.0.0.1;Username=guardata;Password=guardata;Database=guardata}"
+export GUARDATA_PG="${GUARDATA_PG:-Host=127.0.0.1;Username=guardata;Password=guardata;Database=guardata}"
 rm -f bin/results.xml
 xvfb=""; command -v xvfb-run >/dev/null && xvfb="xvfb-run -a"
 $xvfb mono "$runner" bin/Debug/net48/tests.dll -xml bin/results.xml -noshadow "$@"

@@ -73,7 +73,7 @@ Public Class CLS_SerieBAL
     End Function
 
     ''' <summary>
-    ''' Delegates to the DAO without assigning a return value, so the Integer result is always 0.
+    ''' Delegates to the DAO and returns its result.
     ''' </summary>
     Public Function SetNextFolioTo(ByVal SerieInfo As CLS_SerieInfo, ByVal NextFolio As Long) As Integer
         Return m_SerieDAO.SetNextFolioTo(SerieInfo, NextFolio)
