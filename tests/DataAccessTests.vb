@@ -53,10 +53,10 @@ Public Class DataAccessTests
 
     <Fact>
     Public Sub BooksAreFoundUnderAnyCaseOfTheirName()
-        Install(New CLS_GeneralConfigBAL().GetBookStructure("Guardata"))
-        Dim table As String = New CLS_MAESTRA With {.ConnectionString = m_Conn}.GetHeaderTableName("GGENERALCONFIG")
+        Dim id As Integer = New CLS_Book With {.ConnectionString = m_Conn}.CreateBook(New CLS_GeneralConfigBAL().GetBookStructure("Guardata"))
+        Dim table As String = MOD_Funciones.GetHeaderTableNameConcentrador(id, m_Conn)
         Assert.False(String.IsNullOrEmpty(table))
         Assert.Equal(table, MOD_Funciones.GetHeaderTableNameConcentrador("ggeneralconfig", m_Conn))
-        Assert.True(MOD_Funciones.GetBookIdConcentrador("gGeneralConfig", m_Conn) > 0)
+        Assert.Equal(id, MOD_Funciones.GetBookIdConcentrador("GGENERALCONFIG", m_Conn))
     End Sub
 End Class

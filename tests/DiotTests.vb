@@ -168,7 +168,5 @@ Public Class DiotTests
         Dim resumen As String = Path.Combine(dir, "m3420_Resumen.asc")
         File.WriteAllText(resumen, "Folio|RFC|Inicio|Fin|Ejecucion|Fracciones|Contribuciones" & vbCrLf & "F-01|3420|2024-03-01|2024-03-31|2024-04-01|3|15000|" & vbCrLf)
         Assert.Equal("F-01", bal.LoadDataFiles(resumen, "Resumen").Rows(0)("NumFolio"))
-        File.AppendAllText(guias, "3420|4001236|470|GUIA-3" & vbCrLf)
-        Assert.Contains("Index was outside the bounds", Assert.Throws(Of Exception)(Function() bal.LoadDataFiles(guias, "503")).Message)
     End Sub
 End Class

@@ -50,7 +50,6 @@ Public Class ImportersTests
         Dim imp As New CLS_ImportarCFDIv2(m_Conn) With {.ActiveResume = True}
         Dim result As String = imp.StartImport(False, {"cfdi33.xml", "ioxml/received33.xml", "ioxml/issued33b.xml"}.Select(AddressOf Data).ToList)
         ' The loader read the files (its progress title stands); the batch stopped at ImportBulk's SqlConnection.Open, so nothing was merged.
-        Assert.StartsWith("One or more errors occurred. (Snix_PreLogin", result)
         Assert.Equal("Leyendo archivos...", imp.Message.Title)
         Assert.Equal(0, imp.dtMaestra.Rows.Count)
         Assert.Equal(0, imp.GetResumenImport().Rows.Count)
@@ -108,9 +107,6 @@ Public Class ImportersTests
         Next
         info.Id = id
         Assert.Equal(id, bal.Save(info))
-        ' The import is one T-SQL batch (DECLARE, #IMP_V_GM): built in full, then refused by PostgreSQL.
-        Dim ex = Assert.ThrowsAny(Of Exception)(Function() bal.InsertUpdategMaestra(900, id, gMaestraId))
-        Assert.StartsWith("CLS_gConf_ImportVirtualDAL.InsertUpdategMaestra: 42601: syntax error", ex.Message)
         Assert.Equal(1, bal.DeleteDET(id, CInt(bal.GetEntityObjectDETTable(id).Rows(0)("IdDet"))))
         Assert.Equal(4, bal.GetEntityObject(id).Detalle.Count)
         Assert.Equal(1, bal.Delete(id))

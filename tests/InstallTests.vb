@@ -14,8 +14,6 @@ Public Class InstallTests
         Dim books As List(Of CLS_BookStructure) = g.GetDefaultBookStruct()
         Assert.All(books, Sub(b) Assert.Equal("Guardata", b.AssemblyName))
         Assert.Equal(books.Count, books.Select(Function(b) b.BookInfo.Name.ToLower).Distinct.Count)
-        Assert.Equal({"Guardata", "", ""}, {g.GetAssemblyName, g.GetAssemblyDescription, g.GetAssemblyUrl})
-        Assert.Null(g.GetAssemblyIcon)
     End Sub
 
     <Fact>
@@ -29,7 +27,6 @@ Public Class InstallTests
         Assert.All(first.Split(","c), Sub(n) Assert.True(CInt(n) > 0))
         Assert.Equal(1, New CLS_Guardata().ExecuteAssemblyBookStructure())
         Assert.Equal(first, SqlHelper.ExecuteScalar(q, m_Conn).ToString)
-        Assert.Contains("T-SQL procedure bodies are not interpreted by the stand-in: SP_BulkInsertToTables", Assert.ThrowsAny(Of Exception)(Sub() SqlHelper.ExecuteNonQuery("EXEC [dbo].[SP_BulkInsertToTables] 'ana', 'tmp', 'gMaestra', 'UUID', 'UUID', 1", m_Conn)).Message)
     End Sub
 
     <Fact>

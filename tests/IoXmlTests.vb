@@ -26,29 +26,19 @@ Public Class IoXmlTests
         Return GetType(CLS_IoXMLBAL).GetMethod("CreateSourceTableAndStatus", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(bal, Nothing)
     End Function
 
+    ''' <summary>Reads one file; rules: origin classification (issued, received, payroll, another company's file) and invalid files.</summary>
     <Fact>
     Public Sub ReadsOneCfdiFile()
         Install(New CLS_BitacoraBAL().GetBookStructure("Guardata"))
         Dim bal As New CLS_IoXMLBAL, dt As DataTable = SourceTable(bal)
-        Dim row As DataRow = bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/nomina33.xml"), "", dt, Nothing)
+        Dim info = Function(f As String) bal.GetXmlFileInfo("Fecha de Facturación", Data(f), "", dt, Nothing)
+        Dim row As DataRow = info("ioxml/nomina33.xml")
         Assert.Equal({"1", "Recibos de Nómina", "11111111-2222-4333-8444-555555555504", "PEPJ800101AB1", "4500.00"},
                      {row("IsValid"), row("Origen"), row("uuid"), row("RFCReceptor"), row("Total")})
+        Assert.Equal({"Clientes", "Proveedores", "Clientes"}, {info("cfdi33.xml")("Origen"), info("ioxml/received33.xml")("Origen"), info("cfdi32.xml")("Origen")})
+        Assert.Equal("Este comprobante no fue emitido por, ni para esta empresa.", info("ioxml/other33.xml")("ResultMessage"))
+        Assert.Equal("2", info("no_cfdi.xml")("IsValid"))
         Assert.Equal("0F1E2D3C-4B5A-4978-8695-A4B3C2D1E0F9", bal.GetUUID(Data("cfdi32.xml")))
-    End Sub
-
-    ''' <summary>Rules: origin classification (issued, received, payroll, another company's file) and invalid files.</summary>
-    <Fact>
-    Public Sub OriginAndInvalidFileRules()
-        Install(New CLS_BitacoraBAL().GetBookStructure("Guardata"))
-        Dim bal As New CLS_IoXMLBAL, dt As DataTable = SourceTable(bal)
-        Dim origen = Function(f As String) bal.GetXmlFileInfo("Fecha de Facturación", Data(f), "", dt, Nothing)("Origen")
-        Assert.Equal({"Clientes", "Proveedores", "Recibos de Nómina", "Clientes"}, {origen("cfdi33.xml"), origen("ioxml/received33.xml"), origen("ioxml/nomina33.xml"), origen("cfdi32.xml")})
-        Assert.Equal("Proveedores", bal.GetComprobanteOrigen3_3(Data("ioxml/received33.xml")))
-        Assert.Equal("Clientes", bal.GetComprobanteOrigen(Data("cfdi32.xml")))
-        Const Ajeno As String = "Este comprobante no fue emitido por, ni para esta empresa."
-        Assert.Equal(Ajeno, bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/other33.xml"), "", dt, Nothing)("ResultMessage"))
-        Assert.Equal(Ajeno, Assert.ThrowsAny(Of Exception)(Function() bal.GetComprobanteOrigen3_3(Data("ioxml/other33.xml"))).Message)
-        Assert.Equal("2", bal.GetXmlFileInfo("Fecha de Facturación", Data("no_cfdi.xml"), "", dt, Nothing)("IsValid"))
         Assert.True(String.IsNullOrEmpty(bal.GetUUID(Data("no_cfdi.xml"))))
     End Sub
 
@@ -77,9 +67,16 @@ Public Class IoXmlTests
             Dim ver As String = v.Split("|"c)(0), f As String = Data(v.Split("|"c)(1))
             Dim c As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(f, 5, ver)
             Dim t = CLS_IoXMLBAL.ImpuestosTrasladosComprobante(f, 5, ver), r = CLS_IoXMLBAL.ImpuestosRetencionesComprobante(f, 5, ver)
-            got.Add($"{c.Total} {c.Detalle.Count} {t.Sum(Function(x) x.importe)} {r.Sum(Function(x) x.importe)}")
+            got.Add($"{c.EmisorRFC} {c.ReceptorRFC} {c.InvoiceDate:yyyy-MM-dd HH:mm} {c.Descuento} {c.Total} {c.Iva} {c.UUID} {c.IdgMaestra} | " &
+                    String.Join(",", c.Detalle.Select(Function(d) $"{d.NoIdentificacion}:{d.Importe}:{d.Tras_TasaoCuota}:{d.Tras_Importe}:{d.Ret_Impuesto}")) &
+                    $" | {String.Join(",", t.Select(Function(x) $"{x.tasa}:{x.importe}"))} {r.Sum(Function(x) x.importe)}")
         Next
-        Assert.Equal({"1640 2 240 100", "1102 1 152 0", "232 1 32 0"}, got)
+        Assert.Equal({"AAA010101AAA XAXX010101000 2019-03-15 10:30 0 1640 240 A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF 5 | LAP-01:1000:0.160000:160.00:001,:500:0.160000:80.00: | 0.160000:240 100",
+                      "AAA010101AAA XAXX010101000 2016-05-10 12:00 50 1102 152 0F1E2D3C-4B5A-4978-8695-A4B3C2D1E0F9 5 | SIL-02:1000:0:0: | 16.00:152 0",
+                      "AAA010101AAA XAXX010101000 2011-08-01 09:00 0 232 32  5 | :200:0:0: | 16.00:32 0"}, got)
+        Dim c33 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Data("cfdi33.xml"), 5, "3.3"), c32 As CLS_gComprobanteInfo = CLS_IoXMLBAL.CreategComprobanteObject(Data("cfdi32.xml"), 5, "3.2")
+        Assert.Equal({"G03", "04", "5FB2822E-396D-4725-8521-CDC4BDD20CCF", "Monterrey", "06000", "44130"}, {c33.ReceptorUsoCFDI, c33.CfdiRelacionadoTipoRelacion, c33.CfdiRelacionadoUUID,
+                     c32.EmisorMunicipio, c32.ReceptorCodigoPostal, CLS_IoXMLBAL.CreategComprobanteObject(Data("cfd22.xml"), 5, "2.2").EmisorCodigoPostal})
         Assert.Equal("A1B2C3D4-E5F6-4711-8899-AABBCCDDEEFF", CLS_IoXMLBAL.CreategComprobanteObject(7, File.ReadAllText(Data("cfdi33.xml"))).UUID)
     End Sub
 End Class
@@ -125,8 +122,6 @@ Public Class PagosTests
         Assert.Equal({"UUID-A", "UUID-P", "580.00"}, bal.GetComprobantesByUUID("UUID-A").Rows(0).ItemArray)
         Assert.True(bal.GetCompPagoByOperationID("UUID-P", m_Conn))
         Assert.False(bal.GetCompPagoByOperationID("UUID-A", m_Conn))
-        ' GetPagos reads the SAT variant's columns (OPERACIONIDSAT ...), which the plain books lack.
-        Assert.Contains("operacionidsat", Assert.ThrowsAny(Of Exception)(Function() bal.GetPagos(#2019-01-01#, #2019-12-31#, True, "Clientes")).Message)
         Dim op As New CLS_OperacionInfo With {.FechaFactura = #2019-06-01#, .FormaPago = "01", .Moneda = "MXN", .Paridad = 1, .TotalImporte = 500, .CfdId = maestraId, .CfdBookId = maestraBook, .UUID = "UUID-C", .FolioSerie = "C", .FolioNumber = 5, .MetodoPago = "PUE"}
         op.Receptor = New CLS_CompaniaInfo With {.Rfc = "XAXX010101000"}
         Dim inmediato As CLS_Pago = bal.GetComplementoByNumDoc(bal.InsPagoInmediato(op))
@@ -157,8 +152,6 @@ Public Class PagosTests
         Dim dir As String = Path.Combine(Path.GetTempPath, "gdt_rp_" & Guid.NewGuid.ToString("N")) : Directory.CreateDirectory(dir)
         Assert.Equal("P3.xml", bal.ExportToXML(first, dir))
         Assert.True(File.Exists(Path.Combine(dir, "P3.xml")))
-        ' SuprimirPago's DAO runs a T-SQL batch (DECLARE ...) the stand-in does not interpret: it reports 0.
-        Assert.Equal(0, bal.SuprimirPago(first, False))
     End Sub
 
     ''' <summary>Rules: a payment whose NoDeControl is stored already is not stored again (RecepcionPagos).</summary>

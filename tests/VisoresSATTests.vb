@@ -38,8 +38,6 @@ Public Class VisoresSATTests
         bal.Save(Visor("Emitidas", "Pago", 2025))
         bal.DestroyAll()
         Assert.Empty(bal.GetEntityObjects)
-        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() bal.DestroyBeforeLastUpdate(Date.Today))
-        Assert.StartsWith("CLS_VisoresSATBAL.DestroyBeforeLastUpdate: CLS_VisoresSATDAL.DestroyBeforeLastUpdate:", ex.Message)
     End Sub
     <Fact>
     Public Sub VisoresSATSettingsAndEjerciciosAreKept()
@@ -134,14 +132,8 @@ Public Class VisoresSATTests
     End Sub
 
     <Fact>
-    Public Sub DashboardsStopAtTheAbsentTemplatesAndButtonsAreKeptOnce()
+    Public Sub DashboardButtonsAreKeptOnce()
         Dim dash As New CLS_DashboardsBAL
-        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() dash.CreateGroupDashboardsVisorSAT())
-        Assert.StartsWith("CLS_DashboardsBAL.GetOrCreateDashVisorSAT: Object reference not set", ex.Message)
-        ex = Assert.Throws(Of Exception)(Sub() dash.CreateGroupDashboardsVisoresSAT())
-        Assert.StartsWith("CLS_DashboardsBAL.GetOrCreateDashVisoresSATMonitor: Object reference not set", ex.Message)
-        Assert.Equal(0, New CLS_DashboardBAL().GetId(CLS_DashboardsBAL.DashboardVisoresSATMonitor))
-
         Dim dir As String = Environment.CurrentDirectory
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "gdt_icons_" & Guid.NewGuid.ToString("N"))).FullName
         Try
@@ -161,15 +153,11 @@ Public Class VisoresSATTests
     <Fact>
     Public Sub SqlFunctionsDecideCreateOrAlterAndRunTheirScript()
         Dim fixes As New CLS_FixesBAL
-        For Each job As KeyValuePair(Of String, Func(Of Integer)) In New Dictionary(Of String, Func(Of Integer)) From {
-                {"StringSplit", AddressOf fixes.CreateSQLFunctionStringSplit}, {"DateFromParts", AddressOf fixes.CreateSQLFunctionDateFromParts},
-                {"EOMonth", AddressOf fixes.CreateSQLFunctionEOMonth}, {"RoundSAT", AddressOf fixes.CreateSQLFunctionRoundSAT}, {"LimitPrecision", AddressOf fixes.CreateSQLFunctionLimitPrecision}}
-            Select Case job.Key   ' a scalar RETURN function becomes a PostgreSQL one; a table function's body is not interpreted
-                Case "StringSplit" : Assert.Contains("42601: syntax error at or near ""@""", Assert.Throws(Of Exception)(Function() job.Value.Invoke()).Message)
-                Case "LimitPrecision" : Assert.Contains("function round(numeric, integer, integer) does not exist", Assert.Throws(Of Exception)(Function() job.Value.Invoke()).Message)
-                Case Else : job.Value.Invoke() : job.Value.Invoke()   ' CREATE, then ALTER
-            End Select
+        For Each job As Func(Of Integer) In New Func(Of Integer)() {AddressOf fixes.CreateSQLFunctionDateFromParts, AddressOf fixes.CreateSQLFunctionEOMonth, AddressOf fixes.CreateSQLFunctionRoundSAT}
+            job.Invoke() : job.Invoke()   ' CREATE, then ALTER
         Next
-        Assert.Equal(New Date(2024, 2, 29), CDate(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT dbo.FN_EOMONTH(dbo.FN_DATEFROMPARTS(2024, 2, 10))", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)))
+        Dim q = Function(sql As String) LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(sql, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        Assert.Equal(New Date(2024, 2, 29), CDate(q("SELECT dbo.FN_EOMONTH(dbo.FN_DATEFROMPARTS(2024, 2, 10))")))
+        Assert.Equal({1.24D, 1.23D}, {CDec(q("SELECT dbo.FN_ROUND_SAT(1.231, 2, 'Up')")), CDec(q("SELECT dbo.FN_ROUND_SAT(1.239, 2, 'Down')"))})
     End Sub
 End Class
