@@ -98,7 +98,7 @@ Partial Public Class CLS_RecepcionPagosBAL
             ' Only positive num_doc values are negated, so running this twice on the same folio
             ' does not flip them back. Parsing to Long first means only a numeric value is placed
             ' in the SQL text.
-            PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery($"UPDATE ePoliza SET num_doc = (num_doc * -1) WHERE folioPoliza={folioPoliza} AND num_Doc>0", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery($"UPDATE {New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = PROCNASA.GLOBAL.CONFIG.SystemConnectionString}.GetHeaderTableName("ePoliza")} SET num_doc = (num_doc * -1) WHERE folioPoliza={folioPoliza} AND num_Doc>0", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             result = cxcFolioPoliza_Pago
         Catch ex As System.Exception
             Throw ex
