@@ -78,11 +78,11 @@ Namespace BusinessLayer
             Return UUID.Replace("-", "")
         End Function
 
-        ''' <summary>Stores the payments of a payment-complement XML text, linked to the CFDI ComprobanteId.</summary>
+        ''' <summary>Stores the payments of a payment-complement XML text, linked to the CFDI ComprobanteId (its gMaestra record, also as OperacionId).</summary>
         Public Sub Save3_3Pagos(XML As String, ComprobanteId As Integer, ConnectionString As String, Is_eFact_ReceivedCFD As Boolean)
             Dim bal As New CLS_ComplementosPagosBAL
             For Each p In bal.GetListPagosFromXML(XML, False)
-                p.ComprobanteId = ComprobanteId
+                p.ComprobanteId = ComprobanteId : p.OperacionId = ComprobanteId
                 Dim id As Integer = bal.Insert2(p, ConnectionString)
                 For Each d In p.Documentos : d.OperacionId = id : bal.Insert3(d, ConnectionString) : Next
                 For Each i In p.Impuestos
