@@ -41,8 +41,8 @@ Public Class ComprobanteTests
     End Function
 
     Private Function OperacionBook() As Integer
-        Return MakeBook("eFacturas", "IsGenerated IsCancelled IsProgramado IsPaid EstadoPagado ComprobanteId ComprobanteBookId Paridad SubTotal Total Pedido",
-                        "InvoiceDate PaidOn PDFGeneratedOn", "FolioSerie FolioNumber UUID Moneda cxcFolioPoliza cxcFolioPolizaCanc")
+        Return MakeBook("eFacturas", "IsGenerated IsCancelled IsProgramado IsPaid EstadoPagado ComprobanteId ComprobanteBookId Paridad SubTotal Total Pedido IsCancelledonSAT MontoFolioFiscalOrig",
+                        "InvoiceDate PaidOn PDFGeneratedOn CancelledOn CancelledOnSAT FechaFolioFiscalOrig FechaTimbrado", "FolioSerie FolioNumber UUID Moneda cxcFolioPoliza cxcFolioPolizaCanc FolioFiscalOrig SerieFolioFiscalOrig")
     End Function
 
     Private Function Cfdi(Folio As Integer, Uuid As String, Optional Cancelled As Boolean = False) As CLS_ComprobanteInfo
@@ -276,6 +276,35 @@ Public Class ComprobanteTests
         Assert.Equal(id, bal.GetOperacionPolizaCXCByUUID(s, Uuid1).Id)
         Assert.True(bal.GetOperacionByNumeroControl(s, op).IsGenerated)
         Assert.Equal(id, bal.Save(s, op))
+    End Sub
+
+    <Fact>
+    Public Sub CopyAndCreateOperationFromComprobanteAddsAnUnstampedCopy()
+        Dim bookId As Integer = CfdBook(), opBook As Integer = OperacionBook()
+        Dim s As CLS_SerieInfo = Serie(opBook)
+        Dim bal As New CLS_OperacionBAL
+        Dim op As New CLS_OperacionInfo With {.FolioSerie = "A", .FolioNumber = "7", .TotalImporte = 1640}
+        Dim opId As Integer = bal.Save(s, op)
+        bal.UpdateStatusGenerado(op) : op.UUID = Uuid1 : bal.ActualizarUUID(s, op)
+        Dim c As CLS_ComprobanteInfo = Cfdi(7, Uuid1)
+        c.OperationBookId = opBook : c.OperationId = opId
+        Assert.True(New CLS_ComprobanteBAL().CopyAndCreateOperationFromComprobante(New CLS_ComprobanteBAL().Save(c), bookId, "A"))
+        Dim rows = New CLS_BookDataset("eFacturas", "num_doc > 0 ORDER BY num_doc", Nothing, m_Conn).HeaderTable.Rows.Cast(Of DataRow)
+        Assert.Equal({$"{opId} A 7 {Uuid1} 1 1640", $"{opId + 1}    0 1640"}, rows.Select(Function(r) $"{r("num_doc")} {r("FolioSerie")} {r("FolioNumber")} {r("UUID")} {CInt(r("IsGenerated"))} {CDec(r("Total")):0.##}"))
+    End Sub
+
+    <Fact>
+    Public Sub ExportToXML2WritesTheStampedReceiptsXml()
+        CfdBook()
+        Dim bal As New CLS_ComprobanteBAL, rp As New Complementos.CLS_RecepcionPagosBAL
+        Dim pago As CLS_ComprobanteInfo = Cfdi(3, Uuid1), sinTimbre As CLS_ComprobanteInfo = Cfdi(4, "")
+        pago.CFDXML = File.ReadAllText("data/ioxml/pago33.xml")
+        Assert.Equal("P3.xml", rp.ExportToXML2(bal.Save(pago), m_Temp, pago.InvoiceDate))
+        Dim saved As New XmlDocument, sent As New XmlDocument
+        saved.Load(Path.Combine(m_Temp, "P3.xml")) : sent.Load("data/ioxml/pago33.xml")
+        Assert.Equal(sent.DocumentElement.OuterXml, saved.DocumentElement.OuterXml)   ' the stored XML, addenda included
+        Assert.Equal("", rp.ExportToXML2(bal.Save(sinTimbre), m_Temp, sinTimbre.InvoiceDate))
+        Assert.Single(Directory.GetFiles(m_Temp, "*.xml"))
     End Sub
 
     ' ---------- QR codes ----------

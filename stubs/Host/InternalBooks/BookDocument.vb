@@ -16,15 +16,23 @@ Namespace LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
             m_Book = Book
         End Sub
 
-        ''' <summary>Reads the record NUM_DOC = NumDoc of the book into dtEnc.</summary>
+        ''' <summary>Reads the record NUM_DOC = NumDoc of the book into dtEnc as a new record (a copy) that Save adds.</summary>
         Public Sub ImportDocument(BookId As Integer, NumDoc As Integer)
             m_NumDoc = NumDoc
             m_Data = New CLS_BookDataset(BookId, "num_doc = " & CInt(NumDoc))
             dtEnc = m_Data.HeaderTable
+            For Each r As DataRow In dtEnc.Rows
+                r.SetAdded() : r("num_doc") = DBNull.Value
+            Next
         End Sub
 
-        ''' <summary>Writes back the changes to dtEnc; returns the record's NUM_DOC.</summary>
+        ''' <summary>Adds the imported record with the changes to dtEnc, then its detail rows; returns the new NUM_DOC.</summary>
         Public Function Save() As Integer
+            m_Data.Update()
+            m_NumDoc = CInt(dtEnc.Rows(0)("num_doc"))
+            For Each r As DataRow In m_Data.DetailTable.Rows
+                r.SetAdded() : r("num_doc") = m_NumDoc
+            Next
             m_Data.Update()
             Return m_NumDoc
         End Function
