@@ -11,7 +11,7 @@ Namespace BusinessLayer
         Public gGeneralConfig As LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.Dalvatix.CLS_GeneralConfigInfo
         Public gGuardataConfig As LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_GeneralConfigInfo
 
-        Public gSystemConfig As New LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_ConfiguracionInfo
+        Public gSystemConfig As New LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_ConfiguracionInfo With {.TempDirectory = LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.gSystemConfig.TempDirectory}
         Public gSinfConnectionString As String = ""
         Public gGuardataConnectionString As String = ""
 
