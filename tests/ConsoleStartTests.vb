@@ -36,7 +36,8 @@ Public Class ConsoleStartTests
         Prepare()
         File.WriteAllLines(Path.Combine(m_Dir, "uno.txt"), {ImportTxtFileTests.Line("3.3", "UUID-EMI-1", "AAA010101AAA", "XAXX010101000"),
                                                          ImportTxtFileTests.Line("3.3", "UUID-OTRA-1", "BBB010101BBB", "XAXX010101000")})
-        File.WriteAllLines(Path.Combine(m_Dir, "dos.txt"), {ImportTxtFileTests.Line("3.3", "UUID-REC-1", "CCC010101CCC", "AAA010101AAA")})
+        File.WriteAllLines(Path.Combine(m_Dir, "dos.txt"), {ImportTxtFileTests.Line("3.3", "UUID-REC-1", "CCC010101CCC", "AAA010101AAA", Tipo:="E", Cancelado:="1")})
+        LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.MOD_General.gSystemConfig.TempDirectory = m_Exec & Path.DirectorySeparatorChar
         Dim r = Run($"ana secreto gav {m_Branch}")
         Assert.True(r.OK, r.Description)
 
@@ -45,12 +46,14 @@ Public Class ConsoleStartTests
         Assert.Contains("UUID-EMI-1", uuids)
         Assert.Contains("UUID-REC-1", uuids)
         Assert.DoesNotContain("UUID-OTRA-1", uuids)
+        Assert.Equal("ingreso 0, egreso 1", String.Join(", ", SqlHelper.ExecuteDatatable($"SELECT tipocomprobante, cancelado FROM {table} WHERE num_doc > 0 ORDER BY uuid", m_Conn).Rows.Cast(Of DataRow).Select(Function(x) $"{x(0)} {x(1)}")))
         Dim Count = Function(book As String) CInt(SqlHelper.ExecuteScalar($"SELECT count(*) FROM {New CLS_MAESTRA With {.ConnectionString = m_Conn}.GetHeaderTableName(book)} WHERE num_doc > 0", m_Conn))
         Assert.Equal(2, Count("gComprobanteENC"))
         Assert.Equal(3, Count("gBitacora"))
         Dim log As String = File.ReadAllText(Directory.GetFiles(Path.Combine(m_Exec, "GuardataTMP")).Single)
         Assert.Contains("El comprobante no fue emitido por ni para esta empresa", log)
         Assert.Empty(Directory.GetFiles(m_Dir, "*.txt"))
+        Assert.True(File.Exists(Path.Combine(m_Exec, "Importacion de xml", "Errores", Format(Now, "_yyyyMM"), "uno.txt")))
 
         File.WriteAllLines(Path.Combine(m_Dir, "tres.txt"), {ImportTxtFileTests.Line("3.3", "UUID-EMI-1", "AAA010101AAA", "XAXX010101000")})
         Assert.True(Run($"ana secreto GAV {m_Branch}").OK)

@@ -5,9 +5,9 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Public Class ImportTxtFileTests
     Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath, "gdt_txt_" & Guid.NewGuid.ToString("N"))
 
-    Public Shared Function Line(Version As String, Uuid As String, RfcEmisor As String, RfcReceptor As String, Optional Fecha As String = "2024-01-15 10:00:00") As String
-        Return String.Join("|", {"", Version, "I", "100", "A", Uuid, "Clientes", Fecha, "Emisor SA", "Receptor SA", RfcEmisor, RfcReceptor,
-                                 "2024-01-15 09:00:00", "01", "PUE", "MXN", "1", "1,000.00", "160.00", "1160.00", "0", "", "", "", "", ""})
+    Public Shared Function Line(Version As String, Uuid As String, RfcEmisor As String, RfcReceptor As String, Optional Fecha As String = "2024-01-15 10:00:00", Optional Tipo As String = "I", Optional Cancelado As String = "0") As String
+        Return String.Join("|", {"", Version, Tipo, "100", "A", Uuid, "Clientes", Fecha, "Emisor SA", "Receptor SA", RfcEmisor, RfcReceptor,
+                                 "2024-01-15 09:00:00", "01", "PUE", "MXN", "1", "1,000.00", "160.00", "1160.00", Cancelado, "", "", "", "", ""})
     End Function
 
     Private Function Import(ParamArray Lines() As String) As List(Of LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.CLS_gMaestraInfo)

@@ -467,7 +467,7 @@ Public Class CLS_ImportLayoutTxt
             DR("Total") = .Total
             DR("XML") = ""
             DR("Folio") = .Folio
-            DR("TipoComprobante") = .TipoComprobante.ToLower
+            DR("TipoComprobante") = .TipoComprobante
             DR("ResultMessage") = ""
             DR("FileName") = FileName
             DR("IdBitacora") = ""
@@ -526,6 +526,7 @@ Public Class CLS_ImportLayoutTxt
                     .VersionCFDI = Row("Version").ToString
                     .ClaveNomina = Row("ClaveNomina")
                     .TipoNomina = Row("TipoNomina")
+                    .Cancelado = Row("Cancelado")
 
                     ' Single letters map to full names, e.g. "I" to "ingreso"; any other value is
                     ' stored lowercased.

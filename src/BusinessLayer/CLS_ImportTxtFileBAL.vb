@@ -94,7 +94,7 @@ Public Class CLS_ImportTxtFileBAL
                         ' The archive folder is ProcessedPath plus a subfolder named "_" followed
                         ' by the four-digit year and two-digit month from the local clock when
                         ' reading ends.
-                        ProcessedPath = ProcessedPath + String.Format("\{0}", Format(Now, "_yyyyMM"))
+                        ProcessedPath = Path.Combine(ProcessedPath, Format(Now, "_yyyyMM"))
                         If Directory.Exists(ProcessedPath) = False Then
                             Directory.CreateDirectory(ProcessedPath)
                         End If
@@ -190,7 +190,7 @@ Public Class CLS_ImportTxtFileBAL
 
                         End While
                         StreamReader.Close()
-                        ProcessedPath = ProcessedPath + String.Format("\{0}", Format(Now, "_yyyyMM"))
+                        ProcessedPath = Path.Combine(ProcessedPath, Format(Now, "_yyyyMM"))
                         If Directory.Exists(ProcessedPath) = False Then
                             Directory.CreateDirectory(ProcessedPath)
                         End If
@@ -259,7 +259,7 @@ Public Class CLS_ImportTxtFileBAL
                         End While
 
                         StreamReader.Close()
-                        ProcessedPath = ProcessedPath + String.Format("\{0}", Format(Now, "_yyyyMM"))
+                        ProcessedPath = Path.Combine(ProcessedPath, Format(Now, "_yyyyMM"))
                         If Directory.Exists(ProcessedPath) = False Then
                             Directory.CreateDirectory(ProcessedPath)
                         End If
@@ -493,7 +493,7 @@ Public Class CLS_ImportTxtFileBAL
 
                         StreamReader.Close()
 
-                        ProcessedPath = ProcessedPath + String.Format("\{0}", Format(Now, "_yyyyMM"))
+                        ProcessedPath = Path.Combine(ProcessedPath, Format(Now, "_yyyyMM"))
 
                         If Directory.Exists(ProcessedPath) = False Then Directory.CreateDirectory(ProcessedPath)
 
@@ -559,7 +559,7 @@ Public Class CLS_ImportTxtFileBAL
 
     Function StringLenghtValidation(ByVal value As String, ByVal lenght As Int16) As String
         ' Values longer than the limit are cut rather than rejected.
-        If value.Length > lenght Then Return value.Substring(0, lenght - 1) Else Return value
+        If value.Length > lenght Then Return value.Substring(0, lenght) Else Return value
     End Function
 
 End Class
