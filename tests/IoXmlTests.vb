@@ -49,6 +49,8 @@ Public Class IoXmlTests
         Assert.Equal(Ajeno, bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/other33.xml"), "", dt, Nothing)("ResultMessage"))
         Assert.Equal(Ajeno, Assert.ThrowsAny(Of Exception)(Function() bal.GetComprobanteOrigen3_3(Data("ioxml/other33.xml"))).Message)
         Assert.Equal("2", bal.GetXmlFileInfo("Fecha de Facturación", Data("no_cfdi.xml"), "", dt, Nothing)("IsValid"))
+        Dim ret As DataRow = bal.GetXmlFileInfo("Fecha de Facturación", Data("ioxml/retencion.xml"), "", dt, Nothing)
+        Assert.Equal({"retencion.xml", "R-7", ""}, {ret("FileName"), ret("Folio"), ret("ResultMessage").ToString})
         Assert.True(String.IsNullOrEmpty(bal.GetUUID(Data("no_cfdi.xml"))))
     End Sub
 
@@ -255,10 +257,11 @@ Public Class BulkImportTests
     Public Sub ImportsAFolderOfCfdis()
         InstallImportBooks(m_Conn)
         Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
-        bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Folder("cfdi33.xml", "ioxml/pago33.xml", "ioxml/nomina33.xml", "no_cfdi.xml"), False)
-        Assert.Equal({"cfdi33.xml", "pago33.xml", "nomina33.xml"}, bal.ListXMLImport.Select(Function(f) Path.GetFileName(f)))
-        Assert.Empty(bal.ListXMLError)
-        Assert.Equal("3 3 1 1 1 2 2", String.Join(" ", {"gMaestra", "gComprobanteENC", "gTraslados", "gRetenciones", "ComplementosPagosPago", "ComplementosPagosDoctoRelacionado", "gRecibos"}.Select(Function(b) Count(b))))
+        bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Folder("cfdi33.xml", "ioxml/ieps33.xml", "ioxml/other33.xml", "ioxml/pago33.xml", "ioxml/nomina33.xml", "no_cfdi.xml"), False)
+        Assert.Equal({"cfdi33.xml", "ieps33.xml", "pago33.xml", "nomina33.xml"}, bal.ListXMLImport)
+        Assert.Equal("'other33.xml'", bal.XLMErrorImport)
+        Assert.Equal("240 36 0 0", String.Join(" ", Rows("gComprobanteENC", "Iva")))
+        Assert.Equal("4 4 3 1 1 2 2", String.Join(" ", {"gMaestra", "gComprobanteENC", "gTraslados", "gRetenciones", "ComplementosPagosPago", "ComplementosPagosDoctoRelacionado", "gRecibos"}.Select(Function(b) Count(b))))
         Assert.Equal("Recibos de Nómina", Rows("gMaestra", "Origen").Last)
     End Sub
 

@@ -494,8 +494,8 @@ Namespace BusinessLayer
         Public Shared Sub Movexml(fullFileName As String, OutputDirectory As String, Optional OutputSubDirectory As String = "")
             Try
                 If String.IsNullOrEmpty(OutputDirectory) OrElse String.IsNullOrEmpty(fullFileName) Then Return
-                ' The file name is taken after the last backslash only.
-                Dim strArrays() As String = fullFileName.Split("\"c)
+                ' The file name is taken after the last backslash or forward slash.
+                Dim strArrays() As String = fullFileName.Split("\"c, "/"c)
                 Dim FileName As String = strArrays.Last
                 Dim PathFolder As String
                 If OutputSubDirectory.Trim = String.Empty Then

@@ -83,10 +83,10 @@ Namespace BusinessLayer
                     .FormaDePago = Comprobante.FormaPago
                     .IdgMaestra = Nothing 'Sin ID de la gMaestra, es invocado sin referencia de maestra previa.
 
-                    ' Takes the amount of the first transferred tax only, whatever tax it is.
-                    ' Impuestos and Traslados must not be Nothing.
+                    ' Sums the transferred taxes with code "002" (IVA) only. Impuestos and
+                    ' Traslados must not be Nothing.
                     If Comprobante.Impuestos.Traslados.Count > 0 Then
-                        .Iva = CType(Comprobante.Impuestos.Traslados(0).Importe, Double)
+                        .Iva = CType(Comprobante.Impuestos.Traslados.Where(Function(t) t.Impuesto = "002").Sum(Function(t) t.Importe), Double)
                     End If
 
                     .NoCertificadoSAT = dsXmlObj.Tables("TimbreFiscalDigital").Rows(0)("noCertificadoSAT").ToString()

@@ -287,6 +287,12 @@ Namespace BusinessLayer
 
                                                 compInfo = CreategComprobanteObject(Nothing, maestraInfo, 0)
 
+                                                ' A non-empty ResultMessage on the row at this point
+                                                ' stops this file before its fields are read.
+                                                If Not String.IsNullOrEmpty(interFileRow("ResultMessage").ToString()) Then
+                                                    Throw New Exception(interFileRow("ResultMessage").ToString())
+                                                End If
+
                                                 ' Any version other than "3.3" is parsed as 3.2
                                                 ' here. The tax Select below, however, sends
                                                 ' anything other than "3.2" to the 3.3 readers, and
@@ -314,12 +320,6 @@ Namespace BusinessLayer
                                                         maestraInfo.Descuento = Convert.ToDouble(GetDescuento32(cfdv3_2))
 
                                                 End Select
-
-                                                ' A non-empty ResultMessage on the row at this point
-                                                ' stops this file before any book rows are added.
-                                                If Not String.IsNullOrEmpty(interFileRow("ResultMessage").ToString()) Then
-                                                    Throw New Exception(interFileRow("ResultMessage").ToString())
-                                                End If
 
                                                 Select Case cfdiVersion
                                                     Case "3.2"

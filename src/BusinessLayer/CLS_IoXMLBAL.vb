@@ -122,8 +122,9 @@ Namespace BusinessLayer
 
             Dim stringReader As New StringReader(oCLS_ComprobanteInfo.CFDXML)
             Dim ds As New DataSet()
-            ' A parse failure is swallowed here. ds then has no Comprobante table, so the version
-            ' check below throws inside the next Try and the row is marked IsValid = 2.
+            ' A parse failure is swallowed here. ds then has no Comprobante table (nor has a
+            ' withholding document), so the last version check sends it to the 3.3 branch, where
+            ' loading the file throws inside the next Try and the row is marked IsValid = 2.
             Try
                 ds.ReadXml(stringReader)
             Catch ex As Exception
@@ -135,12 +136,11 @@ Namespace BusinessLayer
                     Return Nothing
                 End If
                 '----------------------------------------------
-                If ds.Tables("Comprobante").Rows(0)("Version").ToString() = "2.2" Then
+                If ds.Tables("Comprobante")?.Rows(0)("Version").ToString() = "2.2" Then
                     dr.BeginEdit()
                     dr("FullFileName") = FilePath
-                    ' The name is the text after the last backslash, so a path using forward
-                    ' slashes is kept whole.
-                    dr("FileName") = FilePath.Split("\"c).Last()
+                    ' The name is the text after the last backslash or forward slash.
+                    dr("FileName") = FilePath.Split("\"c, "/"c).Last()
 
                     Dim doc As XDocument = XDocument.Load(FilePath)
 
@@ -216,10 +216,10 @@ Namespace BusinessLayer
 
                 End If
 
-                If ds.Tables("Comprobante").Rows(0)("Version").ToString() = "3.2" Then
+                If ds.Tables("Comprobante")?.Rows(0)("Version").ToString() = "3.2" Then
                     dr.BeginEdit()
                     dr("FullFileName") = FilePath
-                    dr("FileName") = FilePath.Split("\"c).Last()
+                    dr("FileName") = FilePath.Split("\"c, "/"c).Last()
 
                     Dim doc As XDocument = XDocument.Load(FilePath)
 
@@ -324,11 +324,11 @@ Namespace BusinessLayer
                     End If
                 End If
 
-                If ds.Tables("Comprobante").Rows(0)("Version").ToString() = "3.3" Then 'Inicia Comprobante 3.3
+                If Not ds.Tables.Contains("Comprobante") OrElse ds.Tables("Comprobante").Rows(0)("Version").ToString() = "3.3" Then 'Inicia Comprobante 3.3
 
                     dr.BeginEdit()
                     dr("FullFileName") = FilePath
-                    dr("FileName") = FilePath.Split("\"c).Last()
+                    dr("FileName") = FilePath.Split("\"c, "/"c).Last()
 
                     Dim doc As XDocument = XDocument.Load(FilePath)
 
@@ -502,12 +502,12 @@ Namespace BusinessLayer
                     BitacoraInfo.Usuario = "Desconocido"
                     BitacoraInfo.Evento = "Importación Web"
 
-                    oCLS_BitacoraBAL.Save(BitacoraInfo)
-
-                    ' Throwing from Finally skips the save and the IdBitacora assignment below. A
-                    ' web caller therefore gets the exception, not the row.
+                    ' Throwing from Finally skips the save and the IdBitacora assignment below, so
+                    ' the log entry is saved before the throw. A web caller therefore gets the
+                    ' exception, not the row.
                     If dr("IsValid") = 2 Then
                         If Not IsDBNull(dr("ResultMessage")) AndAlso Not String.IsNullOrEmpty(CType(dr("ResultMessage"), String)) Then
+                            oCLS_BitacoraBAL.Save(BitacoraInfo)
                             Throw New Exception(CType(dr("ResultMessage"), String))
                         End If
                     End If
