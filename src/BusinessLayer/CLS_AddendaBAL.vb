@@ -408,9 +408,9 @@ Namespace BusinessLayer
                     Expr2 = sText.IndexOf("]")
 
                     'Sumario Saldo Total Moneda
-                    FirstOcurrence = InStr(sText, "(*)")
+                    FirstOcurrence = InStr(Left(sText, Expr2 + 1), "(*)")
                     If FirstOcurrence <= 0 Then
-                        FirstOcurrence = InStr(sText, "($)")
+                        FirstOcurrence = InStr(Left(sText, Expr2 + 1), "($)")
                     End If
 
                     ' A "]" before the first "[" gives a negative length below, and the whole call
@@ -478,11 +478,9 @@ Namespace BusinessLayer
                                 If Field.FieldType.Name = "Int32" OrElse Field.FieldType.Name = "Double" OrElse Field.FieldType.Name = "String" Then
                                     If IsNumeric(Field.Value) Then
                                         ' Amounts are divided only when the rate is above 1 and
-                                        ' "(*)" or "($)" appears anywhere in the text still to
-                                        ' parse. A marker in one placeholder therefore also
-                                        ' applies to every placeholder before it in the same
-                                        ' string. Example: value "1950" with Paridad 19.5 and no
-                                        ' format gives "100.00".
+                                        ' "(*)" or "($)" appears in this placeholder (or in the
+                                        ' literal text before it). Example: value "1950" with
+                                        ' Paridad 19.5 and format "$" gives "100.00".
                                         If _Paridad_ > 1 AndAlso FirstOcurrence > 0 Then
                                             ' With "$" or "*" the format was cleared above, so the
                                             ' default "#######0.00" applies. Any other format

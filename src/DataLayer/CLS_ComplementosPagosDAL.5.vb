@@ -19,8 +19,8 @@ Namespace DataLayer
 #Region "Header Methods"
 
         ''' <summary>
-        ''' Writes one tax transfer line to the transfer book through InsertinBook. Traslado.Id goes
-        ''' in as NUM_DOC and is also passed as text as the record key.
+        ''' Updates one tax transfer line of the transfer book through UpdateinBook. Traslado.Id goes
+        ''' in as NUM_DOC and is also the record key.
         ''' </summary>
         Public Function Update6(Traslado As CLS_Traslado) As Integer
             Try
@@ -36,7 +36,7 @@ Namespace DataLayer
                     values.Add(New CLS_FieldValues("Traslado", .Traslado, ModEnums.FieldType.Text))
                     values.Add(New CLS_FieldValues("Base", .Base, ModEnums.FieldType.Numeric))
                 End With
-                Return Functions.InsertinBook(CInt(m_BookName6), values, Nothing, CStr(Traslado.Id), ConnectionString)
+                Return Functions.UpdateinBook(m_BookName6, values, Nothing, Traslado.Id, ConnectionString)
             Catch ex As Exception
                 Throw ex
             End Try
@@ -57,7 +57,7 @@ Namespace DataLayer
                     values.Add(New CLS_FieldValues("Traslado", .Traslado, ModEnums.FieldType.Text))
                     values.Add(New CLS_FieldValues("Base", .Base, ModEnums.FieldType.Numeric))
                 End With
-                Return Functions.InsertinBook(CInt(m_BookName6), values, Nothing, CStr(Traslado.Id), ConexionDataBase)
+                Return Functions.UpdateinBook(m_BookName6, values, Nothing, Traslado.Id, ConexionDataBase)
             Catch ex As Exception
                 Throw ex
             End Try

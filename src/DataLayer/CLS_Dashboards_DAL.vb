@@ -60,10 +60,11 @@ Public Class CLS_Dashboards_DAL
             process.MinetraOptionType = CoreFoundation.Estuder.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Responsiva
             process.Enabled = True
             ' Keeps the stored icon if its file still exists, and writes a fresh one otherwise.
+            Dim previousIcon = process.IconPath
             Dim currentIcon = GetResourceIconPath(iconName, process.IconPath)
             process.IconPath = currentIcon
             idProcess = buttonBAL.Save(process)
-            If currentIcon <> process.IconPath Then
+            If currentIcon <> previousIcon Then
                 buttonBAL.UploadIconImageFile(idProcess, currentIcon, [GLOBAL].gUsuario.Iniciales)
             End If
             Return idProcess

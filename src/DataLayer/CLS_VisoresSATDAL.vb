@@ -207,94 +207,94 @@ Public Class CLS_VisoresSATDAL
             If ObjInfo.Periodo <> ObjInfoDefault.Periodo Then
                 StrWhere += String.Format("AND {0} = {1} ", "PERIODO", ToSqlText(ObjInfo.Periodo))
             End If
-            If ObjInfo.Canceladas <> ObjInfoDefault.Canceladas Then
+            If Not ObjInfo.Canceladas.Equals(ObjInfoDefault.Canceladas) Then
                 StrWhere += String.Format("AND {0} = {1} ", "CANCELADAS", ObjInfo.Canceladas)
             End If
-            If ObjInfo.Vigentes <> ObjInfoDefault.Vigentes Then
+            If Not ObjInfo.Vigentes.Equals(ObjInfoDefault.Vigentes) Then
                 StrWhere += String.Format("AND {0} = {1} ", "VIGENTES", ObjInfo.Vigentes)
             End If
-            If ObjInfo.CFDITotal <> ObjInfoDefault.CFDITotal Then
+            If Not ObjInfo.CFDITotal.Equals(ObjInfoDefault.CFDITotal) Then
                 StrWhere += String.Format("AND {0} = {1} ", "CFDI_TOTAL", ObjInfo.CFDITotal)
             End If
-            If ObjInfo.IngresosCobradosSinImpuestos <> ObjInfoDefault.IngresosCobradosSinImpuestos Then
+            If Not ObjInfo.IngresosCobradosSinImpuestos.Equals(ObjInfoDefault.IngresosCobradosSinImpuestos) Then
                 StrWhere += String.Format("AND {0} = {1} ", "INGRESOS_COBRADOS_SIN_IMPUESTOS", ObjInfo.IngresosCobradosSinImpuestos)
             End If
-            If ObjInfo.ImportePagadoSinImpuesto <> ObjInfoDefault.ImportePagadoSinImpuesto Then
+            If Not ObjInfo.ImportePagadoSinImpuesto.Equals(ObjInfoDefault.ImportePagadoSinImpuesto) Then
                 StrWhere += String.Format("AND {0} = {1} ", "IMPORTE_PAGADO_SIN_IMPUESTOS", ObjInfo.ImportePagadoSinImpuesto)
             End If
-            If ObjInfo.ImportePagado <> ObjInfoDefault.ImportePagado Then
+            If Not ObjInfo.ImportePagado.Equals(ObjInfoDefault.ImportePagado) Then
                 StrWhere += String.Format("AND {0} = {1} ", "IMPORTE_PAGADO", ObjInfo.ImportePagado)
             End If
-            If ObjInfo.Subtotal <> ObjInfoDefault.Subtotal Then
+            If Not ObjInfo.Subtotal.Equals(ObjInfoDefault.Subtotal) Then
                 StrWhere += String.Format("AND {0} = {1} ", "SUBTOTAL", ObjInfo.Subtotal)
             End If
-            If ObjInfo.Descuento <> ObjInfoDefault.Descuento Then
+            If Not ObjInfo.Descuento.Equals(ObjInfoDefault.Descuento) Then
                 StrWhere += String.Format("AND {0} = {1} ", "DESCUENTO", ObjInfo.Descuento)
             End If
-            If ObjInfo.SubtotalNeto <> ObjInfoDefault.SubtotalNeto Then
+            If Not ObjInfo.SubtotalNeto.Equals(ObjInfoDefault.SubtotalNeto) Then
                 StrWhere += String.Format("AND {0} = {1} ", "SUBTOTAL_NETO", ObjInfo.SubtotalNeto)
             End If
-            If ObjInfo.Total <> ObjInfoDefault.Total Then
+            If Not ObjInfo.Total.Equals(ObjInfoDefault.Total) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TOTAL", ObjInfo.Total)
             End If
-            If ObjInfo.RetenidoISR <> ObjInfoDefault.RetenidoISR Then
+            If Not ObjInfo.RetenidoISR.Equals(ObjInfoDefault.RetenidoISR) Then
                 StrWhere += String.Format("AND {0} = {1} ", "RET_ISR", ObjInfo.RetenidoISR)
             End If
-            If ObjInfo.RetenidoIVA <> ObjInfoDefault.RetenidoIVA Then
+            If Not ObjInfo.RetenidoIVA.Equals(ObjInfoDefault.RetenidoIVA) Then
                 StrWhere += String.Format("AND {0} = {1} ", "RET_IVA", ObjInfo.RetenidoIVA)
             End If
-            If ObjInfo.RetenidoIEPS <> ObjInfoDefault.RetenidoIEPS Then
+            If Not ObjInfo.RetenidoIEPS.Equals(ObjInfoDefault.RetenidoIEPS) Then
                 StrWhere += String.Format("AND {0} = {1} ", "RET_IEPS", ObjInfo.RetenidoIEPS)
             End If
-            If ObjInfo.RetenidoTotal <> ObjInfoDefault.RetenidoTotal Then
+            If Not ObjInfo.RetenidoTotal.Equals(ObjInfoDefault.RetenidoTotal) Then
                 StrWhere += String.Format("AND {0} = {1} ", "RET_TOTAL", ObjInfo.RetenidoTotal)
             End If
 
-            If ObjInfo.TrasladadoIVABasePODEBI <> ObjInfoDefault.TrasladadoIVABasePODEBI Then
+            If Not ObjInfo.TrasladadoIVABasePODEBI.Equals(ObjInfoDefault.TrasladadoIVABasePODEBI) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_PODEBI", ObjInfo.TrasladadoIVABasePODEBI)
             End If
 
-            If ObjInfo.TrasladadoIVABaseNoObjeto <> ObjInfoDefault.TrasladadoIVABaseNoObjeto Then
+            If Not ObjInfo.TrasladadoIVABaseNoObjeto.Equals(ObjInfoDefault.TrasladadoIVABaseNoObjeto) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_NO_OBJETO", ObjInfo.TrasladadoIVABaseNoObjeto)
             End If
 
-            If ObjInfo.TrasladadoIVABaseExento <> ObjInfoDefault.TrasladadoIVABaseExento Then
+            If Not ObjInfo.TrasladadoIVABaseExento.Equals(ObjInfoDefault.TrasladadoIVABaseExento) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_EXENTO", ObjInfo.TrasladadoIVABaseExento)
             End If
 
-            If ObjInfo.TrasladadoIVABase0 <> ObjInfoDefault.TrasladadoIVABase0 Then
+            If Not ObjInfo.TrasladadoIVABase0.Equals(ObjInfoDefault.TrasladadoIVABase0) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_0", ObjInfo.TrasladadoIVABase0)
             End If
 
-            If ObjInfo.TrasladadoIVABase8 <> ObjInfoDefault.TrasladadoIVABase8 Then
+            If Not ObjInfo.TrasladadoIVABase8.Equals(ObjInfoDefault.TrasladadoIVABase8) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_8", ObjInfo.TrasladadoIVABase8)
             End If
 
-            If ObjInfo.TrasladadoIVABase16 <> ObjInfoDefault.TrasladadoIVABase16 Then
+            If Not ObjInfo.TrasladadoIVABase16.Equals(ObjInfoDefault.TrasladadoIVABase16) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_BASE_16", ObjInfo.TrasladadoIVABase16)
             End If
 
-            If ObjInfo.TrasladadoIVAImpuesto8 <> ObjInfoDefault.TrasladadoIVAImpuesto8 Then
+            If Not ObjInfo.TrasladadoIVAImpuesto8.Equals(ObjInfoDefault.TrasladadoIVAImpuesto8) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_IMPUESTO_8", ObjInfo.TrasladadoIVAImpuesto8)
             End If
 
-            If ObjInfo.TrasladadoIVAImpuesto16 <> ObjInfoDefault.TrasladadoIVAImpuesto16 Then
+            If Not ObjInfo.TrasladadoIVAImpuesto16.Equals(ObjInfoDefault.TrasladadoIVAImpuesto16) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA_IMPUESTO_16", ObjInfo.TrasladadoIVAImpuesto16)
             End If
 
-            If ObjInfo.TrasladadoIVA <> ObjInfoDefault.TrasladadoIVA Then
+            If Not ObjInfo.TrasladadoIVA.Equals(ObjInfoDefault.TrasladadoIVA) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IVA", ObjInfo.TrasladadoIVA)
             End If
 
-            If ObjInfo.TrasladadoIEPSBase <> ObjInfoDefault.TrasladadoIEPSBase Then
+            If Not ObjInfo.TrasladadoIEPSBase.Equals(ObjInfoDefault.TrasladadoIEPSBase) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IEPS_BASE", ObjInfo.TrasladadoIEPSBase)
             End If
 
-            If ObjInfo.TrasladadoIEPSImpuesto <> ObjInfoDefault.TrasladadoIEPSImpuesto Then
+            If Not ObjInfo.TrasladadoIEPSImpuesto.Equals(ObjInfoDefault.TrasladadoIEPSImpuesto) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_IEPS_IMPUESTO", ObjInfo.TrasladadoIEPSImpuesto)
             End If
 
-            If ObjInfo.TrasladadoTotal <> ObjInfoDefault.TrasladadoTotal Then
+            If Not ObjInfo.TrasladadoTotal.Equals(ObjInfoDefault.TrasladadoTotal) Then
                 StrWhere += String.Format("AND {0} = {1} ", "TRAS_TOTAL", ObjInfo.TrasladadoTotal)
             End If
 
