@@ -79,6 +79,21 @@ Public Class DiotTests
         Assert.Equal(4, Count("gAduana_Partidas"))
         bal.EliminarFilas("'3420-4001235-470'", "551")
         Assert.Equal(2, Count("gAduana_Partidas"))
+
+        ' A 508 file goes to its own book; a 554 file replaces the identifiers, not the 511 observations.
+        Install(New CLS_CuentasAduanerasGarantiaPedimento_BAL().GetBookStructure("Guardata"))
+        Install(New CLS_ObservacionesPedimento_BAL().GetBookStructure("Guardata"))
+        Install(New CLS_IdentificadoresNivelPartida_BAL().GetBookStructure("Guardata"))
+        Dim dir2 As String = Directory.CreateDirectory(Path.Combine(dir, "otros")).FullName
+        For Each f In {"pedimentos_508.asc", "pedimentos_511.asc", "pedimentos_554.asc"}
+            File.Copy(Path.Combine("data", "diot", f), Path.Combine(dir2, f))
+        Next
+        For i As Integer = 1 To 2
+            m_Events.Clear()
+            bal.LoadFiles(dir2)
+            bal.ImportFiles(m_Events.Single(Function(e) e.StepCustom = "UPDATEFILES").TableValue)
+        Next
+        Assert.Equal({1, 1, 1}, {Count("gAduana_CuentasAduanerasGarantiaPedimento"), Count("gAduana_ObservacionesPedimento"), Count("gAduana_IdentificadoresNivelPartida")})
     End Sub
     <Fact>
     Public Sub DiotReportsReadTheMonthsInvoicesAndPayments()

@@ -766,7 +766,7 @@ Namespace BusinessLayer.DIOT
                         Dim CasosPedimentosBAL As New CLS_CasosPedimento_BAL
                         Return CasosPedimentosBAL.GetTemplateFieldCollection()
                     Case E_TipoImportar.Cuentas_aduaneras_de_garantia
-                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantia_BAL
+                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantiaPedimento_BAL
                         Return CuentasAduaneras_BAL.GetTemplateFieldCollection()
                     Case E_TipoImportar.Tasas
                         Dim TasasPedimentos_BAL As New CLS_TasasPedimento_BAL
@@ -861,7 +861,7 @@ Namespace BusinessLayer.DIOT
                         Dim CasosPedimentosBAL As New CLS_CasosPedimento_BAL
                         Return CasosPedimentosBAL.GetEntityObject(row)
                     Case E_TipoImportar.Cuentas_aduaneras_de_garantia
-                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantia_BAL
+                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantiaPedimento_BAL
                         Return CuentasAduaneras_BAL.GetEntityObject(row)
                     Case E_TipoImportar.Tasas
                         Dim TasasPedimentos_BAL As New CLS_TasasPedimento_BAL
@@ -983,7 +983,7 @@ Namespace BusinessLayer.DIOT
                         BookName = MaestraDal.GetHeaderTableName("gAduana_Permisos")
                         DIOTDAL.DeleteByClave(BookName, row)
                     Case E_TipoImportar.Identificadores_del_nivel_partida
-                        BookName = MaestraDal.GetHeaderTableName("gAduana_ObservacionesPedimento")
+                        BookName = MaestraDal.GetHeaderTableName("gAduana_IdentificadoresNivelPartida")
                         DIOTDAL.DeleteByClave(BookName, row)
                     Case E_TipoImportar.Cuentas_aduaneras_de_garantia_nivel_partida
                         BookName = MaestraDal.GetHeaderTableName("gAduana_CuentasAduanerasGarantia")
@@ -1047,7 +1047,7 @@ Namespace BusinessLayer.DIOT
                         Dim CasosPedimentosBAL As New CLS_CasosPedimento_BAL
                         Return CasosPedimentosBAL.Save(getEntityObject(type, row))
                     Case E_TipoImportar.Cuentas_aduaneras_de_garantia
-                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantia_BAL
+                        Dim CuentasAduaneras_BAL As New CLS_CuentasAduanerasGarantiaPedimento_BAL
                         Return CuentasAduaneras_BAL.Save(getEntityObject(type, row))
                     Case E_TipoImportar.Tasas
                         Dim TasasPedimentos_BAL As New CLS_TasasPedimento_BAL
