@@ -81,6 +81,9 @@ Public Class ImportersTests
                       $"{received(0).Version} {received(0).Folio} {received(0).Origen} {received(0).TipoDeCambio.ToString(Globalization.CultureInfo.InvariantCulture)} {received(0).Cancelado} {received(0).PeriodicidadPago} {received(0).RFCEmisor}"})
         Dim bad As DataRow = ViewRow("PERIODICIDAD_PAGO XML_VALUE", "4.0", "I", "8", "B", "U", "Proveedores", DBNull.Value, "", "", "", "", DBNull.Value, "", "", "MXN", "1", "abc", "0", "0", "0", "", "", "", "")
         Assert.Null(bal.ImportRowFromView(bad, CLS_ImportTHFromView_Info.Vistas.Recibidos))
+        Dim nomina As DataRow = ViewRow("PERIODICIDAD_NOMINA XML_CADENA", "3.3", "N", "9", "N", "22222222-3333-4444-8555-666666666601", "Recibos de Nómina", "2019-03-15 10:31:02", "Comercializadora Ejemplo SA de CV",
+            "Empleado Uno", "AAA010101AAA", "PEPJ800101AB1", "2019-03-15 10:30:00", "99", "PUE", "MXN", "1", "4500", "0", "4500", "0", "001", "O", "04", "<nomina/>")
+        Assert.Equal("04 <nomina/>", String.Join(" ", bal.ImportRowFromView(nomina, CLS_ImportTHFromView_Info.Vistas.Recibos).Select(Function(r) $"{r.PeriodicidadPago} {r.XML}")))
     End Sub
 
     <Fact>

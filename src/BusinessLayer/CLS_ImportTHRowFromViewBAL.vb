@@ -210,7 +210,7 @@ Namespace BusinessLayer
                                 Exit Select
                             Case Else
                                 If Not IsDBNull(RowFromView("PERIODICIDAD_NOMINA")) Then
-                                    row.PeriodicidadPago = CType(RowFromView("PERIODICIDAD_PAGO"), String)
+                                    row.PeriodicidadPago = CType(RowFromView("PERIODICIDAD_NOMINA"), String)
                                 Else
                                     row.PeriodicidadPago = ""
                                 End If
@@ -391,7 +391,7 @@ Namespace BusinessLayer
                                     Exit Select
                                 Case Else
                                     If Not IsDBNull(RowFromView("PERIODICIDAD_NOMINA")) Then
-                                        .PeriodicidadPago = CType(RowFromView("PERIODICIDAD_PAGO"), String)
+                                        .PeriodicidadPago = CType(RowFromView("PERIODICIDAD_NOMINA"), String)
                                     Else
                                         .PeriodicidadPago = ""
                                     End If

@@ -706,18 +706,19 @@ Namespace DataLayer
                         Campos = Campos & String.Format(" WHEN MONTH (CONVERT(VARCHAR(19),V.[{0}], 120))=12 THEN 'Diciembre' ", FechatoAnalizar)
                         Campos = Campos & " END,"
                     ElseIf r("Destination_Field").ToString = FN.AgrupacionId Then
+                        dr = dt.Select(String.Format("Destination_Field='{0}'", FN.Origen))
                         Campos = Campos & String.Format(" (SELECT TOP 1 NUM_DOC from {1} WHERE ORIGEN=CASE ", FN.AgrupacionId, TablaAgrupacion)
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'PROVEEDOR' THEN 'Proveedores' ", SqlIdent(r("Origin_Field")))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'CLIENTE'   THEN 'Clientes' ", SqlIdent(r("Origin_Field")))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'ACREEDOR'  THEN 'Proveedores' ", SqlIdent(r("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'PROVEEDOR' THEN 'Proveedores' ", SqlIdent(dr(0)("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'CLIENTE'   THEN 'Clientes' ", SqlIdent(dr(0)("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'ACREEDOR'  THEN 'Proveedores' ", SqlIdent(dr(0)("Origin_Field")))
                         Campos = Campos & String.Format(" END {0}", vbNewLine)
                         Campos = Campos & String.Format(" AND TipoComprobante=CASE ")
 
                         dr = dt.Select(String.Format("Destination_Field='{0}'", FN.TipoComprobante))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'I' THEN 'ingreso' ", SqlIdent(r("Origin_Field")))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'E' THEN 'egreso' ", SqlIdent(r("Origin_Field")))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'P' THEN 'pago' ", SqlIdent(r("Origin_Field")))
-                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'T' THEN 'traslado' ", SqlIdent(r("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'I' THEN 'ingreso' ", SqlIdent(dr(0)("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'E' THEN 'egreso' ", SqlIdent(dr(0)("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'P' THEN 'pago' ", SqlIdent(dr(0)("Origin_Field")))
+                        Campos = Campos & String.Format("	WHEN V.[{0}] = 'T' THEN 'traslado' ", SqlIdent(dr(0)("Origin_Field")))
 
                         Campos = Campos & String.Format(" END AND Nombre ='Sin clasificar'),")
                     ElseIf r("Destination_Field").ToString = FN.Cancelado Then
@@ -985,7 +986,7 @@ Namespace DataLayer
                 If Campos.Contains(FN.AgrupacionId) = False Then
                     Campos = Campos & "[" & FN.AgrupacionId & "],"
                 End If
-                If Campos.Contains(FN.Cancelado) = False Then
+                If Campos.Contains("[" & FN.Cancelado & "]") = False Then
                     Campos = Campos & "[" & FN.Cancelado & "],"
                 End If
                 ' Removes the trailing comma. With no columns at all, Mid receives length -1 and

@@ -166,7 +166,7 @@ Namespace BusinessLayer.Importacion
             ' '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ' 1. Convertimos Archivos a DataSet                                                                                      '
             ' 2. Se obtiene el listado de los UUIDs existentes en la tabla gMaestra(Xmls Results)                                    '
-            ' 3. Si OverWrite = True: se eliminan Archivos existentes en la Table gMaestra(XMLSAT)                                   '
+            ' 3. Si OverWrite = True: se eliminan Archivos existentes en la Table gMaestra(Xml)                                      '
             ' 4. Campos Homologados: CVE_BLOQ y FHA_ALTA                                                                            '
             ' 5. Se remueven los Xml del DataSet que se va a Inportar a Table gMaestra para no afectar FolioOnly                     '
             ' 5. Se actualiza el NUM_DOC en gMaestra, de los UUIDs repetidos en Tablas Maestras de los DataSet para ser sobre escritos('
@@ -331,7 +331,7 @@ Namespace BusinessLayer.Importacion
                     _storage.DeleteDocument(New Filter() With {
                         .BookId = _gMaestraBookId,
                         .BookSection = "E",
-                        .FieldName = "XMLSAT",
+                        .FieldName = "Xml",
                         .DocumentId = Convert.ToInt32(row("NUM_DOC").ToString()),
                         .ProjectId = EVRERA.GLOBAL.CONFIG.ProjectCode
                     })
