@@ -70,6 +70,7 @@ Public Class DiotTests
         Assert.Equal(0, Count("gAduana_Facturas"))
         Assert.Contains(m_Events, Function(e) e.StepCustom = "UPDATEROW" AndAlso e.MssgGral = "Registro: 4 - Error: LoadDataFiles: Index was outside the bounds of the array.")
         Assert.Equal("FINISHED", m_Events.Last.StepCustom)
+        Assert.Equal({dir}, Directory.GetDirectories(Path.GetDirectoryName(dir), Path.GetFileName(dir) & "*"))
 
         Assert.True(bal.GetOrCreateReportPedimentosPartidas() > 0)
         Dim partidas As DataTable = bal.GetReportePartidasPedimentos(2024, 3, "1")

@@ -660,7 +660,7 @@ Namespace BusinessLayer.DIOT
                     counter = 1
                     For Each itm As FileInfo In filesZip
                         Dim zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(itm.FullName)
-                        Dim carpeta = String.Format("{0}\{1}", itm.DirectoryName, itm.Name.Replace(".ZIP", "").Replace(".zip", ""))
+                        Dim carpeta = Path.Combine(itm.DirectoryName, itm.Name.Replace(".ZIP", "").Replace(".zip", ""))
                         ' An earlier extraction of the same zip is removed first, so stale files
                         ' from it are not listed again.
                         If Directory.Exists(carpeta) Then
