@@ -82,40 +82,37 @@ Public Class DiotTests
     End Sub
     <Fact>
     Public Sub DiotReportsReadTheMonthsInvoicesAndPayments()
-        Install(New CLS_gMaestraBAL().GetBookStructure("Guardata"))
-        Book("gComprobanteENC", "IdgMaestra:NUMERO")
-        Book("ComplementosPagosPago", "FechaPago:FECHA", "FormaDePagoP:TEXTO", "MonedaP:TEXTO", "Monto:NUMERO", "ComprobanteId:NUMERO")
-        Book("ComplementosPagosDoctoRelacionado", "IdDocumento:TEXTO", "ImpPagado:NUMERO", "OperacionId:NUMERO")
-        Dim a As Integer = Add("gMaestra", "UUID", "A1B2C3D4-0000-4000-8000-000000000001", "RFCEmisor", "PNA010101AB1", "RazonSocialEmisor", "PROVEEDOR NACIONAL", "TipoComprobante", "I",
+        Dim pagosBal As New CLS_ComplementosPagosBAL
+        For Each s In {New CLS_gMaestraBAL().GetBookStructure("Guardata"), New CLS_gComprobanteBAL().GetBookStructure("Guardata"), pagosBal.GetBookStructure2("Guardata"), pagosBal.GetBookStructure3("Guardata")}
+            Install(s)
+        Next
+        Add("gMaestra", "UUID", "A1B2C3D4-0000-4000-8000-000000000001", "RFCEmisor", "PNA010101AB1", "RazonSocialEmisor", "PROVEEDOR NACIONAL", "Origen", "Proveedores", "TipoComprobante", "ingreso",
             "FechaFacturacion", #3/5/2024#, "Subtotal", 1000, "Iva", 160, "Total", 1160, "MetodoDePago", "PPD", "FormaDePago", "99")
-        Add("gMaestra", "UUID", "A1B2C3D4-0000-4000-8000-000000000002", "RFCEmisor", "XEXX010101000", "RazonSocialEmisor", "ACME TECHNOLOGY INC", "TipoComprobante", "I",
+        Add("gMaestra", "UUID", "A1B2C3D4-0000-4000-8000-000000000002", "RFCEmisor", "XEXX010101000", "RazonSocialEmisor", "ACME TECHNOLOGY INC", "Origen", "Proveedores", "TipoComprobante", "ingreso",
             "FechaFacturacion", #3/10/2024#, "Subtotal", 500, "Iva", 0, "Total", 500, "MetodoDePago", "PUE", "FormaDePago", "03")
-        For Each p In {New With {.Dia = 20, .Monto = 580}, New With {.Dia = 25, .Monto = 290}}
-            Dim m As Integer = Add("gMaestra", "UUID", Guid.NewGuid.ToString, "RFCEmisor", "PNA010101AB1", "TipoComprobante", "P", "FechaFacturacion", New Date(2024, 3, p.Dia))
-            Dim pago As Integer = Add("ComplementosPagosPago", "ComprobanteId", Add("gComprobanteENC", "IdgMaestra", m), "FechaPago", New Date(2024, 3, p.Dia), "FormaDePagoP", "03", "MonedaP", "MXN", "Monto", p.Monto)
+        For Each p In {New With {.Dia = 20, .Monto = "580"}, New With {.Dia = 25, .Monto = "290"}}
+            Dim m As Integer = Add("gMaestra", "UUID", Guid.NewGuid.ToString, "RFCEmisor", "PNA010101AB1", "Origen", "Proveedores", "TipoComprobante", "pago", "FechaFacturacion", New Date(2024, 3, p.Dia))
+            Dim pago As Integer = Add("ComplementosPagosPago", "ComprobanteId", CStr(Add("gComprobanteENC", "IdgMaestra", m)), "FechaPago", New Date(2024, 3, p.Dia), "FormaDePagoP", "03", "MonedaP", "MXN", "Monto", p.Monto)
             Add("ComplementosPagosDoctoRelacionado", "IdDocumento", "A1B2C3D4-0000-4000-8000-000000000001", "ImpPagado", p.Monto, "OperacionId", pago)
         Next
-        Dim Table As String = New CLS_MAESTRA().GetHeaderTableName("gMaestra")
         Dim Reports As New CLS_ReportBAL
-        For Each r In {"Guardata_DIOT", "Reporte_DIOT"}
-            Reports.Save(New CLS_ReportInfo With {.Name = r, .ReportType = CLS_ReportInfo.eReportType.Consulta, .SQLStatement = "SELECT RFCEmisor, SUM(Subtotal) AS Base, SUM(Iva) AS Iva FROM " & Table &
-                " WHERE NUM_DOC > 0 AND TipoComprobante = 'I' AND YEAR(FechaFacturacion) = @ANIO AND MONTH(FechaFacturacion) = @MES GROUP BY RFCEmisor ORDER BY RFCEmisor"}, New List(Of CLS_ReportQuestionInfo))
-        Next
         Dim bal As CLS_DIOT_BAL = NewBal()
 
-        Assert.True(bal.GetPayments() > 0)
-        Assert.True(bal.GetFacturasDIOT() > 0)
-        Assert.True(Reports.GetId("Pagos_DIOT") > 0 AndAlso Reports.GetId("Facturas_DIOT") > 0)
+        Dim ids As Integer() = {bal.GetPayments(), bal.GetFacturasDIOT(), bal.GetOrCreateReportDIOT(), bal.GetOrCreateReporteDIOT()}
+        Assert.Equal(ids, {"Pagos_DIOT", "Facturas_DIOT", "Guardata_DIOT", "Reporte_DIOT"}.Select(Function(n) Reports.GetId(n)))
+        Assert.Equal(ids, {bal.GetPayments(), bal.GetFacturasDIOT(), bal.GetOrCreateReportDIOT(), bal.GetOrCreateReporteDIOT()})
         Dim pagos As DataTable = bal.GetPagos(2024, 3, "Guardata")
         Assert.Equal({580.0, 290.0}, pagos.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("ImpPagado"))).ToArray)
         Assert.Equal(0, bal.GetPagos(2024, 4, "Guardata").Rows.Count)
-        Dim facturas As DataTable = bal.GetFacturas(2024, 3, "Guardata")
-        Assert.Equal({"PARCIAL", "PAGADO"}, facturas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Pagado"))).ToArray)
+        Dim facturas As DataTable = bal.GetFacturas(2024, 3, "Guardata")   ' ImpPagado is text in the payments book
+        Assert.Equal({"PARCIAL/870", "PAGADO/500"}, facturas.Rows.Cast(Of DataRow).Select(Function(r) $"{r("Pagado")}/{CDbl(r("ImportePagado"))}").ToArray)
         bal.ValidadorFacturas(facturas)
         Assert.Equal({"1", "0"}, facturas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("HasError"))).ToArray)
         Assert.Equal("Pagado parcialmente, ", facturas.Rows(0)("Mensaje"))
-        Assert.Equal({"PNA010101AB1", "XEXX010101000"}, bal.GetDIOT(2024, 3).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("RFCEmisor"))).ToArray)
-        Assert.Equal(160.0, CDbl(bal.GetReporteDIOT(2024, 3).Rows(0)("Iva")))
+        ' Paid in March: 870 of the PPD invoice (1000 + 160 over 1160) and the whole PUE one.
+        Assert.Equal({"04/85/PNA010101AB1/750/120", "05/85/XEXX010101000/500/0"}, bal.GetDIOT(2024, 3).Rows.Cast(Of DataRow).Select(Function(r) $"{r("TipoTercero")}/{r("TipoOperacion")}/{r("RFCEmisor")}/{CDbl(r("Base"))}/{CDbl(r("Iva"))}").ToArray)
+        Assert.Equal({"PNA010101AB1/580/500/80", "PNA010101AB1/290/250/40", "XEXX010101000/500/500/0"}, bal.GetReporteDIOT(2024, 3).Rows.Cast(Of DataRow).Select(Function(r) $"{r("RFCEmisor")}/{CDbl(r("Pagado"))}/{CDbl(r("Base"))}/{CDbl(r("Iva"))}").ToArray)
+        Assert.Equal(0, bal.GetDIOT(2024, 4).Rows.Count)
         Assert.Equal("US", bal.GetCountryCode("USA"))
         Assert.Equal("", bal.GetCountryCode("ZZZ"))
     End Sub

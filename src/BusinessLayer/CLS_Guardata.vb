@@ -803,6 +803,8 @@ Public Class CLS_Guardata
         DIOT_BAL.GetFacturasDIOT()
         DIOT_BAL.GetPayments()
         DIOT_BAL.GetOrCreateReportPedimentosPartidas()
+        DIOT_BAL.GetOrCreateReportDIOT()
+        DIOT_BAL.GetOrCreateReporteDIOT()
 
     End Sub
 

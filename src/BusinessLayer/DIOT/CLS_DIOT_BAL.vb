@@ -324,6 +324,56 @@ Namespace BusinessLayer.DIOT
         End Function
 
         ''' <summary>
+        ''' Creates or refreshes the "Guardata_DIOT" query report (per supplier, the base and VAT paid
+        ''' in the month) the way GetFacturasDIOT does, and returns its Id.
+        ''' </summary>
+        Public Function GetOrCreateReportDIOT() As Integer
+            Try
+                Return SaveReportDIOT(CLS_DIOT_DAL.ReportDIOT, My.Resources.scr_GuardataDIOT, "Reporte DIOT por proveedor")
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetOrCreateReportDIOT: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The same for "Reporte_DIOT": each invoice paid in the month, with its supplier's DIOT keys.
+        ''' </summary>
+        Public Function GetOrCreateReporteDIOT() As Integer
+            Try
+                Return SaveReportDIOT(CLS_DIOT_DAL.ReporteDIOT, My.Resources.scr_ReporteDIOT, "Reporte de pagos DIOT por proveedor")
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetOrCreateReporteDIOT: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function SaveReportDIOT(ByVal Name As String, ByVal SQLStatement As String, ByVal Description As String) As Integer
+            Dim objMaestra As New CLS_MAESTRA
+            Dim gMaestra As String = objMaestra.GetHeaderTableName("gMaestra")
+            If String.IsNullOrEmpty(gMaestra) Then Return 0
+            SQLStatement = SQLStatement.Replace("<GMAESTRA>", gMaestra)
+            SQLStatement = SQLStatement.Replace("<COMPLEMENTOSPAGOSDOCTORELACIONADO>", objMaestra.GetHeaderTableName("ComplementosPagosDoctoRelacionado"))
+            SQLStatement = SQLStatement.Replace("<COMPLEMENTOSPAGOSPAGO>", objMaestra.GetHeaderTableName("ComplementosPagosPago"))
+
+            Dim bllReport As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
+            Dim ReportInfoREP As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo = bllReport.GetReport(Name)
+            If ReportInfoREP Is Nothing OrElse ReportInfoREP.Id <= 0 Then
+                ReportInfoREP = New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo With {.ActualizarPorChk = True}
+            End If
+            If Not ReportInfoREP.ActualizarPorChk Then Return ReportInfoREP.Id
+
+            With ReportInfoREP
+                .SQLStatement = SQLStatement
+                .Name = Name
+                .ReportType = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportInfo.eReportType.Consulta
+                .Description = Description
+            End With
+            Dim HelpBLL As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_HELP
+            Return bllReport.Save(ReportInfoREP, New List(Of LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportQuestionInfo) From {
+                New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportQuestionInfo With {.FilterName = "@ANIO", .FilterPrompt = "Año", .HelpId = HelpBLL.GetHelpId("AYUDA-Anios-"), .FieldType = "NUMERO", .CompareOperator = "=", .Obligatorio = True},
+                New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_ReportQuestionInfo With {.FilterName = "@MES", .FilterPrompt = "Mes", .HelpId = HelpBLL.GetHelpId("AYUDA-Meses-"), .FieldType = "NUMERO", .CompareOperator = "=", .Obligatorio = True}})
+        End Function
+
+        ''' <summary>
         ''' Looks up any object with this name in sysobjects, regardless of type; doubling quotes
         ''' keeps the name inside the literal. The query returns 1 or 0, which is converted to
         ''' Boolean.

@@ -740,6 +740,18 @@ Namespace My.Resources
             End Get
         End Property
         
+        Friend ReadOnly Property scr_GuardataDIOT() As String
+            Get
+                Return ResourceManager.GetString("scr_GuardataDIOT", resourceCulture)
+            End Get
+        End Property
+        
+        Friend ReadOnly Property scr_ReporteDIOT() As String
+            Get
+                Return ResourceManager.GetString("scr_ReporteDIOT", resourceCulture)
+            End Get
+        End Property
+        
         Friend ReadOnly Property scr_Guardata_ResumenMensual() As String
             Get
                 Return ResourceManager.GetString("scr_Guardata_ResumenMensual", resourceCulture)
