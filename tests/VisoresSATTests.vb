@@ -1,6 +1,8 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.InternalBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
@@ -13,8 +15,8 @@ Public Class VisoresSATTests
         Call New CLS_Book With {.ConnectionString = m_Conn}.CreateBook(Structure_)
     End Sub
 
-    Private Shared Function Visor(Direccion As String, Tipo As String, Ejercicio As Integer) As CLS_VisoresSATInfo
-        Return New CLS_VisoresSATInfo With {.FacturaDireccion = Direccion, .CFDITipo = Tipo, .Regimen = "Todos", .MetodoDePago = "PUE", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = Ejercicio, .Periodo = "Enero"}
+    Private Shared Function Visor(Direccion As String, Tipo As String, Ejercicio As Integer, Optional Periodo As String = "Enero", Optional Total As Double = 0) As CLS_VisoresSATInfo
+        Return New CLS_VisoresSATInfo With {.FacturaDireccion = Direccion, .CFDITipo = Tipo, .Regimen = "Todos", .MetodoDePago = "PUE", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = Ejercicio, .Periodo = Periodo, .Total = Total}
     End Function
 
     <Fact>
@@ -93,6 +95,17 @@ Public Class VisoresSATTests
         Assert.Equal(varId, bal.SetVarEnvLastUpdate(#2024-04-01#))
         Assert.Equal(#2024-04-01#, bal.GetVarEnvLastUpdate)
     End Sub
+
+    ''' <summary>Runs a saved report the way the viewers' data layer does, with NAME=value parameters.</summary>
+    Private Shared Function Run(Report As String, ParamArray Params() As String) As DataTable
+        Dim host As New CLS_ReportBAL
+        Return host.GetReportTableFromStoredProcedure(host.GetReport(Report), New Hashtable(Params.ToDictionary(Function(p) p.Split("="c)(0), Function(p) p.Split("="c)(1))))
+    End Function
+
+    Private Shared Function Rows(t As DataTable, ParamArray Cols() As String) As String()
+        Return t.Rows.Cast(Of DataRow).Select(Function(r) String.Join("/", Cols.Select(Function(c) If(TypeOf r(c) Is Double, CDbl(r(c)).ToString("0.##"), r(c).ToString)))).ToArray
+    End Function
+
     <Fact>
     Public Sub SavedReportsAreRegisteredOnceAndRun()
         Dim rpt As New CLS_ReportsBAL, host As New CLS_ReportBAL
@@ -100,6 +113,11 @@ Public Class VisoresSATTests
             CLS_ReportsBAL.ReportDashboardVisorDetail, CLS_ReportsBAL.ReportDashboardVisorGeneralVersus, CLS_ReportsBAL.ReportDashboardVisorGeneralSATLastUpdate, CLS_ReportsBAL.ReportDashboardVisoresSATMaster,
             CLS_ReportsBAL.ReportDashboardVisoresSATVersus, CLS_ReportsBAL.ReportDashboardVisoresSATDetail, CLS_ReportsBAL.ReportDashboardVisoresSATMonitor, CLS_ReportsBAL.ReportDashboardVisoresSATLastUpdate,
             CLS_ReportsBAL.ReportDashboardVisoresSATRegimenesAplicables, CLS_ReportsBAL.ReportDashboardVisoresSATCGenerateRFCRegimenes}
+        Dim visores As New CLS_VisoresSATBAL, data As New CLS_VisoresSATDataBAL, maestra As New CLS_gMaestraBAL
+        For Each s In {maestra.GetBookStructure("Guardata"), visores.GetBookStructure("Guardata"), data.GetBookStructure("Guardata"), New CLS_VisorPortalSATBAL().GetBookStructure("Guardata")}
+            Install(s)
+        Next
+        maestra.VerifyDefaultFunctions()
         rpt.GetOrCreateGroupReportsDashboardVisorSAT() : rpt.CreateGroupReportsDashboardVisoresSAT()
         Dim ids As Integer() = names.Select(Function(n) host.GetId(n)).ToArray
         Assert.DoesNotContain(0, ids)
@@ -109,12 +127,29 @@ Public Class VisoresSATTests
         Assert.Equal({"usp_RPT_RPT_VISOR_SAT_COMMON", "(v1.0.0) Reporte para el dashboard de VisorVersus (SAT vs Auditanet / Guardata) & VisorSAT"}, {master.StoredProcedure, master.Description})
         Assert.Equal(0, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM VISORESSAT_RFC_REGIMEN", m_Conn)))
 
-        Dim visores As New CLS_VisoresSATBAL
-        Install(visores.GetBookStructure("Guardata"))
-        visores.Save(Visor("Emitidas", "Ingreso", 2023)) : visores.Save(Visor("Recibidas", "Ingreso", 2023)) : visores.Save(Visor("Emitidas", "Ingreso", 2025))
-        Dim versus = visores.GetEntityObjectsVersusVisoresSAT(2022, 2024, CLS_VisoresSATInfo.OrigenSATEnum.Clientes, CLS_VisoresSATInfo.CFDITipoEnum.Ingreso)
-        Assert.Equal({"Emitidas", "2023"}, {versus.Single.FacturaDireccion, CStr(versus.Single.Ejercicio)})
-        Assert.Equal(2, visores.GetSimpleDatatableMonitorOfVisoresSAT(2022, 2024).Rows.Count)
+        ' The module's CFDI of April and May (one cancelled, one 3.3) and the SAT viewers of the same months.
+        For Each c In {"E1|Clientes|2024-04-03|1160|0|4.0", "E2|Clientes|2024-04-20|580|1|4.0", "E3|Clientes|2024-05-10|2320|0|3.3", "R1|Proveedores|2024-04-11|928|0|4.0", "R2|Proveedores|2024-05-15|1740|0|4.0"}.Select(Function(x) x.Split("|"c))
+            Functions.InsertinBook("gMaestra", New List(Of CLS_FieldValues) From {New CLS_FieldValues("UUID", c(0)), New CLS_FieldValues("Origen", c(1)), New CLS_FieldValues("TipoComprobante", "ingreso"),
+                New CLS_FieldValues("FechaFacturacion", CDate(c(2))), New CLS_FieldValues("Subtotal", CDbl(c(3)) / 1.16), New CLS_FieldValues("Iva", CDbl(c(3)) / 1.16 * 0.16), New CLS_FieldValues("Total", CDbl(c(3))), New CLS_FieldValues("Cancelado", CInt(c(4))), New CLS_FieldValues("Version", c(5))})
+        Next
+        For Each v In {Visor("Emitidas", "Ingreso", 2024, "Abril", 1160), Visor("Emitidas", "Ingreso", 2024, "Mayo", 2400), Visor("Recibidas", "Ingreso", 2024, "Abril", 928), Visor("Recibidas", "Ingreso", 2024, "Mayo", 1740), Visor("Emitidas", "Ingreso", 2025, "Enero", 1)}
+            visores.Save(v)
+        Next
+        For Each r In {"Emitidas|Todos", "Emitidas|General de Ley Personas Morales", "Recibidas|Todos"}.Select(Function(x) x.Split("|"c))
+            data.Save(New CLS_VisoresSATDataInfo With {.FacturaDireccion = r(0), .CFDITipo = "Ingreso", .Regimen = r(1), .MetodoDePago = "PUE", .ConLeyendaFiscalPODEBI = "No", .Ejercicio = 2024, .VisorTipo = "REGGENERAL"})
+        Next
+        Dim Period As String() = {"ORIGEN=Clientes", "TIPO_CFDI=Ingreso", "REGIMEN=Todos", "FECHA_INICIO=2024-04-01", "FECHA_FINAL=2024-05-31", "MODULO=Guardata"}
+        Assert.Equal({"E1/1/1160", "E2/0/0", "E3/1/2320"}, Rows(Run(CLS_ReportsBAL.ReportDashboardVisoresSATMaster, Period.Concat({"ES_RESUMIDO=0"}).ToArray), "UUID", "VIGENTES", "TOTAL"))
+        Assert.Equal({"4/1/1/1160", "5/1/0/2320"}, Rows(Run(CLS_ReportsBAL.ReportDashboardVisoresSATMaster, Period.Concat({"ES_RESUMIDO=1"}).ToArray), "MES", "VIGENTES", "CANCELADAS", "TOTAL"))
+        Period(2) = "REGIMEN=Sin regimen CFDI v 3.3"
+        Assert.Equal({"5/2320"}, Rows(Run(CLS_ReportsBAL.ReportDashboardVisoresSATMaster, Period.Concat({"ES_RESUMIDO=1"}).ToArray), "MES", "TOTAL"))
+        Assert.Equal({"R2/1740"}, Rows(Run(CLS_ReportsBAL.ReportDashboardVisoresSATDetail, "FACTURA_DIRECCION=Recibidas", "TIPO_CFDI=Ingreso", "REGIMEN=Todos", "ANIO=2024", "MES=Mayo", "MODULO=Guardata"), "UUID", "TOTAL"))
+        ' The versus sets the module's total beside the SAT's for each month; the monitor tells which viewers match.
+        Assert.Equal({"Abril/1160/1160/0", "Mayo/2400/2320/80"}, Rows(visores.GetSimpleDatatableVersusVisoresSAT(2024, 2024, CLS_VisoresSATInfo.OrigenSATEnum.Clientes, CLS_VisoresSATInfo.CFDITipoEnum.Ingreso), "PERIODO", "TOTAL", "MODULO_TOTAL", "DIFERENCIA_TOTAL"))
+        Assert.Equal({"Abril", "Mayo"}, visores.GetEntityObjectsVersusVisoresSAT(2024, 2024, CLS_VisoresSATInfo.OrigenSATEnum.Proveedores, CLS_VisoresSATInfo.CFDITipoEnum.Ingreso).Select(Function(v) v.Periodo))
+        Assert.Equal({"Emitidas/3560/3480/Descuadrado", "Recibidas/2668/2668/Cuadrado"}, Rows(visores.GetSimpleDatatableMonitorOfVisoresSAT(2022, 2024), "FACTURA_DIRECCION", "SAT_TOTAL", "MODULO_TOTAL", "ESTATUS"))
+        Assert.Equal({"4/1/1160", "5/1/2320"}, Rows(Run(CLS_ReportsBAL.ReportDashboardVisorSAT, "TIPO=Ingreso", "ORIGEN=Clientes", "FHA_INIT=2024-04-01", "FHA_END=2024-05-31", "MODULO=2"), "MES", "VIGENTES", "TOTAL_MONETARIO"))
+        Assert.Equal({"Emitidas/Ingreso/General de Ley Personas Morales/1", "Emitidas/Ingreso/Todos/2", "Recibidas/Ingreso/Todos/1"}, Rows(data.GetRegimenesAplicables(), "FACTURA_DIRECCION", "CFDI_TIPO", "REGIMEN", "REGIMEN_INDEX"))
     End Sub
 
     <Fact>

@@ -22,6 +22,8 @@ Public Class CLS_ReportsDAL
     ''' </summary>
     Public Function GetOrCreateReport(reportName As String, reportData As String, reportQuestions As List(Of CLS_ReportQuestionInfo), Optional reportDescription As String = "") As Integer
         Try
+            ' A report over the module's CFDI names the gMaestra book as <GMAESTRA>: its table here.
+            reportData = reportData.Replace("<GMAESTRA>", New CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA().GetHeaderTableName(EntityObjects.CLS_gMaestraInfo.BookName))
             Dim IdReport As Integer = 0
             Dim reportBAL = New CLS_ReportBAL()
             Dim reportInfo = reportBAL.GetReport(reportName)

@@ -1,0 +1,10 @@
+--VERSION: !v1.0.0
+-- {1}: totales por mes de los CFDI del modulo (gMaestra) del origen, tipo y fechas pedidos, con las columnas del portal SAT (resumen de {0})
+SELECT YEAR(M.FechaFacturacion) AS EJERCICIO, MONTH(M.FechaFacturacion) AS MES, SUBSTRING(dbo.FN_GETMONTH_NUMNAME(CAST(MONTH(M.FechaFacturacion) AS NVARCHAR(2))), 4, 20) AS PERIODO,
+ SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN 1 ELSE 0 END) AS VIGENTES, SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN 0 ELSE 1 END) AS CANCELADOS, COUNT(*) AS TOTAL,
+ SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN ISNULL(M.Subtotal, 0) ELSE 0 END) AS SUBTOTAL, SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN ISNULL(M.Descuento, 0) ELSE 0 END) AS DESCUENTO,
+ SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN ISNULL(M.Iva, 0) ELSE 0 END) AS TRAS_IVA, SUM(CASE WHEN ISNULL(M.Cancelado, 0) = 0 THEN ISNULL(M.Total, 0) ELSE 0 END) AS TOTAL_MONETARIO
+FROM <GMAESTRA> M
+WHERE M.NUM_DOC > 0 AND M.Origen = @ORIGEN AND M.TipoComprobante = @TIPO AND CAST(M.FechaFacturacion AS DATE) BETWEEN CAST(@FHA_INIT AS DATE) AND CAST(@FHA_END AS DATE)
+GROUP BY YEAR(M.FechaFacturacion), MONTH(M.FechaFacturacion)
+ORDER BY EJERCICIO, MES
