@@ -173,7 +173,12 @@ CREATE OR REPLACE VIEW tsql_info.routines AS SELECT 'dbo'::citext AS specific_sc
             If String.IsNullOrEmpty(sql) Then Return sql
             Dim pm As Match = Regex.Match(sql, "^\s*(?<k>create|alter|exec(ute)?)\s+(?<p>proc(edure)?\s+)?(\[?dbo\]?\.)?\[?(?<n>\w+)", RX)
             If pm.Success AndAlso pm.Groups("k").Value.ToLowerInvariant.StartsWith("exec") Then Return $"SELECT tsql_exec('{pm.Groups("n").Value}')"
-            If pm.Success AndAlso pm.Groups("p").Success Then Return If(pm.Groups("k").Value.ToLowerInvariant = "create", "INSERT INTO tsql_procs (name, definition) VALUES ", "UPDATE tsql_procs SET (name, definition) = ") & $"('{pm.Groups("n").Value}', $tsqlproc${sql}$tsqlproc$)" & If(pm.Groups("k").Value.ToLowerInvariant = "create", "", $" WHERE name = '{pm.Groups("n").Value}'")
+            If pm.Success AndAlso pm.Groups("p").Success Then
+                ' A procedure whose body is one SELECT is kept with that body and its @parameters, so that an EXEC of it runs (see ExpandExec).
+                Dim pb As Match = Regex.Match(sql.Substring(pm.Index + pm.Length), "^\]?(?<ps>[^;]*?)\bas\s+(?<b>(select|with)\b(?![\s\S]*\b(declare|begin|exec|execute)\b)[\s\S]*)$", RX)
+                Dim body As String = If(pb.Success, $"$tsqlproc${pb.Groups("b").Value}$tsqlproc$, '{String.Join(",", Regex.Matches(pb.Groups("ps").Value, "@(\w+)").Cast(Of Match).Select(Function(x) x.Groups(1).Value))}'", "NULL, NULL")
+                Return If(pm.Groups("k").Value.ToLowerInvariant = "create", "INSERT INTO tsql_procs (name, definition, body, params) VALUES ", "UPDATE tsql_procs SET (name, definition, body, params) = ") & $"('{pm.Groups("n").Value}', $tsqlproc${sql}$tsqlproc$, {body})" & If(pm.Groups("k").Value.ToLowerInvariant = "create", "", $" WHERE name = '{pm.Groups("n").Value}'")
+            End If
             Dim lits As New List(Of String)
             Dim s As String = Regex.Replace(sql, "(?<![\w@#$])N(?=')|'(?:[^']|'')*'|--[^\r\n]*|/\*[\s\S]*?\*/",
                 Function(m)

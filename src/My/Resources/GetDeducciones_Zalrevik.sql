@@ -1,0 +1,6 @@
+CREATE FUNCTION dbo.GetDeducciones_Zalrevik(@CLAVENOMINA NVARCHAR(50))
+RETURNS FLOAT
+AS
+BEGIN
+    RETURN (SELECT ISNULL(SUM(ISNULL(R.DeduccionImporte, 0)), 0) FROM <GRECIBOS> R WHERE R.NUM_DOC > 0 AND R.ClaveNomina = @CLAVENOMINA AND R.TipoPercepcion_Deduccion = 'D')
+END
