@@ -1,0 +1,232 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.DIOT
+
+Namespace BusinessLayer.DIOT
+    ''' <summary>
+    ''' The book gAduana_CasosPedimento: Casos del pedimento (507).
+    ''' </summary>
+    Public Class CLS_CasosPedimento_BAL
+        Inherits CLS_Aduana_BAL
+
+        Public Sub New()
+            MyBase.New("gAduana_CasosPedimento", "Casos del pedimento (507)")
+        End Sub
+
+        ''' <summary>
+        ''' The columns of the .asc layout file, one under the other.
+        ''' </summary>
+        Public Overrides Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "Clave"
+                    .FieldName = "Clave"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Patente"
+                    .FieldName = "Patente"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "Pedimento"
+                    .FieldName = "Pedimento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "SeccionAduanera"
+                    .FieldName = "SeccionAduanera"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "ClaveCaso"
+                    .FieldName = "ClaveCaso"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 105
+                    .Description = "IdentificadorCaso"
+                    .FieldName = "IdentificadorCaso"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 6
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 125
+                    .Description = "TipoPedimento"
+                    .FieldName = "TipoPedimento"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 7
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 145
+                    .Description = "ComplementoCaso"
+                    .FieldName = "ComplementoCaso"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 8
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 165
+                    .Description = "FechaValidacionPagoR"
+                    .FieldName = "FechaValidacionPagoR"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 9
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Fills the entity from a row of the layout table; a missing or blank value keeps its default.
+        ''' </summary>
+        Public Function GetEntityObject(ByVal Row As DataRow) As CLS_CasosPedimento_Info
+            Try
+                Dim Info As New CLS_CasosPedimento_Info
+                With Info
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.Clave) Then .Clave = CStr(Row(CLS_CasosPedimento_Info.FieldNames.Clave))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.Patente) Then .Patente = CStr(Row(CLS_CasosPedimento_Info.FieldNames.Patente))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.Pedimento) Then .Pedimento = CStr(Row(CLS_CasosPedimento_Info.FieldNames.Pedimento))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.SeccionAduanera) Then .SeccionAduanera = CStr(Row(CLS_CasosPedimento_Info.FieldNames.SeccionAduanera))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.ClaveCaso) Then .ClaveCaso = CStr(Row(CLS_CasosPedimento_Info.FieldNames.ClaveCaso))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.IdentificadorCaso) Then .IdentificadorCaso = CStr(Row(CLS_CasosPedimento_Info.FieldNames.IdentificadorCaso))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.TipoPedimento) Then .TipoPedimento = CDbl(Row(CLS_CasosPedimento_Info.FieldNames.TipoPedimento))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.ComplementoCaso) Then .ComplementoCaso = CStr(Row(CLS_CasosPedimento_Info.FieldNames.ComplementoCaso))
+                    If HasValue(Row, CLS_CasosPedimento_Info.FieldNames.FechaValidacionPagoR) Then .FechaValidacionPagoR = CDate(Row(CLS_CasosPedimento_Info.FieldNames.FechaValidacionPagoR))
+                End With
+                Return Info
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetEntityObject: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Updates the record when its Id is above 0, else inserts it; returns the rows changed or its NUM_DOC.
+        ''' </summary>
+        Public Function Save(ByVal Info As CLS_CasosPedimento_Info) As Integer
+            Try
+                Dim FieldValues As New List(Of CLS_FieldValues)
+                With Info
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.Clave, .Clave))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.Patente, .Patente))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.Pedimento, .Pedimento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.SeccionAduanera, .SeccionAduanera))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.ClaveCaso, .ClaveCaso))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.IdentificadorCaso, .IdentificadorCaso))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.TipoPedimento, .TipoPedimento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.ComplementoCaso, .ComplementoCaso))
+                    FieldValues.Add(New CLS_FieldValues(CLS_CasosPedimento_Info.FieldNames.FechaValidacionPagoR, .FechaValidacionPagoR))
+                End With
+                If Info.Id > 0 Then Return Functions.UpdateinBook(BookName, FieldValues, Nothing, Info.Id)
+                Return Functions.InsertinBook(BookName, FieldValues)
+            Catch ex As Exception
+                Throw New Exception(String.Format("Save: {0}", ex.Message))
+            End Try
+        End Function
+
+    End Class
+End Namespace

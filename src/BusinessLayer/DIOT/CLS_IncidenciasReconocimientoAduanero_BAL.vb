@@ -1,0 +1,365 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.DIOT
+
+Namespace BusinessLayer.DIOT
+    ''' <summary>
+    ''' The book gAduana_IncidenciasReconocimientoAduanero: Incidencias del reconocimiento aduanero.
+    ''' </summary>
+    Public Class CLS_IncidenciasReconocimientoAduanero_BAL
+        Inherits CLS_Aduana_BAL
+
+        Public Sub New()
+            MyBase.New("gAduana_IncidenciasReconocimientoAduanero", "Incidencias del reconocimiento aduanero")
+        End Sub
+
+        ''' <summary>
+        ''' The columns of the .asc layout file, one under the other.
+        ''' </summary>
+        Public Overrides Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "Clave"
+                    .FieldName = "Clave"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Patente"
+                    .FieldName = "Patente"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "Pedimento"
+                    .FieldName = "Pedimento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "SeccionAduanera"
+                    .FieldName = "SeccionAduanera"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "ConsecutivoRemesa"
+                    .FieldName = "ConsecutivoRemesa"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 105
+                    .Description = "NumeroSeleccion"
+                    .FieldName = "NumeroSeleccion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 6
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 125
+                    .Description = "FechaInicioReconocimiento"
+                    .FieldName = "FechaInicioReconocimiento"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 7
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 145
+                    .Description = "HoraInicioReconocimiento"
+                    .FieldName = "HoraInicioReconocimiento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 8
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 165
+                    .Description = "FechaFinReconocimiento"
+                    .FieldName = "FechaFinReconocimiento"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 9
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 185
+                    .Description = "HoraFinReconocimiento"
+                    .FieldName = "HoraFinReconocimiento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 10
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 205
+                    .Description = "Fraccion"
+                    .FieldName = "Fraccion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 11
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 225
+                    .Description = "SecuenciaFraccion"
+                    .FieldName = "SecuenciaFraccion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 12
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 245
+                    .Description = "ClaveDocumento"
+                    .FieldName = "ClaveDocumento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 13
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 265
+                    .Description = "TipoOperacion"
+                    .FieldName = "TipoOperacion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 14
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 285
+                    .Description = "GradoIncidencia"
+                    .FieldName = "GradoIncidencia"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 15
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 305
+                    .Description = "FechaSeleccion"
+                    .FieldName = "FechaSeleccion"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 16
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Fills the entity from a row of the layout table; a missing or blank value keeps its default.
+        ''' </summary>
+        Public Function GetEntityObject(ByVal Row As DataRow) As CLS_IncidenciasReconocimientoAduanero_Info
+            Try
+                Dim Info As New CLS_IncidenciasReconocimientoAduanero_Info
+                With Info
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Clave) Then .Clave = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Clave))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Patente) Then .Patente = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Patente))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Pedimento) Then .Pedimento = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Pedimento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SeccionAduanera) Then .SeccionAduanera = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SeccionAduanera))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ConsecutivoRemesa) Then .ConsecutivoRemesa = CDbl(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ConsecutivoRemesa))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.NumeroSeleccion) Then .NumeroSeleccion = CDbl(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.NumeroSeleccion))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaInicioReconocimiento) Then .FechaInicioReconocimiento = CDate(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaInicioReconocimiento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraInicioReconocimiento) Then .HoraInicioReconocimiento = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraInicioReconocimiento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaFinReconocimiento) Then .FechaFinReconocimiento = CDate(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaFinReconocimiento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraFinReconocimiento) Then .HoraFinReconocimiento = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraFinReconocimiento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Fraccion) Then .Fraccion = CDbl(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Fraccion))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SecuenciaFraccion) Then .SecuenciaFraccion = CDbl(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SecuenciaFraccion))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ClaveDocumento) Then .ClaveDocumento = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ClaveDocumento))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.TipoOperacion) Then .TipoOperacion = CDbl(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.TipoOperacion))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.GradoIncidencia) Then .GradoIncidencia = CStr(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.GradoIncidencia))
+                    If HasValue(Row, CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaSeleccion) Then .FechaSeleccion = CDate(Row(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaSeleccion))
+                End With
+                Return Info
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetEntityObject: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Updates the record when its Id is above 0, else inserts it; returns the rows changed or its NUM_DOC.
+        ''' </summary>
+        Public Function Save(ByVal Info As CLS_IncidenciasReconocimientoAduanero_Info) As Integer
+            Try
+                Dim FieldValues As New List(Of CLS_FieldValues)
+                With Info
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Clave, .Clave))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Patente, .Patente))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Pedimento, .Pedimento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SeccionAduanera, .SeccionAduanera))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ConsecutivoRemesa, .ConsecutivoRemesa))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.NumeroSeleccion, .NumeroSeleccion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaInicioReconocimiento, .FechaInicioReconocimiento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraInicioReconocimiento, .HoraInicioReconocimiento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaFinReconocimiento, .FechaFinReconocimiento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.HoraFinReconocimiento, .HoraFinReconocimiento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.Fraccion, .Fraccion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.SecuenciaFraccion, .SecuenciaFraccion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.ClaveDocumento, .ClaveDocumento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.TipoOperacion, .TipoOperacion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.GradoIncidencia, .GradoIncidencia))
+                    FieldValues.Add(New CLS_FieldValues(CLS_IncidenciasReconocimientoAduanero_Info.FieldNames.FechaSeleccion, .FechaSeleccion))
+                End With
+                If Info.Id > 0 Then Return Functions.UpdateinBook(BookName, FieldValues, Nothing, Info.Id)
+                Return Functions.InsertinBook(BookName, FieldValues)
+            Catch ex As Exception
+                Throw New Exception(String.Format("Save: {0}", ex.Message))
+            End Try
+        End Function
+
+    End Class
+End Namespace

@@ -1,0 +1,289 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.DIOT
+
+Namespace BusinessLayer.DIOT
+    ''' <summary>
+    ''' The book gAduana_Permisos: Permisos (553).
+    ''' </summary>
+    Public Class CLS_Permisos_BAL
+        Inherits CLS_Aduana_BAL
+
+        Public Sub New()
+            MyBase.New("gAduana_Permisos", "Permisos (553)")
+        End Sub
+
+        ''' <summary>
+        ''' The columns of the .asc layout file, one under the other.
+        ''' </summary>
+        Public Overrides Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "Clave"
+                    .FieldName = "Clave"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Patente"
+                    .FieldName = "Patente"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "Pedimento"
+                    .FieldName = "Pedimento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "SeccionAduanera"
+                    .FieldName = "SeccionAduanera"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "Fraccion"
+                    .FieldName = "Fraccion"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 105
+                    .Description = "SecuenciaFraccion"
+                    .FieldName = "SecuenciaFraccion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 6
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 125
+                    .Description = "ClavePermiso"
+                    .FieldName = "ClavePermiso"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 7
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 145
+                    .Description = "FirmaDescargo"
+                    .FieldName = "FirmaDescargo"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 8
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 165
+                    .Description = "NumeroPermiso"
+                    .FieldName = "NumeroPermiso"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 9
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 185
+                    .Description = "ValorComercialDolares"
+                    .FieldName = "ValorComercialDolares"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 10
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 205
+                    .Description = "CantidadMUMTarifa"
+                    .FieldName = "CantidadMUMTarifa"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 11
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 225
+                    .Description = "FechaPagoReal"
+                    .FieldName = "FechaPagoReal"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 12
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Fills the entity from a row of the layout table; a missing or blank value keeps its default.
+        ''' </summary>
+        Public Function GetEntityObject(ByVal Row As DataRow) As CLS_Permisos_Info
+            Try
+                Dim Info As New CLS_Permisos_Info
+                With Info
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.Clave) Then .Clave = CStr(Row(CLS_Permisos_Info.FieldNames.Clave))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.Patente) Then .Patente = CStr(Row(CLS_Permisos_Info.FieldNames.Patente))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.Pedimento) Then .Pedimento = CStr(Row(CLS_Permisos_Info.FieldNames.Pedimento))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.SeccionAduanera) Then .SeccionAduanera = CStr(Row(CLS_Permisos_Info.FieldNames.SeccionAduanera))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.Fraccion) Then .Fraccion = CStr(Row(CLS_Permisos_Info.FieldNames.Fraccion))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.SecuenciaFraccion) Then .SecuenciaFraccion = CDbl(Row(CLS_Permisos_Info.FieldNames.SecuenciaFraccion))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.ClavePermiso) Then .ClavePermiso = CStr(Row(CLS_Permisos_Info.FieldNames.ClavePermiso))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.FirmaDescargo) Then .FirmaDescargo = CStr(Row(CLS_Permisos_Info.FieldNames.FirmaDescargo))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.NumeroPermiso) Then .NumeroPermiso = CStr(Row(CLS_Permisos_Info.FieldNames.NumeroPermiso))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.ValorComercialDolares) Then .ValorComercialDolares = CDbl(Row(CLS_Permisos_Info.FieldNames.ValorComercialDolares))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.CantidadMUMTarifa) Then .CantidadMUMTarifa = CDbl(Row(CLS_Permisos_Info.FieldNames.CantidadMUMTarifa))
+                    If HasValue(Row, CLS_Permisos_Info.FieldNames.FechaPagoReal) Then .FechaPagoReal = CDate(Row(CLS_Permisos_Info.FieldNames.FechaPagoReal))
+                End With
+                Return Info
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetEntityObject: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Updates the record when its Id is above 0, else inserts it; returns the rows changed or its NUM_DOC.
+        ''' </summary>
+        Public Function Save(ByVal Info As CLS_Permisos_Info) As Integer
+            Try
+                Dim FieldValues As New List(Of CLS_FieldValues)
+                With Info
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.Clave, .Clave))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.Patente, .Patente))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.Pedimento, .Pedimento))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.SeccionAduanera, .SeccionAduanera))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.Fraccion, .Fraccion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.SecuenciaFraccion, .SecuenciaFraccion))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.ClavePermiso, .ClavePermiso))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.FirmaDescargo, .FirmaDescargo))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.NumeroPermiso, .NumeroPermiso))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.ValorComercialDolares, .ValorComercialDolares))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.CantidadMUMTarifa, .CantidadMUMTarifa))
+                    FieldValues.Add(New CLS_FieldValues(CLS_Permisos_Info.FieldNames.FechaPagoReal, .FechaPagoReal))
+                End With
+                If Info.Id > 0 Then Return Functions.UpdateinBook(BookName, FieldValues, Nothing, Info.Id)
+                Return Functions.InsertinBook(BookName, FieldValues)
+            Catch ex As Exception
+                Throw New Exception(String.Format("Save: {0}", ex.Message))
+            End Try
+        End Function
+
+    End Class
+End Namespace
