@@ -1,4 +1,5 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
@@ -34,10 +35,190 @@ Namespace BusinessLayer
             End With
         End Function
 
-        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
-            Return NewBookStructure(AssemblyName, m_BookName, "Bitácora de importación", m_Version, AddFields(New CLS_Template_Field_Collection,
-                "IdgMaestra:NUMERO:100", "Evento:TEXTO:100", "FechaDeEvento:FECHA:100", "FechaImportacion:FECHA:100", "FileName:TEXTO:300",
-                "FullFileName:TEXTO:500", "Message:TEXTO:4000", "Origen:TEXTO:100", "XML:TEXTO:4000"))
+        Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As New CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "IdgMaestra"
+                    .FieldName = "IdgMaestra"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Evento"
+                    .FieldName = "Evento"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "FechaDeEvento"
+                    .FieldName = "FechaDeEvento"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "FechaImportacion"
+                    .FieldName = "FechaImportacion"
+                    .FieldType = "FECHA"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "FileName"
+                    .FieldName = "FileName"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 300
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 105
+                    .Description = "FullFileName"
+                    .FieldName = "FullFileName"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 500
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 6
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 125
+                    .Description = "Message"
+                    .FieldName = "Message"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 4000
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 7
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 145
+                    .Description = "Origen"
+                    .FieldName = "Origen"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 8
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 165
+                    .Description = "XML"
+                    .FieldName = "XML"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 4000
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 9
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
+            Dim result As CLS_BookStructure = Nothing
+
+            Try
+                Dim BookInfo As New CLS_BookInfo
+
+                BookInfo.Description = "Bitácora de importación"
+                BookInfo.IsForModule = True
+                BookInfo.Name = m_BookName
+
+                Dim template As New CLS_Template
+                template.Description = m_BookName
+                template.Fields = Me.GetTemplateFieldCollection
+                template.Version = m_Version
+                result = New CLS_BookStructure(AssemblyName, BookInfo, "Bitácora de importación", template)
+
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetBookStructure: {0}", ex.Message), ex)
+            End Try
+            Return result
         End Function
 
         ''' <summary>

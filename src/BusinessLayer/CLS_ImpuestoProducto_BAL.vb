@@ -1,4 +1,5 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 
 Namespace BusinessLayer
@@ -8,9 +9,173 @@ Namespace BusinessLayer
     Public Class CLS_ImpuestoProducto_BAL
         Public Const m_Version As String = "1.0.0.0"
 
-        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
-            Return NewBookStructure(AssemblyName, CLS_ImpuestoProducto_DAL.m_BookName, "Impuestos de los productos", m_Version, AddFields(New CLS_Template_Field_Collection,
-                "IdDetalle:NUMERO:100", "Tipo:TEXTO:20", "Impuesto:TEXTO:20", "TipoFactor:TEXTO:20", "TasaOCuota:NUMERO:100", "Base:NUMERO:100", "Importe:NUMERO:100", "ClaveGuidDet:TEXTO:50"))
+        Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As New CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "IdDetalle"
+                    .FieldName = "IdDetalle"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Tipo"
+                    .FieldName = "Tipo"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 20
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "Impuesto"
+                    .FieldName = "Impuesto"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 20
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "TipoFactor"
+                    .FieldName = "TipoFactor"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 20
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "TasaOCuota"
+                    .FieldName = "TasaOCuota"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 105
+                    .Description = "Base"
+                    .FieldName = "Base"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 6
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 125
+                    .Description = "Importe"
+                    .FieldName = "Importe"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 7
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 145
+                    .Description = "ClaveGuidDet"
+                    .FieldName = "ClaveGuidDet"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 50
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 8
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
+            Dim result As CLS_BookStructure = Nothing
+
+            Try
+                Dim BookInfo As New CLS_BookInfo
+
+                BookInfo.Description = "Impuestos de los productos"
+                BookInfo.IsForModule = True
+                BookInfo.Name = CLS_ImpuestoProducto_DAL.m_BookName
+
+                Dim template As New CLS_Template
+                template.Description = CLS_ImpuestoProducto_DAL.m_BookName
+                template.Fields = Me.GetTemplateFieldCollection
+                template.Version = m_Version
+                result = New CLS_BookStructure(AssemblyName, BookInfo, "Impuestos de los productos", template)
+
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetBookStructure: {0}", ex.Message), ex)
+            End Try
+            Return result
         End Function
     End Class
 End Namespace

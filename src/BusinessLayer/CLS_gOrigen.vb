@@ -1,4 +1,5 @@
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 
@@ -30,9 +31,71 @@ Namespace BusinessLayer
             Next
         End Sub
 
-        Public Function GetBookStructure(AssemblyName As String) As CLS_BookStructure
-            Return NewBookStructure(AssemblyName, m_BookName, "Origen de los comprobantes", m_Version,
-                AddFields(New CLS_Template_Field_Collection, "Nombre:TEXTO:100", "Descripcion:TEXTO:255"))
+        Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As New CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "Nombre"
+                    .FieldName = "Nombre"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 100
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "Descripcion"
+                    .FieldName = "Descripcion"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
+        End Function
+
+        Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
+            Dim result As CLS_BookStructure = Nothing
+
+            Try
+                Dim BookInfo As New CLS_BookInfo
+
+                BookInfo.Description = "Origen de los comprobantes"
+                BookInfo.IsForModule = True
+                BookInfo.Name = m_BookName
+
+                Dim template As New CLS_Template
+                template.Description = m_BookName
+                template.Fields = Me.GetTemplateFieldCollection
+                template.Version = m_Version
+                result = New CLS_BookStructure(AssemblyName, BookInfo, "Origen de los comprobantes", template)
+
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetBookStructure: {0}", ex.Message), ex)
+            End Try
+            Return result
         End Function
     End Class
 End Namespace
