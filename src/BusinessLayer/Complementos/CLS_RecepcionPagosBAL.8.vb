@@ -977,10 +977,66 @@ Namespace BusinessLayer.Complementos
         End Function
 
         ''' <summary>
-        ''' The retention template: tax and amount, with the hidden OperacionID link.
+        ''' The retention template: tax and amount, with the OperacionID link.
         ''' </summary>
         Private Function GetTemplateFieldCollection5() As CLS_Template_Field_Collection
-            Return AddFields(New CLS_Template_Field_Collection, "Impuesto:TEXTO:50", "Importe:TEXTO:50", "OperacionID:NUMERO:100")
+            Try
+                Dim objFieldCollection As New CLS_Template_Field_Collection
+                Dim objField As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+
+                objField = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+
+                objField.Coord_X = 5
+                objField.Coord_Y = 5
+                objField.Description = "Impuesto"
+                objField.FieldName = "Impuesto"
+                objField.FieldType = "TEXTO"
+                objField.Hide = False
+                objField.Length = 50
+                objField.Letter = ""
+                objField.Read_Only = False
+                objField.SectionType = "E"
+                objField.TabIndex = 1
+                objField.Width = 112
+                objFieldCollection.Add(objField)
+
+                objField = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+
+                objField.Coord_X = 5
+                objField.Coord_Y = 25
+                objField.Description = "Importe"
+                objField.FieldName = "Importe"
+                objField.FieldType = "TEXTO"
+                objField.Hide = False
+                objField.Length = 50
+                objField.Letter = ""
+                objField.Read_Only = False
+                objField.SectionType = "E"
+                objField.TabIndex = 2
+                objField.Width = 112
+                objFieldCollection.Add(objField)
+
+                objField = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
+
+                objField.Coord_X = 5
+                objField.Coord_Y = 45
+                objField.Description = "OperacionID"
+                objField.FieldName = "OperacionID"
+                objField.FieldType = "NUMERO"
+                objField.Hide = False
+                objField.Length = 100
+                objField.Letter = ""
+                objField.Read_Only = False
+                objField.SectionType = "E"
+                objField.TabIndex = 3
+                objField.Width = 112
+                objFieldCollection.Add(objField)
+
+                Return objFieldCollection
+
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection5: {0}", ex.Message))
+            End Try
         End Function
 
 #End Region
