@@ -29,22 +29,5 @@ Namespace BusinessLayer
             Return Fields
         End Function
 
-        ''' <summary>
-        ''' One header field per column of an Info class (its FieldNames constants, else its scalar properties)
-        ''' but NUM_DOC and Id, typed after the property of that name: NUMERO, FECHA, SINO or TEXTO.
-        ''' </summary>
-        Friend Function InfoFields(InfoType As Type) As CLS_Template_Field_Collection
-            Dim Spec = Function(t As Type) If({GetType(Integer), GetType(Long), GetType(Double), GetType(Decimal), GetType(Single)}.Contains(t), "NUMERO",
-                If(t Is GetType(Date), "FECHA", If(t Is GetType(Boolean), "SINO", "TEXTO")))
-            Dim Names As Type = If(InfoType.GetNestedType("FieldNames", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic),
-                                   InfoType.GetNestedType("FieldName", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic))
-            Dim Columns As IEnumerable(Of KeyValuePair(Of String, Type)) = If(Names IsNot Nothing,
-                Names.GetFields.Where(Function(f) f.IsLiteral).Select(Function(f) New KeyValuePair(Of String, Type)(CStr(f.GetValue(Nothing)), If(InfoType.GetProperty(f.Name)?.PropertyType, GetType(String)))),
-                InfoType.GetProperties.Where(Function(p) p.CanWrite AndAlso (p.PropertyType.IsPrimitive OrElse {GetType(String), GetType(Date), GetType(Decimal)}.Contains(p.PropertyType))).
-                    Select(Function(p) New KeyValuePair(Of String, Type)(p.Name, p.PropertyType)))
-            Return AddFields(New CLS_Template_Field_Collection, Columns.Where(Function(c) Not {"ID", "NUM_DOC"}.Contains(c.Key.ToUpper)).
-                Select(Function(c) $"{c.Key}:{Spec(c.Value)}:255").Distinct(StringComparer.OrdinalIgnoreCase).ToArray)
-        End Function
-
     End Module
 End Namespace
