@@ -13,7 +13,99 @@ Namespace BusinessLayer
         End Sub
 
         Public Function GetTemplateFieldCollection() As CLS_Template_Field_Collection
-            Return New CLS_Template_Field_Collection
+            Try
+                Dim _Template_Fields As New CLS_Template_Field_Collection
+                Dim _Template_Field As New CLS_Template_Fields
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 5
+                    .Description = "IdTipo"
+                    .FieldName = "IdTipo"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 1
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 25
+                    .Description = "TipoRelacion"
+                    .FieldName = "TipoRelacion"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 2
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 45
+                    .Description = "UUIDMaestra"
+                    .FieldName = "UUIDMaestra"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 3
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 65
+                    .Description = "IdOperacion"
+                    .FieldName = "IdOperacion"
+                    .FieldType = "NUMERO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 4
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                _Template_Field = New CLS_Template_Fields
+                With _Template_Field
+                    .Coord_X = 5
+                    .Coord_Y = 85
+                    .Description = "UUIDRelacionado"
+                    .FieldName = "UUIDRelacionado"
+                    .FieldType = "TEXTO"
+                    .Hide = False
+                    .Length = 255
+                    .Letter = ""
+                    .Read_Only = False
+                    .SectionType = "E"
+                    .TabIndex = 5
+                    .Width = 112
+                End With
+                _Template_Fields.Add(_Template_Field)
+
+                Return _Template_Fields
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetTemplateFieldCollection: {0}", ex.Message))
+            End Try
         End Function
 
         Public Function GetBookStructure(ByVal AssemblyName As String) As CLS_BookStructure
