@@ -44,8 +44,21 @@ Namespace BusinessLayer
         ''' Adds to a log table of an older version the columns it lacks.
         ''' </summary>
         Public Sub AltergBitacora()
-            Call New CLS_gMaestraDAL With {.ConnectionString = ConnectionString}.AddColumns(m_BookName, False, "IdgMaestra:N", "Evento", "FechaDeEvento:F",
-                "FechaImportacion:F", "FileName", "FullFileName", "Message", "Origen", "XML")
+            Try
+                Dim TableSchema As DataTable = New CLS_gMaestraDAL With {.ConnectionString = ConnectionString}.GetTableSchemaG(m_BookName, "1")
+                Dim TableName As String = TableSchema.TableName
+                If Not TableSchema.Columns.Contains("IdgMaestra") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD IdgMaestra FLOAT", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("Evento") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Evento NVARCHAR(MAX)", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("FechaDeEvento") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaDeEvento DATETIME", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("FechaImportacion") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaImportacion DATETIME", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("FileName") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FileName NVARCHAR(MAX)", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("FullFileName") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FullFileName NVARCHAR(MAX)", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("Message") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Message NVARCHAR(MAX)", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("Origen") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Origen NVARCHAR(MAX)", TableName), ConnectionString)
+                If Not TableSchema.Columns.Contains("XML") Then SqlHelper.ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD XML NVARCHAR(MAX)", TableName), ConnectionString)
+            Catch ex As Exception
+                Throw New Exception(String.Format("AltergBitacora: {0}", ex.Message))
+            End Try
         End Sub
 
     End Class

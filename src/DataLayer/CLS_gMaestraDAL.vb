@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
-Imports System.Reflection
 Imports System.Xml
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
@@ -104,95 +103,38 @@ Namespace DataLayer
             Return If(IsNumeric(Mes), CInt(Mes), Array.FindIndex(Meses, Function(m) m.Equals(Mes, StringComparison.OrdinalIgnoreCase)) + 1)
         End Function
 
-        ''' <summary>Column name for a property: the value of the same-named property of a FieldNames set, else the name.</summary>
-        Friend Shared Function Col(Names As Object, Prop As String) As String
-            Dim P = If(Names Is Nothing, Nothing, Names.GetType.GetProperty(Prop, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase))
-            Return If(P Is Nothing, Prop, CStr(P.GetValue(Names, Nothing)))
+        ''' <summary>True when the row has the column and it is not NULL.</summary>
+        Friend Shared Function HasField(Row As DataRow, Column As String) As Boolean
+            Return Row.Table.Columns.Contains(Column) AndAlso Not IsDBNull(Row(Column))
         End Function
 
-        Friend Shared Function NamesOf(T As Type) As Object
-            Dim N = T.GetNestedType("FieldNames")
-            Return If(N Is Nothing, Nothing, Activator.CreateInstance(N))
+        ''' <summary>As HasField, and not blank: a number, date or Yes/No field keeps its default for a blank text.</summary>
+        Friend Shared Function HasValue(Row As DataRow, Column As String) As Boolean
+            Return HasField(Row, Column) AndAlso Row(Column).ToString.Trim <> String.Empty
         End Function
 
-        ''' <summary>"a.Column AS PlainName" for each property, so SAT field sets come out under the plain names.</summary>
-        Private Shared Function Sel(A As String, F As Object, ParamArray Props() As String) As String
-            Dim T = F.GetType
-            While T.BaseType IsNot GetType(Object) : T = T.BaseType : End While
-            Dim Plain = Activator.CreateInstance(T)
-            Return String.Join(", ", Props.Select(Function(p) $"{A}.{Col(F, p)} AS {Col(Plain, p)}"))
-        End Function
-
-        Friend Shared Function Conv(V As Object, T As Type) As Object
-            T = If(Nullable.GetUnderlyingType(T), T)
-            If T Is GetType(String) Then Return V.ToString.Trim
-            If T Is GetType(Boolean) Then Return If(IsNumeric(V), CDbl(V) <> 0, {"TRUE", "S", "SI"}.Contains(V.ToString.Trim.ToUpper))
-            If V.ToString.Trim = "" Then Return Activator.CreateInstance(T)
-            Return Convert.ChangeType(V, T, CultureInfo.InvariantCulture)
-        End Function
-
-        Private Shared Function Scalar(T As Type) As Boolean
-            T = If(Nullable.GetUnderlyingType(T), T)
-            Return T.IsPrimitive OrElse T.IsEnum OrElse T Is GetType(String) OrElse T Is GetType(Decimal) OrElse T Is GetType(Date)
-        End Function
-
-        Private Shared Sub SetProp(Obj As Object, Name As String, V As Object)
-            Dim P = Obj.GetType.GetProperty(Name, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
-            If P IsNot Nothing AndAlso P.CanWrite AndAlso Scalar(P.PropertyType) Then P.SetValue(Obj, Conv(V, P.PropertyType), Nothing)
-        End Sub
-
-        ''' <summary>Builds an entity from a row, reading each scalar property from its column.</summary>
-        Friend Shared Function ToEntity(Of T As New)(Row As DataRow, Optional Names As Object = Nothing) As T
-            Dim Info As New T
-            If Names Is Nothing Then Names = NamesOf(GetType(T))
-            For Each P In GetType(T).GetProperties
-                Dim C = Col(Names, P.Name)
-                If P.CanWrite AndAlso P.GetIndexParameters.Length = 0 AndAlso Scalar(P.PropertyType) AndAlso Row.Table.Columns.Contains(C) AndAlso Not IsDBNull(Row(C)) Then P.SetValue(Info, Conv(Row(C), P.PropertyType), Nothing)
-            Next
-            Return Info
+        ''' <summary>A Yes/No field read from a number (not 0 is Yes) or from a text (TRUE, S or SI is Yes).</summary>
+        Friend Shared Function ToBoolean(Value As Object) As Boolean
+            If IsNumeric(Value) Then Return CDbl(Value) <> 0
+            Return {"TRUE", "S", "SI"}.Contains(Value.ToString.Trim.ToUpper)
         End Function
 
         ''' <summary>
-        ''' Column/value pairs of an entity for the columns Cols holds (housekeeping columns left out):
-        ''' unset dates and Nothing are skipped, Booleans become 1/0, nested parts (ComercioExterior's
-        ''' Emisor.Domicilio...) give prefixed columns such as EmisorCalle. Where two properties share
-        ''' a column (Total, Total_ECCombustible) the one named as the column wins.
+        ''' The values of a record that Table has columns for, as the book functions take them: a value
+        ''' left Nothing, an unset date and the housekeeping columns are left out; a date goes as
+        ''' yyyy-MM-dd HH:mm:ss.
         ''' </summary>
-        Friend Shared Function Fields(Info As Object, Cols As DataColumnCollection, Optional Names As Object = Nothing, Optional Prefix As String = "") As Dictionary(Of String, Object)
-            Dim D As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-            If Info Is Nothing Then Return D
-            If Names Is Nothing Then Names = NamesOf(Info.GetType)
-            For Each P In Info.GetType.GetProperties
-                If P.GetIndexParameters.Length > 0 Then Continue For
-                Dim V = P.GetValue(Info, Nothing), C = Prefix & Col(Names, P.Name)
-                If V Is Nothing OrElse TypeOf V Is IEnumerable AndAlso Not TypeOf V Is String Then Continue For
-                If Scalar(V.GetType) Then
-                    If TypeOf V Is Boolean Then V = If(CBool(V), 1, 0)
-                    If Not (TypeOf V Is Date AndAlso CDate(V) = Date.MinValue) AndAlso Cols.Contains(C) AndAlso Not Keys.Contains(C.ToUpper) AndAlso (Not D.ContainsKey(C) OrElse P.Name.Equals(C, StringComparison.OrdinalIgnoreCase)) Then D(C) = V
-                ElseIf V.GetType.IsClass Then
-                    For Each KV In Fields(V, Cols, Nothing, Prefix & If(P.Name = "Domicilio", "", P.Name))
-                        D(KV.Key) = KV.Value
-                    Next
+        Friend Shared Function GetTableFieldValues(Values As List(Of CLS_FieldValues), Table As DataTable) As List(Of CLS_FieldValues)
+            Dim Result As New List(Of CLS_FieldValues)
+            For Each Value As CLS_FieldValues In Values
+                If Value.Value Is Nothing OrElse Not Table.Columns.Contains(Value.FieldName) OrElse Keys.Contains(Value.FieldName.ToUpper) Then Continue For
+                If TypeOf Value.Value Is Date Then
+                    If CDate(Value.Value) = Date.MinValue Then Continue For
+                    Value.Value = CDate(Value.Value).ToString("yyyy-MM-dd HH:mm:ss")
                 End If
+                Result.Add(Value)
             Next
-            Return D
-        End Function
-
-        Friend Shared Function ToFieldValues(D As Dictionary(Of String, Object)) As List(Of CLS_FieldValues)
-            Return D.Select(Function(KV) If(TypeOf KV.Value Is Date, New CLS_FieldValues(KV.Key, CDate(KV.Value).ToString("yyyy-MM-dd HH:mm:ss"), ModEnums.FieldType.DateTime),
-                If(TypeOf KV.Value Is String, New CLS_FieldValues(KV.Key, KV.Value, ModEnums.FieldType.Texto), New CLS_FieldValues(KV.Key, KV.Value, ModEnums.FieldType.Numeric)))).ToList
-        End Function
-
-        ''' <summary>Adds each missing column (Name, Name:N number, Name:F date) to a book's header or detail table.</summary>
-        Friend Sub AddColumns(Book As String, Detail As Boolean, ParamArray Cols() As String)
-            Dim T = GetTableSchemaG(Book, If(Detail, "2", "1"))
-            For Each C In Cols.Select(Function(s) s.Split(":"c)).Where(Function(s) Not T.Columns.Contains(s(0)))
-                ExecuteNonQuery($"ALTER TABLE {T.TableName} ADD {C(0)} {If(C.Length = 1, "NVARCHAR(MAX)", If(C(1) = "N", "FLOAT", "DATETIME"))}", Nothing, Nothing)
-            Next
-        End Sub
-
-        Friend Shared Function IndexQuery(Table As String, Name As String, Cols As String) As String
-            Return $"IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'idx_{Table}_{Name}') CREATE INDEX [idx_{Table}_{Name}] ON [dbo].[{Table}] ({Cols})"
+            Return Result
         End Function
 
         Private Function List(Dt As DataTable, Optional F As CLS_gMaestraInfo.FieldNames = Nothing, Optional IncludeXML As Boolean = True) As List(Of CLS_gMaestraInfo)
@@ -223,8 +165,239 @@ Namespace DataLayer
             Return GetEntityObjects(Row, FieldName)
         End Function
 
+        ''' <summary>
+        ''' Reads a record from a row of gMaestra or of a table with its columns (the SAT twin, the
+        ''' source of an import, a join with the concept lines). A field whose column the row lacks
+        ''' or holds NULL keeps its default; texts are trimmed.
+        ''' </summary>
         Public Function GetEntityObjects(Row As DataRow, FieldName As CLS_gMaestraInfo.FieldNames) As CLS_gMaestraInfo
-            Return ToEntity(Of CLS_gMaestraInfo)(Row, FieldName)
+            Try
+                Dim gMaestraInfo As New CLS_gMaestraInfo
+                With gMaestraInfo
+                    If HasValue(Row, FieldName.ID) Then .ID = Row(FieldName.ID)
+                    If HasValue(Row, FieldName.FechaPago) Then .FechaPago = Row(FieldName.FechaPago)
+                    If HasValue(Row, FieldName.FechaFacturacion) Then .FechaFacturacion = Row(FieldName.FechaFacturacion)
+                    If HasField(Row, FieldName.PeriodicidadPago) Then .PeriodicidadPago = Row(FieldName.PeriodicidadPago).ToString.Trim
+                    If HasField(Row, FieldName.TipoNomina) Then .TipoNomina = Row(FieldName.TipoNomina).ToString.Trim
+                    If HasValue(Row, FieldName.IsValid) Then .IsValid = ToBoolean(Row(FieldName.IsValid))
+                    If HasValue(Row, FieldName.Cancelado) Then .Cancelado = ToBoolean(Row(FieldName.Cancelado))
+                    If HasField(Row, FieldName.AcuseCancelado) Then .AcuseCancelado = Row(FieldName.AcuseCancelado).ToString.Trim
+                    If HasField(Row, FieldName.Moneda) Then .Moneda = Row(FieldName.Moneda).ToString.Trim
+                    If HasField(Row, FieldName.Informacion) Then .Informacion = Row(FieldName.Informacion).ToString.Trim
+                    If HasValue(Row, FieldName.Año) Then .Año = Row(FieldName.Año)
+                    If HasField(Row, FieldName.Mes) Then .Mes = Row(FieldName.Mes).ToString.Trim
+                    If HasValue(Row, FieldName.AgrupacionId) Then .AgrupacionId = Row(FieldName.AgrupacionId)
+                    If HasField(Row, FieldName.TipoComprobante) Then .TipoComprobante = Row(FieldName.TipoComprobante).ToString.Trim
+                    If HasValue(Row, FieldName.FechaTimbrado) Then .FechaTimbrado = Row(FieldName.FechaTimbrado)
+                    If HasField(Row, FieldName.Origen) Then .Origen = Row(FieldName.Origen).ToString.Trim
+                    If HasField(Row, FieldName.uuid) Then .uuid = Row(FieldName.uuid).ToString.Trim
+                    If HasField(Row, FieldName.Serie) Then .Serie = Row(FieldName.Serie).ToString.Trim
+                    If HasField(Row, FieldName.Folio) Then .Folio = Row(FieldName.Folio).ToString.Trim
+                    If HasField(Row, FieldName.RFCEmisor) Then .RFCEmisor = Row(FieldName.RFCEmisor).ToString.Trim
+                    If HasField(Row, FieldName.RFCReceptor) Then .RFCReceptor = Row(FieldName.RFCReceptor).ToString.Trim
+                    If HasField(Row, FieldName.RazonSocialEmisor) Then .RazonSocialEmisor = Row(FieldName.RazonSocialEmisor).ToString.Trim
+                    If HasField(Row, FieldName.RazonSocialReceptor) Then .RazonSocialReceptor = Row(FieldName.RazonSocialReceptor).ToString.Trim
+                    If HasValue(Row, FieldName.Subtotal) Then .Subtotal = Row(FieldName.Subtotal)
+                    If HasValue(Row, FieldName.Descuento) Then .Descuento = Row(FieldName.Descuento)
+                    If HasValue(Row, FieldName.Iva) Then .Iva = Row(FieldName.Iva)
+                    If HasValue(Row, FieldName.Total) Then .Total = Row(FieldName.Total)
+                    If HasField(Row, FieldName.XML) Then .XML = Row(FieldName.XML).ToString.Trim
+                    If HasValue(Row, FieldName.IdPDF) Then .IdPDF = Row(FieldName.IdPDF)
+                    If HasValue(Row, FieldName.TipoDeCambio) Then .TipoDeCambio = Row(FieldName.TipoDeCambio)
+                    If HasField(Row, FieldName.ClaveNomina) Then .ClaveNomina = Row(FieldName.ClaveNomina).ToString.Trim
+                    If HasValue(Row, FieldName.PolizaGenerada) Then .PolizaGenerada = ToBoolean(Row(FieldName.PolizaGenerada))
+                    If HasValue(Row, FieldName.FechaGeneracionPoliza) Then .FechaGeneracionPoliza = Row(FieldName.FechaGeneracionPoliza)
+                    If HasValue(Row, FieldName.CanceladoContabilizado) Then .CanceladoContabilizado = ToBoolean(Row(FieldName.CanceladoContabilizado))
+                    If HasValue(Row, FieldName.ISHPorcentaje) Then .ISHPorcentaje = Row(FieldName.ISHPorcentaje)
+                    If HasValue(Row, FieldName.ISHImporte) Then .ISHImporte = Row(FieldName.ISHImporte)
+                    If HasValue(Row, FieldName.Sucursal) Then .Sucursal = Row(FieldName.Sucursal)
+                    If HasField(Row, FieldName.VersionCFDI) Then .VersionCFDI = Row(FieldName.VersionCFDI).ToString.Trim
+                    If HasField(Row, FieldName.Version) Then .Version = Row(FieldName.Version).ToString.Trim
+                    If HasField(Row, FieldName.FormaDePago) Then .FormaDePago = Row(FieldName.FormaDePago).ToString.Trim
+                    If HasField(Row, FieldName.MetodoDePago) Then .MetodoDePago = Row(FieldName.MetodoDePago).ToString.Trim
+                    If HasField(Row, FieldName.EstatusSAT) Then .EstatusSAT = Row(FieldName.EstatusSAT).ToString.Trim
+                    If HasField(Row, FieldName.FechaIniSAT) Then .FechaIniSAT = Row(FieldName.FechaIniSAT).ToString.Trim
+                    If HasField(Row, FieldName.FechaUltSAT) Then .FechaUltSAT = Row(FieldName.FechaUltSAT).ToString.Trim
+                    If HasValue(Row, "Addenda") Then .Addenda = ToBoolean(Row("Addenda"))
+                    If HasValue(Row, FieldName.MontoPago) Then .MontoPago = Row(FieldName.MontoPago)
+                    If HasValue(Row, FieldName.FechaCancelacion) Then .FechaCancelacion = Row(FieldName.FechaCancelacion)
+                    If HasValue(Row, FieldName.FechaCambioEstatus) Then .FechaCambioEstatus = Row(FieldName.FechaCambioEstatus)
+                    If HasField(Row, FieldName.LugarExpedicion) Then .LugarExpedicion = Row(FieldName.LugarExpedicion).ToString.Trim
+                    If HasValue(Row, "SeConvirtioMXN") Then .SeConvirtioMXN = ToBoolean(Row("SeConvirtioMXN"))
+                    If HasValue(Row, FieldName.Cantidad) Then .cantidad = Row(FieldName.Cantidad)
+                    If HasValue(Row, FieldName.valorUnitario) Then .valorUnitario = Row(FieldName.valorUnitario)
+                    If HasValue(Row, FieldName.Importe) Then .Importe = Row(FieldName.Importe)
+                    If HasValue(Row, FieldName.TrasladoTasaoCuota) Then .TrasladoTasaoCuota = Row(FieldName.TrasladoTasaoCuota)
+                    If HasValue(Row, FieldName.TrasladoImporte) Then .TrasladoImporte = Row(FieldName.TrasladoImporte)
+                    If HasValue(Row, FieldName.IvaTraslado) Then .IvaTraslado = Row(FieldName.IvaTraslado)
+                    If HasValue(Row, FieldName.IEPSTraslado) Then .IEPSTraslado = Row(FieldName.IEPSTraslado)
+                    If HasValue(Row, FieldName.RetencionBase) Then .RetencionBase = Row(FieldName.RetencionBase)
+                    If HasValue(Row, FieldName.RetencionTasaoCuota) Then .RetencionTasaoCuota = Row(FieldName.RetencionTasaoCuota)
+                    If HasValue(Row, FieldName.RetencionImporte) Then .RetencionImporte = Row(FieldName.RetencionImporte)
+                    If HasValue(Row, FieldName.SubTotal_Mon_Doc) Then .SubTotal_Mon_Doc = Row(FieldName.SubTotal_Mon_Doc)
+                    If HasValue(Row, FieldName.Descuento_Mon_Doc) Then .Descuento_Mon_Doc = Row(FieldName.Descuento_Mon_Doc)
+                    If HasValue(Row, FieldName.Iva_Mon_Doc) Then .Iva_Mon_Doc = Row(FieldName.Iva_Mon_Doc)
+                    If HasValue(Row, FieldName.Total_Mon_Doc) Then .Total_Mon_Doc = Row(FieldName.Total_Mon_Doc)
+                    If HasValue(Row, FieldName.TotalMovimiento) Then .TotalMovimiento = Row(FieldName.TotalMovimiento)
+                    If HasValue(Row, FieldName.TotalMovimientoMXM) Then .TotalMovimientoMXM = Row(FieldName.TotalMovimientoMXM)
+                    If HasValue(Row, FieldName.DeduccionImporteSAT) Then .DeduccionImporteSAT = Row(FieldName.DeduccionImporteSAT)
+                    If HasField(Row, FieldName.numOrden) Then .numOrden = Row(FieldName.numOrden).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones1) Then .Observaciones1 = Row(FieldName.Observaciones1).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones2) Then .Observaciones2 = Row(FieldName.Observaciones2).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones3) Then .Observaciones3 = Row(FieldName.Observaciones3).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones4) Then .Observaciones4 = Row(FieldName.Observaciones4).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones5) Then .Observaciones5 = Row(FieldName.Observaciones5).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones6) Then .Observaciones6 = Row(FieldName.Observaciones6).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones7) Then .Observaciones7 = Row(FieldName.Observaciones7).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones8) Then .Observaciones8 = Row(FieldName.Observaciones8).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones9) Then .Observaciones9 = Row(FieldName.Observaciones9).ToString.Trim
+                    If HasField(Row, FieldName.Observaciones10) Then .Observaciones10 = Row(FieldName.Observaciones10).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico1) Then .ExtraNumerico1 = Row(FieldName.ExtraNumerico1).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico2) Then .ExtraNumerico2 = Row(FieldName.ExtraNumerico2).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico3) Then .ExtraNumerico3 = Row(FieldName.ExtraNumerico3).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico4) Then .ExtraNumerico4 = Row(FieldName.ExtraNumerico4).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico5) Then .ExtraNumerico5 = Row(FieldName.ExtraNumerico5).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico6) Then .ExtraNumerico6 = Row(FieldName.ExtraNumerico6).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico7) Then .ExtraNumerico7 = Row(FieldName.ExtraNumerico7).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico8) Then .ExtraNumerico8 = Row(FieldName.ExtraNumerico8).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico9) Then .ExtraNumerico9 = Row(FieldName.ExtraNumerico9).ToString.Trim
+                    If HasField(Row, FieldName.ExtraNumerico10) Then .ExtraNumerico10 = Row(FieldName.ExtraNumerico10).ToString.Trim
+                    If HasField(Row, FieldName.ClaveProdServ) Then .ClaveProdServ = Row(FieldName.ClaveProdServ).ToString.Trim
+                    If HasField(Row, FieldName.noIdentificacion) Then .noIdentificacion = Row(FieldName.noIdentificacion).ToString.Trim
+                    If HasField(Row, FieldName.Descripcion) Then .Descripcion = Row(FieldName.Descripcion).ToString.Trim
+                    If HasField(Row, FieldName.unidad) Then .unidad = Row(FieldName.unidad).ToString.Trim
+                    If HasField(Row, FieldName.ClaveUnidad) Then .ClaveUnidad = Row(FieldName.ClaveUnidad).ToString.Trim
+                    If HasField(Row, FieldName.UUID_ECCombustible) Then .UUID_ECCombustible = Row(FieldName.UUID_ECCombustible).ToString.Trim
+                    If HasField(Row, FieldName.TipoOperacion_ECCombustible) Then .TipoOperacion_ECCombustible = Row(FieldName.TipoOperacion_ECCombustible).ToString.Trim
+                    If HasField(Row, FieldName.NumeroDeCuenta_ECCombustible) Then .NumeroDeCuenta_ECCombustible = Row(FieldName.NumeroDeCuenta_ECCombustible).ToString.Trim
+                    If HasValue(Row, FieldName.SubTotal_ECCombustible) Then .SubTotal_ECCombustible = Row(FieldName.SubTotal_ECCombustible)
+                    If HasValue(Row, FieldName.Total_ECCombustible) Then .Total_ECCombustible = Row(FieldName.Total_ECCombustible)
+                    If HasValue(Row, FieldName.RET_ISR_ORIGINAL) Then .RET_ISR_ORIGINAL = Row(FieldName.RET_ISR_ORIGINAL)
+                    If HasValue(Row, FieldName.RET_IVA_MXM) Then .RET_IVA_MXM = Row(FieldName.RET_IVA_MXM)
+                    If HasValue(Row, FieldName.RET_ISR_MXM) Then .RET_ISR_MXM = Row(FieldName.RET_ISR_MXM)
+                    If HasValue(Row, FieldName.RET_IVA_ORIGINAL) Then .RET_IVA_ORIGINAL = Row(FieldName.RET_IVA_ORIGINAL)
+                    If HasValue(Row, FieldName.RET_IEPS_MXM) Then .RET_IEPS_MXM = Row(FieldName.RET_IEPS_MXM)
+                    If HasValue(Row, FieldName.Descuento_MXN) Then .Descuento_MXN = Row(FieldName.Descuento_MXN)
+                End With
+                Return gMaestraInfo
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetEntityObjects: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The values of a record for the columns of gMaestra (or gMaestraOperacion): Yes/No fields as
+        ''' 1/0. Version and UUID take VersionCFDI and UUID_ECCombustible when they are Nothing.
+        ''' </summary>
+        Private Function GetFieldValues(gMaestraInfo As CLS_gMaestraInfo) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As CLS_gMaestraInfo.FieldNames = m_FieldName
+                Dim Values As New List(Of CLS_FieldValues)
+                With gMaestraInfo
+                    Values.Add(New CLS_FieldValues(FN.FechaPago, .FechaPago, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.FechaFacturacion, .FechaFacturacion, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.PeriodicidadPago, .PeriodicidadPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.TipoNomina, .TipoNomina, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.IsValid, If(.IsValid, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Cancelado, If(.Cancelado, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.AcuseCancelado, .AcuseCancelado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Moneda, .Moneda, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Informacion, .Informacion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Año, .Año, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Mes, .Mes, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.AgrupacionId, .AgrupacionId, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TipoComprobante, .TipoComprobante, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.FechaTimbrado, .FechaTimbrado, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.Origen, .Origen, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.uuid, If(.uuid, .UUID_ECCombustible), ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Serie, .Serie, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Folio, .Folio, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.RFCEmisor, .RFCEmisor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.RFCReceptor, .RFCReceptor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.RazonSocialEmisor, .RazonSocialEmisor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.RazonSocialReceptor, .RazonSocialReceptor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Subtotal, .Subtotal, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Descuento, .Descuento, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Iva, .Iva, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Total, .Total, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.XML, .XML, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.IdPDF, .IdPDF, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TipoDeCambio, .TipoDeCambio, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.ClaveNomina, .ClaveNomina, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.PolizaGenerada, If(.PolizaGenerada, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.FechaGeneracionPoliza, .FechaGeneracionPoliza, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.CanceladoContabilizado, If(.CanceladoContabilizado, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.ISHPorcentaje, .ISHPorcentaje, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.ISHImporte, .ISHImporte, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Sucursal, .Sucursal, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Version, If(.Version, .VersionCFDI), ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.FormaDePago, .FormaDePago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.MetodoDePago, .MetodoDePago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.EstatusSAT, .EstatusSAT, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.FechaIniSAT, .FechaIniSAT, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.FechaUltSAT, .FechaUltSAT, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Addenda", If(.Addenda, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.MontoPago, .MontoPago, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.FechaCancelacion, .FechaCancelacion, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.FechaCambioEstatus, .FechaCambioEstatus, ModEnums.FieldType.DateTime))
+                    Values.Add(New CLS_FieldValues(FN.LugarExpedicion, .LugarExpedicion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("SeConvirtioMXN", If(.SeConvirtioMXN, 1, 0), ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Cantidad, .cantidad, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.valorUnitario, .valorUnitario, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Importe, .Importe, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TrasladoTasaoCuota, .TrasladoTasaoCuota, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TrasladoImporte, .TrasladoImporte, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.IvaTraslado, .IvaTraslado, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.IEPSTraslado, .IEPSTraslado, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RetencionBase, .RetencionBase, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RetencionTasaoCuota, .RetencionTasaoCuota, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RetencionImporte, .RetencionImporte, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.SubTotal_Mon_Doc, .SubTotal_Mon_Doc, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Descuento_Mon_Doc, .Descuento_Mon_Doc, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Iva_Mon_Doc, .Iva_Mon_Doc, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Total_Mon_Doc, .Total_Mon_Doc, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TotalMovimiento, .TotalMovimiento, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TotalMovimientoMXM, .TotalMovimientoMXM, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.DeduccionImporteSAT, .DeduccionImporteSAT, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.numOrden, .numOrden, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones1, .Observaciones1, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones2, .Observaciones2, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones3, .Observaciones3, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones4, .Observaciones4, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones5, .Observaciones5, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones6, .Observaciones6, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones7, .Observaciones7, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones8, .Observaciones8, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones9, .Observaciones9, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones10, .Observaciones10, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico1, .ExtraNumerico1, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico2, .ExtraNumerico2, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico3, .ExtraNumerico3, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico4, .ExtraNumerico4, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico5, .ExtraNumerico5, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico6, .ExtraNumerico6, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico7, .ExtraNumerico7, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico8, .ExtraNumerico8, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico9, .ExtraNumerico9, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ExtraNumerico10, .ExtraNumerico10, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ClaveProdServ, .ClaveProdServ, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.noIdentificacion, .noIdentificacion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Descripcion, .Descripcion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.unidad, .unidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ClaveUnidad, .ClaveUnidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.TipoOperacion_ECCombustible, .TipoOperacion_ECCombustible, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroDeCuenta_ECCombustible, .NumeroDeCuenta_ECCombustible, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.RET_ISR_ORIGINAL, .RET_ISR_ORIGINAL, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RET_IVA_MXM, .RET_IVA_MXM, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RET_ISR_MXM, .RET_ISR_MXM, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RET_IVA_ORIGINAL, .RET_IVA_ORIGINAL, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.RET_IEPS_MXM, .RET_IEPS_MXM, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Descuento_MXN, .Descuento_MXN, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
         End Function
 
         Public Function GetEntityObjects() As List(Of CLS_gMaestraInfo)
@@ -274,7 +447,7 @@ Namespace DataLayer
         End Function
 
         Public Function Insert(gMaestraInfo As CLS_gMaestraInfo) As Integer
-            gMaestraInfo.ID = Functions.InsertinBook(BookName, ToFieldValues(Fields(gMaestraInfo, GetTableSchemaG(BookName, "1").Columns)), Nothing, ConnectionString)
+            gMaestraInfo.ID = Functions.InsertinBook(BookName, GetTableFieldValues(GetFieldValues(gMaestraInfo), GetTableSchemaG(BookName, "1")), Nothing, ConnectionString)
             Return gMaestraInfo.ID
         End Function
 
@@ -288,7 +461,7 @@ Namespace DataLayer
         End Function
 
         Public Function Update(gMaestraInfo As CLS_gMaestraInfo) As Integer
-            Return Functions.UpdateinBook(BookName, ToFieldValues(Fields(gMaestraInfo, GetTableSchemaG(BookName, "1").Columns)), Nothing, gMaestraInfo.ID, ConnectionString)
+            Return Functions.UpdateinBook(BookName, GetTableFieldValues(GetFieldValues(gMaestraInfo), GetTableSchemaG(BookName, "1")), Nothing, gMaestraInfo.ID, ConnectionString)
         End Function
 
         Public Function Update(gMaestraInfo As CLS_gMaestraInfo, conn As String) As Integer
@@ -300,12 +473,12 @@ Namespace DataLayer
         End Function
 
         Public Function InsertPreFacturas(gMaestraInfo As CLS_gMaestraInfo) As Integer
-            gMaestraInfo.ID = Functions.InsertinBook(m_BookNameOperacion, ToFieldValues(Fields(gMaestraInfo, GetTableSchemaG(m_BookNameOperacion, "1").Columns)), Nothing, ConnectionString)
+            gMaestraInfo.ID = Functions.InsertinBook(m_BookNameOperacion, GetTableFieldValues(GetFieldValues(gMaestraInfo), GetTableSchemaG(m_BookNameOperacion, "1")), Nothing, ConnectionString)
             Return gMaestraInfo.ID
         End Function
 
         Public Function UpdatePreFacturas(gMaestraInfo As CLS_gMaestraInfo) As Integer
-            Return Functions.UpdateinBook(m_BookNameOperacion, ToFieldValues(Fields(gMaestraInfo, GetTableSchemaG(m_BookNameOperacion, "1").Columns)), Nothing, gMaestraInfo.ID, ConnectionString)
+            Return Functions.UpdateinBook(m_BookNameOperacion, GetTableFieldValues(GetFieldValues(gMaestraInfo), GetTableSchemaG(m_BookNameOperacion, "1")), Nothing, gMaestraInfo.ID, ConnectionString)
         End Function
 
         ''' <summary>Returns the new id as text.</summary>
@@ -413,12 +586,49 @@ Namespace DataLayer
 
         ''' <summary>Gives older tables the columns later versions of the book added.</summary>
         Public Sub AltergMaestra()
-            AddColumns(BookName, False, "Version", "FormaDePago", "MetodoDePago", "EstatusSAT", "FechaIniSAT", "FechaActualizacionSAT", "MontoPago:N", "FechaCancelacion:F", "FechaCambioEstatus:F", "LugarExpedicion", "ImportFilePathCancel")
+            Try
+                Dim TableSchema As DataTable = GetTableSchemaG(BookName, "1")
+                Dim TableName As String = TableSchema.TableName
+                If Not TableSchema.Columns.Contains("Version") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Version NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("FormaDePago") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FormaDePago NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("MetodoDePago") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD MetodoDePago NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("EstatusSAT") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD EstatusSAT NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("FechaIniSAT") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaIniSAT NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("FechaActualizacionSAT") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaActualizacionSAT NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("MontoPago") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD MontoPago FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("FechaCancelacion") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaCancelacion DATETIME", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("FechaCambioEstatus") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD FechaCambioEstatus DATETIME", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("LugarExpedicion") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD LugarExpedicion NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ImportFilePathCancel") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ImportFilePathCancel NVARCHAR(MAX)", TableName), Nothing, Nothing)
+            Catch ex As Exception
+                Throw New Exception(String.Format("AltergMaestra: {0}", ex.Message))
+            End Try
         End Sub
 
         Public Sub AlterFieldsMaestra()
-            AddColumns(BookName, False, "numOrden", "Observaciones6", "Observaciones7", "Observaciones8", "Observaciones9", "Observaciones10", "ExtraNumerico1:N", "ExtraNumerico2:N", "ExtraNumerico3:N", "ExtraNumerico4:N",
-                       "ExtraNumerico5:N", "ExtraNumerico6:N", "ExtraNumerico7:N", "ExtraNumerico8:N", "ExtraNumerico9:N", "ExtraNumerico10:N", "DeduccionImporteSAT:N")
+            Try
+                Dim TableSchema As DataTable = GetTableSchemaG(BookName, "1")
+                Dim TableName As String = TableSchema.TableName
+                If Not TableSchema.Columns.Contains("numOrden") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD numOrden NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("Observaciones6") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Observaciones6 NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("Observaciones7") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Observaciones7 NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("Observaciones8") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Observaciones8 NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("Observaciones9") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Observaciones9 NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("Observaciones10") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD Observaciones10 NVARCHAR(MAX)", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico1") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico1 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico2") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico2 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico3") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico3 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico4") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico4 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico5") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico5 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico6") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico6 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico7") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico7 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico8") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico8 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico9") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico9 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("ExtraNumerico10") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD ExtraNumerico10 FLOAT", TableName), Nothing, Nothing)
+                If Not TableSchema.Columns.Contains("DeduccionImporteSAT") Then ExecuteNonQuery(String.Format("ALTER TABLE {0} ADD DeduccionImporteSAT FLOAT", TableName), Nothing, Nothing)
+            Catch ex As Exception
+                Throw New Exception(String.Format("AlterFieldsMaestra: {0}", ex.Message))
+            End Try
         End Sub
 
         ''' <summary>Template version the registry holds for aud_sucursales; empty when it holds none.</summary>
@@ -495,8 +705,8 @@ Namespace DataLayer
         Public Function GetEntityObjectsbyMesAño_Detalle_BRADEVIK(IsRecibo As Boolean, CampoFecha As String, fechainicial As String, fechafinal As String, IncludeXML As Boolean, FieldName As CLS_gMaestraInfo.FieldNames, AgrupacionIdList As List(Of Integer), Origen As String) As List(Of CLS_gMaestraInfo)
             Dim nv As New List(Of Object) From {"@Ini", CDate(fechainicial), "@Fin", CDate(fechafinal)}
             Dim F = FieldName, C As New CLS_gComprobanteInfo.FieldNames
-            Dim Det = String.Join(", ", {"ClaveProdServ", "noIdentificacion", "Descripcion", "Cantidad", "valorUnitario", "Importe", "TrasladoTasaoCuota", "TrasladoImporte", "IvaTraslado", "IEPSTraslado",
-                                         "RetencionBase", "RetencionTasaoCuota", "RetencionImporte", "unidad", "ClaveUnidad"}.Select(Function(p) $"d.{Col(F, p)}"))
+            Dim Det = $"d.{F.ClaveProdServ}, d.{F.noIdentificacion}, d.{F.Descripcion}, d.{F.Cantidad}, d.{F.valorUnitario}, d.{F.Importe}, d.{F.TrasladoTasaoCuota}, d.{F.TrasladoImporte}, d.{F.IvaTraslado}, d.{F.IEPSTraslado}, " &
+                      $"d.{F.RetencionBase}, d.{F.RetencionTasaoCuota}, d.{F.RetencionImporte}, d.{F.unidad}, d.{F.ClaveUnidad}"
             Dim Sql = $"SELECT m.*, {Det} FROM {HT(BookOf(F))} m JOIN {HT(CLS_gComprobanteDAL.m_BookName)} c ON c.{C.IdgMaestra} = m.NUM_DOC JOIN {New CLS_MAESTRA With {.ConnectionString = ConnectionString}.GetDetailTableName(CLS_gComprobanteDAL.m_BookName)} d ON d.NUM_DOC = c.NUM_DOC " &
                       $"WHERE m.NUM_DOC > 0 AND m.{CampoFecha} >= @Ini AND m.{CampoFecha} <= @Fin AND m.{F.Origen} IN ({InList(If(IsRecibo, CLS_gMaestraInfo.OrigenDatos.ReciboNET, Origen), nv)})"
             If AgrupacionIdList IsNot Nothing AndAlso AgrupacionIdList.Count > 0 Then Sql &= $" AND m.{F.AgrupacionId} IN ({InList(String.Join(",", AgrupacionIdList), nv, "@g")})"
@@ -615,7 +825,10 @@ Namespace DataLayer
 
 #Region "Credit notes and calculated tables (caller's connection)"
         Private Function NCSql(Fm As CLS_gMaestraInfo.FieldNames, Fc As CLS_gComprobanteInfo.FieldNames, UUIDs As String) As String
-            Return $"SELECT {Sel("m", Fm, "ID", "uuid", "Serie", "Folio", "FechaFacturacion", "Origen", "TipoComprobante", "RFCEmisor", "RFCReceptor", "Moneda", "TipoDeCambio", "Subtotal", "Iva", "Total", "Cancelado")}, {Sel("c", Fc, "CfdiRelacionadoTipoRelacion", "CfdiRelacionadoUUID")} " &
+            Return $"SELECT m.{Fm.ID} AS Num_Doc, m.{Fm.uuid} AS UUID, m.{Fm.Serie} AS Serie, m.{Fm.Folio} AS Folio, m.{Fm.FechaFacturacion} AS FechaFacturacion, m.{Fm.Origen} AS Origen, " &
+                   $"m.{Fm.TipoComprobante} AS TipoComprobante, m.{Fm.RFCEmisor} AS RFCEmisor, m.{Fm.RFCReceptor} AS RFCReceptor, m.{Fm.Moneda} AS Moneda, m.{Fm.TipoDeCambio} AS TipoCambio, " &
+                   $"m.{Fm.Subtotal} AS Subtotal, m.{Fm.Iva} AS Iva, m.{Fm.Total} AS Total, m.{Fm.Cancelado} AS Cancelado, c.{Fc.CfdiRelacionadoTipoRelacion} AS TipoRelacion, " &
+                   $"c.{Fc.CfdiRelacionadoUUID} AS CfdiRelacionadoUUID " &
                    $"FROM {HT(BookOf(Fm))} m JOIN {HT(CLS_gComprobanteDAL.m_BookName & If(BookOf(Fm) = BookName, "", "SAT"))} c ON c.{Fc.IdgMaestra} = m.NUM_DOC " &
                    $"WHERE m.NUM_DOC > 0 AND m.{Fm.TipoComprobante} IN ('Egreso', 'E') AND m.{Fm.Año} = @Anio AND m.{Fm.Mes} = @Mes AND c.{Fc.CfdiRelacionadoUUID} IN ({UUIDs})"
         End Function
@@ -639,8 +852,10 @@ Namespace DataLayer
         Public Function GetDTbyMesAñoCalculado(Mes As String, Anio As Integer, IncludeCancelled As Boolean, Origen As String, FieldName As CLS_gMaestraInfo.FieldNames, ByRef Connection As SqlConnection) As Boolean
             Dim nv As New List(Of Object) From {"@Mes", MesNombre(Mes), "@Anio", Anio}
             With FieldName
-                Run(Connection, Nothing, $"SELECT m.NUM_DOC, {Sel("m", FieldName, "uuid", "Version", "Serie", "Folio", "FechaFacturacion", "FechaTimbrado", "Origen", "TipoComprobante", "RFCEmisor", "RazonSocialEmisor", "RFCReceptor", "RazonSocialReceptor",
-                    "Moneda", "TipoDeCambio", "Subtotal", "Descuento", "Iva", "Total", "Cancelado", "Mes", "Año")} INTO #TEMP_MAESTRA FROM {HT(BookOf(FieldName))} m WHERE m.NUM_DOC > 0 AND m.{.Mes} = @Mes AND m.{.Año} = @Anio AND m.{.Origen} IN ({InList(Origen, nv)})" &
+                Run(Connection, Nothing, $"SELECT m.NUM_DOC, m.{.uuid} AS UUID, m.{.Version} AS Version, m.{.Serie} AS Serie, m.{.Folio} AS Folio, m.{.FechaFacturacion} AS FechaFacturacion, m.{.FechaTimbrado} AS FechaTimbrado, " &
+                    $"m.{.Origen} AS Origen, m.{.TipoComprobante} AS TipoComprobante, m.{.RFCEmisor} AS RFCEmisor, m.{.RazonSocialEmisor} AS RazonSocialEmisor, m.{.RFCReceptor} AS RFCReceptor, m.{.RazonSocialReceptor} AS RazonSocialReceptor, " &
+                    $"m.{.Moneda} AS Moneda, m.{.TipoDeCambio} AS TipoCambio, m.{.Subtotal} AS Subtotal, m.{.Descuento} AS Descuento, m.{.Iva} AS Iva, m.{.Total} AS Total, m.{.Cancelado} AS Cancelado, m.{.Mes} AS Mes, m.{.Año} AS Anio" &
+                    $" INTO #TEMP_MAESTRA FROM {HT(BookOf(FieldName))} m WHERE m.NUM_DOC > 0 AND m.{.Mes} = @Mes AND m.{.Año} = @Anio AND m.{.Origen} IN ({InList(Origen, nv)})" &
                     If(IncludeCancelled, "", $" AND ISNULL(m.{ .Cancelado}, 0) = 0"), nv.ToArray)
             End With
             Return True
@@ -709,12 +924,12 @@ Namespace DataLayer
             Return R
         End Function
 
-        Private Sub AddRow(Book As String, Values As Object, Id As Integer, Added As List(Of DataRow), Optional Link As String = Nothing, Optional LinkId As Integer = 0)
+        Private Sub AddRow(Book As String, Values As List(Of CLS_FieldValues), Id As Integer, Added As List(Of DataRow), Optional Link As String = Nothing, Optional LinkId As Integer = 0)
             Dim B = BooksList.Find(Function(x) x.BookName = Book)
             If B Is Nothing OrElse B.DataContent Is Nothing OrElse B.DataContent.Columns.Count = 0 Then Exit Sub
             Dim R = B.DataContent.NewRow
-            For Each KV In If(TypeOf Values Is Dictionary(Of String, Object), CType(Values, Dictionary(Of String, Object)), Fields(Values, R.Table.Columns))
-                If R.Table.Columns.Contains(KV.Key) Then R(KV.Key) = KV.Value
+            For Each Value As CLS_FieldValues In GetTableFieldValues(Values, B.DataContent)
+                R(Value.FieldName) = Value.Value
             Next
             R("NUM_DOC") = Id
             If Link IsNot Nothing AndAlso R.Table.Columns.Contains(Link) Then R(Link) = LinkId
@@ -725,6 +940,333 @@ Namespace DataLayer
             Added.Add(R)
         End Sub
 
+        Private Function GetFieldValues(Traslado As CLS_gTrasladosInfo) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New CLS_gTrasladosInfo.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                With Traslado
+                    Values.Add(New CLS_FieldValues(FN.IdComprobante, .IdComprobante, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Clave_Impuesto, .Clave_Impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.impuesto, .impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.TipoFactor, .TipoFactor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.tasa, .tasa, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.importe, .importe, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Base, .Base, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Retencion As CLS_gRetencionesInfo) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New CLS_gRetencionesInfo.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                With Retencion
+                    Values.Add(New CLS_FieldValues(FN.IdComprobante, .IdComprobante, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Clave_Impuesto, .Clave_Impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.impuesto, .impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.importe, .importe, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Base, .Base, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TipoFactor, .TipoFactor, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TasaOCuota, .TasaOCuota, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>The payment's own columns; its related documents and taxes go to their books.</summary>
+        Private Function GetFieldValues(Pago As EntityObjects.Complementos.CLS_Pago) As List(Of CLS_FieldValues)
+            Try
+                Dim Values As New List(Of CLS_FieldValues)
+                With Pago
+                    Values.Add(New CLS_FieldValues("CuentaPago", .CuentaPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("FechaPago", .FechaPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("FormaDePagoP", .FormaDePagoP, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("MonedaP", .MonedaP, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TipoCambioP", .TipoCambioP, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Monto", .Monto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("NumOperacion", .NumOperacion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("RfcEmisorCtaOrd", .RfcEmisorCtaOrd, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("NomBancoOrdExt", .NomBancoOrdExt, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("CtaOrdenante", .CtaOrdenante, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("RfcEmisorCtaBen", .RfcEmisorCtaBen, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("CtaBeneficiario", .CtaBeneficiario, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TipoCadPago", .TipoCadPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("CertPago", .CertPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("CadPago", .CadPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("SelloPago", .SelloPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("OperacionId", .OperacionId, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("RFC", .RFC, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("IsGenerated", .IsGenerated, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ComprobanteId", .ComprobanteId, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ComprobanteBookId", .ComprobanteBookId, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TotalPropina", .TotalPropina, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("GranTotalPago", .GranTotalPago, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("NoDeControl", .NoDeControl, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones", .Observaciones, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones2", .Observaciones2, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones3", .Observaciones3, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones4", .Observaciones4, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones5", .Observaciones5, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones6", .Observaciones6, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones7", .Observaciones7, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones8", .Observaciones8, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones9", .Observaciones9, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Observaciones10", .Observaciones10, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Extranumerico", .Extranumerico, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico2", .Extranumerico2, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico3", .Extranumerico3, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico4", .Extranumerico4, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico5", .Extranumerico5, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico6", .Extranumerico6, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico7", .Extranumerico7, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico8", .Extranumerico8, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico9", .Extranumerico9, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("Extranumerico10", .Extranumerico10, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("TipoRelacionCFDIRelacionado", .TipoRelacionCFDIRelacionado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("UUIDCFDIRelacionado", .UUIDCFDIRelacionado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("IDCliente", .IDCliente, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Documento As EntityObjects.Complementos.CLS_DoctoRelacionado) As List(Of CLS_FieldValues)
+            Try
+                Dim Values As New List(Of CLS_FieldValues)
+                With Documento
+                    Values.Add(New CLS_FieldValues("IdDocumento", .IdDocumento, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Serie", .Serie, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Folio", .Folio, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("MonedaDR", .MonedaDR, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TipoCambioDR", .TipoCambioDR, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("MetodoDePagoDR", .MetodoDePagoDR, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("NumParcialidad", .NumParcialidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ImpSaldoAnt", .ImpSaldoAnt, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ImpPagado", .ImpPagado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ImpSaldoInsoluto", .ImpSaldoInsoluto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("OperacionId", .OperacionId, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("NoControl", .NoControl, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("ResidenciaFiscal", .ResidenciaFiscal, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("NumRegIdTrib", .NumRegIdTrib, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TipoCambioFactura", .TipoCambioFactura, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues("PropinaAnt", .PropinaAnt, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("GranTotal", .GranTotal, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("PropinaPagada", .PropinaPagada, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("PropinaInsoluto", .PropinaInsoluto, ModEnums.FieldType.Texto))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Impuestos As EntityObjects.Complementos.CLS_Impuestos) As List(Of CLS_FieldValues)
+            Try
+                Dim Values As New List(Of CLS_FieldValues)
+                With Impuestos
+                    Values.Add(New CLS_FieldValues("TotalImpuestosRetenidos", .TotalImpuestosRetenidos, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TotalImpuestosTrasladados", .TotalImpuestosTrasladados, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("OperacionId", .OperacionId, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Traslado As EntityObjects.Complementos.CLS_Traslado) As List(Of CLS_FieldValues)
+            Try
+                Dim Values As New List(Of CLS_FieldValues)
+                With Traslado
+                    Values.Add(New CLS_FieldValues("Impuesto", .Impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TipoFactor", .TipoFactor, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("TasaOCuota", .TasaOCuota, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Importe", .Importe, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("OperacionId", .OperacionId, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Retencion As EntityObjects.Complementos.CLS_Retencion) As List(Of CLS_FieldValues)
+            Try
+                Dim Values As New List(Of CLS_FieldValues)
+                With Retencion
+                    Values.Add(New CLS_FieldValues("Impuesto", .Impuesto, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("Importe", .Importe, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues("OperacionId", .OperacionId, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        ''' <summary>The foreign-trade header with its issuer, owner, receiver and addressee (and their addresses) in their prefixed columns.</summary>
+        Private Function GetFieldValues(ComercioExterior As EntityObjects.Complementos.CLS_ComercioExteriorInfo) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_ComercioExteriorInfo.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                With ComercioExterior
+                    Values.Add(New CLS_FieldValues(FN.Version, .Version, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.MotivoTraslado, .MotivoTraslado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.TipoOperacion, .TipoOperacion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ClaveDePedimento, .ClaveDePedimento, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.CertificadoOrigen, .CertificadoOrigen, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.NumCertificadoOrigen, .NumCertificadoOrigen, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroExportadorConfiable, .NumeroExportadorConfiable, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Incoterm, .Incoterm, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Subdivision, .Subdivision, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.Observaciones, .Observaciones, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.TipoCambioUSD, .TipoCambioUSD, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.TotalUSD, .TotalUSD, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.OperacionId, .OperacionId, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.OperacionBookId, .OperacionBookId, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.OperacionGenericId, .OperacionGenericId, ModEnums.FieldType.Numeric))
+                    If .Emisor IsNot Nothing Then
+                        Values.Add(New CLS_FieldValues(New EntityObjects.Complementos.CLS_Emisor.FieldNames().Curp, .Emisor.Curp, ModEnums.FieldType.Texto))
+                        Values.AddRange(GetFieldValues(.Emisor.Domicilio))
+                    End If
+                    If .Propietario IsNot Nothing Then
+                        Dim FNPropietario As New EntityObjects.Complementos.CLS_Propietario.FieldNames
+                        Values.Add(New CLS_FieldValues(FNPropietario.PropietarioNumRegIdTrib, .Propietario.NumRegIdTrib, ModEnums.FieldType.Texto))
+                        Values.Add(New CLS_FieldValues(FNPropietario.ResidenciaFiscal, .Propietario.ResidenciaFiscal, ModEnums.FieldType.Texto))
+                    End If
+                    If .Receptor IsNot Nothing Then
+                        Dim FNReceptor As New EntityObjects.Complementos.CLS_Receptor.FieldNames
+                        Values.Add(New CLS_FieldValues(FNReceptor.Curp, .Receptor.Curp, ModEnums.FieldType.Texto))
+                        Values.Add(New CLS_FieldValues(FNReceptor.NumRegIdTrib, .Receptor.NumRegIdTrib, ModEnums.FieldType.Texto))
+                        Values.AddRange(GetFieldValues(.Receptor.Domicilio))
+                    End If
+                    If .Destinatario IsNot Nothing Then
+                        Dim FNDestinatario As New EntityObjects.Complementos.CLS_Destinatario.FieldNames
+                        Values.Add(New CLS_FieldValues(FNDestinatario.NumRegIdTrib, .Destinatario.NumRegIdTrib, ModEnums.FieldType.Texto))
+                        Values.Add(New CLS_FieldValues(FNDestinatario.Rfc, .Destinatario.Rfc, ModEnums.FieldType.Texto))
+                        Values.Add(New CLS_FieldValues(FNDestinatario.Curp, .Destinatario.Curp, ModEnums.FieldType.Texto))
+                        Values.Add(New CLS_FieldValues(FNDestinatario.Nombre, .Destinatario.Nombre, ModEnums.FieldType.Texto))
+                        Values.AddRange(GetFieldValues(.Destinatario.Domicilio))
+                    End If
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Domicilio As EntityObjects.Complementos.CLS_DomicilioEmisor) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_DomicilioEmisor.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                If Domicilio Is Nothing Then Return Values
+                With Domicilio
+                    Values.Add(New CLS_FieldValues(FN.Calle, .Calle, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroExterior, .NumeroExterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroInterior, .NumeroInterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Colonia, .Colonia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Localidad, .Localidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Referencia, .Referencia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Municipio, .Municipio, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Estado, .Estado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Pais, .Pais, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.CodigoPostal, .CodigoPostal, ModEnums.FieldType.Texto))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Domicilio As EntityObjects.Complementos.CLS_DomicilioReceptor) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_DomicilioReceptor.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                If Domicilio Is Nothing Then Return Values
+                With Domicilio
+                    Values.Add(New CLS_FieldValues(FN.Calle, .Calle, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroExterior, .NumeroExterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroInterior, .NumeroInterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Colonia, .Colonia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Localidad, .Localidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Referencia, .Referencia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Municipio, .Municipio, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Estado, .Estado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Pais, .Pais, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.CodigoPostal, .CodigoPostal, ModEnums.FieldType.Texto))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Domicilio As EntityObjects.Complementos.CLS_DomicilioDestinatario) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_DomicilioDestinatario.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                If Domicilio Is Nothing Then Return Values
+                With Domicilio
+                    Values.Add(New CLS_FieldValues(FN.Calle, .Calle, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroExterior, .NumeroExterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroInterior, .NumeroInterior, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Colonia, .Colonia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Localidad, .Localidad, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Referencia, .Referencia, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Municipio, .Municipio, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Estado, .Estado, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Pais, .Pais, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.CodigoPostal, .CodigoPostal, ModEnums.FieldType.Texto))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Mercancia As EntityObjects.Complementos.CLS_Mercancia) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_Mercancia.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                With Mercancia
+                    Values.Add(New CLS_FieldValues(FN.NoIdentificacion, .NoIdentificacion, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.FraccionArancelaria, .FraccionArancelaria, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.CantidadAduana, .CantidadAduana, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.UnidadAduana, .UnidadAduana, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.ValorUnitarioAduana, .ValorUnitarioAduana, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.ValorDolares, .ValorDolares, ModEnums.FieldType.Numeric))
+                    Values.Add(New CLS_FieldValues(FN.OperacionId, .OperacionId, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Function GetFieldValues(Descripcion As EntityObjects.Complementos.CLS_DescripcionEspecifica) As List(Of CLS_FieldValues)
+            Try
+                Dim FN As New EntityObjects.Complementos.CLS_DescripcionEspecifica.FieldNames
+                Dim Values As New List(Of CLS_FieldValues)
+                With Descripcion
+                    Values.Add(New CLS_FieldValues(FN.Marca, .Marca, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.Modelo, .Modelo, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.SubModelo, .SubModelo, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.NumeroSerie, .NumeroSerie, ModEnums.FieldType.Texto))
+                    Values.Add(New CLS_FieldValues(FN.OperacionId, .OperacionId, ModEnums.FieldType.Numeric))
+                End With
+                Return Values
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetFieldValues: {0}", ex.Message))
+            End Try
+        End Function
+
         ''' <summary>
         ''' Adds one CFDI to the books of BooksList under local ids (the Id* counters): the gMaestra
         ''' row, its comprobante and lines, taxes, payments, foreign-trade parts and a log row.
@@ -734,61 +1276,80 @@ Namespace DataLayer
         Public Function BuildDataBooksG(Maestra As CLS_gMaestraInfo, Comprobante As CLS_gComprobanteInfo, Traslados As List(Of CLS_gTrasladosInfo), Retenciones As List(Of CLS_gRetencionesInfo),
                                         Pagos As List(Of EntityObjects.Complementos.CLS_Pago), ComercioExterior As List(Of EntityObjects.Complementos.CLS_ComercioExteriorInfo),
                                         FileName As String, Addenda As Object, Vales As Object) As String
-            Dim Snap = MemberwiseClone(), Added As New List(Of DataRow)
+            Dim Snap As CLS_gMaestraDAL = MemberwiseClone(), Added As New List(Of DataRow)
             Try
+                Dim gComprobanteDAL As New CLS_gComprobanteDAL
                 Dim M = IdMaestra
-                AddRow(BookName, Maestra, M, Added)
+                AddRow(BookName, GetFieldValues(Maestra), M, Added)
                 If Comprobante IsNot Nothing Then
-                    AddRow(CLS_gComprobanteDAL.m_BookName, Comprobante, IdComprobante, Added, "IdgMaestra", M)
+                    AddRow(CLS_gComprobanteDAL.m_BookName, gComprobanteDAL.GetFieldValues(Comprobante), IdComprobante, Added, "IdgMaestra", M)
                     For Each D In If(Comprobante.Detalle, New List(Of CLS_gComprobanteDetalleInfo))
-                        AddRow(CLS_gComprobanteDAL.m_BookDetailName, D, IdComprobante, Added) : IdDetalleComprobante += 1
+                        AddRow(CLS_gComprobanteDAL.m_BookDetailName, gComprobanteDAL.GetFieldValues(D), IdComprobante, Added) : IdDetalleComprobante += 1
                     Next
                 End If
                 For Each T In If(Traslados, New List(Of CLS_gTrasladosInfo))
-                    AddRow("gTraslados", T, IdImpuestoTras, Added, "IdComprobante", IdComprobante) : IdImpuestoTras += 1
+                    AddRow("gTraslados", GetFieldValues(T), IdImpuestoTras, Added, "IdComprobante", IdComprobante) : IdImpuestoTras += 1
                 Next
                 For Each T In If(Retenciones, New List(Of CLS_gRetencionesInfo))
-                    AddRow("gRetenciones", T, IdImpuestoRet, Added, "IdComprobante", IdComprobante) : IdImpuestoRet += 1
+                    AddRow("gRetenciones", GetFieldValues(T), IdImpuestoRet, Added, "IdComprobante", IdComprobante) : IdImpuestoRet += 1
                 Next
                 For Each P In If(Pagos, New List(Of EntityObjects.Complementos.CLS_Pago))
-                    AddRow("ComplementosPagosPago", P, IdPago, Added, "OperacionId", M)
+                    AddRow("ComplementosPagosPago", GetFieldValues(P), IdPago, Added, "OperacionId", M)
                     For Each D In If(P.Documentos, New List(Of EntityObjects.Complementos.CLS_DoctoRelacionado))
-                        AddRow("ComplementosPagosDoctoRelacionado", D, IdPagoDocto, Added, "OperacionId", IdPago) : IdPagoDocto += 1
+                        AddRow("ComplementosPagosDoctoRelacionado", GetFieldValues(D), IdPagoDocto, Added, "OperacionId", IdPago) : IdPagoDocto += 1
                     Next
                     For Each I In If(P.Impuestos, New List(Of EntityObjects.Complementos.CLS_Impuestos))
-                        AddRow("ComplementosPagosImpuestos", I, IdPagoImpuesto, Added, "OperacionId", IdPago)
+                        AddRow("ComplementosPagosImpuestos", GetFieldValues(I), IdPagoImpuesto, Added, "OperacionId", IdPago)
                         For Each T In If(I.Traslados, New List(Of EntityObjects.Complementos.CLS_Traslado))
-                            AddRow("ComplementosPagosTraslado", T, IdPagoTras, Added, "OperacionId", IdPagoImpuesto) : IdPagoTras += 1
+                            AddRow("ComplementosPagosTraslado", GetFieldValues(T), IdPagoTras, Added, "OperacionId", IdPagoImpuesto) : IdPagoTras += 1
                         Next
                         For Each T In If(I.Retenciones, New List(Of EntityObjects.Complementos.CLS_Retencion))
-                            AddRow("ComplementosPagosRetencion", T, IdPagoRet, Added, "OperacionId", IdPagoImpuesto) : IdPagoRet += 1
+                            AddRow("ComplementosPagosRetencion", GetFieldValues(T), IdPagoRet, Added, "OperacionId", IdPagoImpuesto) : IdPagoRet += 1
                         Next
                         IdPagoImpuesto += 1
                     Next
                     IdPago += 1
                 Next
                 For Each CE In If(ComercioExterior, New List(Of EntityObjects.Complementos.CLS_ComercioExteriorInfo))
-                    AddRow("gComercioExterior", CE, IdComercioExterior, Added, "OperacionId", M)
+                    AddRow("gComercioExterior", GetFieldValues(CE), IdComercioExterior, Added, "OperacionId", M)
                     For Each Mer In If(CE.Mercancias, New List(Of EntityObjects.Complementos.CLS_Mercancia))
-                        AddRow("gComercioExteriorMercancia", Mer, IdComercioExteriorMercancia, Added, "OperacionId", IdComercioExterior)
+                        AddRow("gComercioExteriorMercancia", GetFieldValues(Mer), IdComercioExteriorMercancia, Added, "OperacionId", IdComercioExterior)
                         For Each De In If(Mer.DescripcionesEspecificas, New List(Of EntityObjects.Complementos.CLS_DescripcionEspecifica))
-                            AddRow("gMercanciaDescripcionEspecifica", De, IdMercanciaDescripcionEspecifica, Added, "OperacionId", IdComercioExteriorMercancia) : IdMercanciaDescripcionEspecifica += 1
+                            AddRow("gMercanciaDescripcionEspecifica", GetFieldValues(De), IdMercanciaDescripcionEspecifica, Added, "OperacionId", IdComercioExteriorMercancia) : IdMercanciaDescripcionEspecifica += 1
                         Next
                         IdComercioExteriorMercancia += 1
                     Next
                     IdComercioExterior += 1
                 Next
-                AddRow("gBitacora", New Dictionary(Of String, Object) From {{"Message", "Importado ok"}, {"FechaImportacion", Now}, {"Usuario", gUsuario.Iniciales},
-                       {"FileName", If(String.IsNullOrEmpty(FileName), Maestra.uuid, FileName)}, {"Origen", Maestra.Origen}}, IdBitacora, Added, "IdgMaestra", M)
+                Dim Bitacora As New List(Of CLS_FieldValues)
+                Bitacora.Add(New CLS_FieldValues("Message", "Importado ok", ModEnums.FieldType.Texto))
+                Bitacora.Add(New CLS_FieldValues("FechaImportacion", Now, ModEnums.FieldType.DateTime))
+                Bitacora.Add(New CLS_FieldValues("FileName", If(String.IsNullOrEmpty(FileName), Maestra.uuid, FileName), ModEnums.FieldType.Texto))
+                Bitacora.Add(New CLS_FieldValues("Origen", Maestra.Origen, ModEnums.FieldType.Texto))
+                AddRow("gBitacora", Bitacora, IdBitacora, Added, "IdgMaestra", M)
                 IdBitacora += 1
                 If Comprobante IsNot Nothing Then IdComprobante += 1
                 IdMaestra += 1
                 Return String.Empty
             Catch ex As Exception
                 Added.ForEach(Sub(r) r.Table.Rows.Remove(r))
-                For Each F In GetType(CLS_gMaestraDAL).GetFields.Where(Function(x) x.Name.StartsWith("Id"))
-                    F.SetValue(Me, F.GetValue(Snap))
-                Next
+                IdMaestra = Snap.IdMaestra
+                IdComprobante = Snap.IdComprobante
+                IdDetalleComprobante = Snap.IdDetalleComprobante
+                IdImpuestoTras = Snap.IdImpuestoTras
+                IdImpuestoRet = Snap.IdImpuestoRet
+                IdPago = Snap.IdPago
+                IdPagoDocto = Snap.IdPagoDocto
+                IdPagoImpuesto = Snap.IdPagoImpuesto
+                IdPagoRet = Snap.IdPagoRet
+                IdPagoTras = Snap.IdPagoTras
+                IdRecibo = Snap.IdRecibo
+                IdBitacora = Snap.IdBitacora
+                IdComercioExterior = Snap.IdComercioExterior
+                IdComercioExteriorMercancia = Snap.IdComercioExteriorMercancia
+                IdMercanciaDescripcionEspecifica = Snap.IdMercanciaDescripcionEspecifica
+                IdFileAttach = Snap.IdFileAttach
+                IdImpuestoProducto = Snap.IdImpuestoProducto
                 Return ex.Message
             End Try
         End Function
@@ -811,9 +1372,9 @@ Namespace DataLayer
                         Next
                         Dim Local = CInt(R("NUM_DOC")), Lines As List(Of List(Of CLS_FieldValues)) = Nothing
                         If B.BookName = CLS_gComprobanteDAL.m_BookName AndAlso Det IsNot Nothing AndAlso Det.DataContent IsNot Nothing Then
-                            Lines = Det.DataContent.Select($"NUM_DOC = {Local}").Select(Function(d) ToFieldValues(RowValues(d))).ToList
+                            Lines = Det.DataContent.Select($"NUM_DOC = {Local}").Select(Function(d) RowValues(d)).ToList
                         End If
-                        Ids(Local) = Functions.InsertinBook(B.BookName, ToFieldValues(RowValues(R)), Lines, ConnectionString)
+                        Ids(Local) = Functions.InsertinBook(B.BookName, RowValues(R), Lines, ConnectionString)
                         R("NUM_DOC") = Ids(Local)
                     Next
                 Next
@@ -823,12 +1384,20 @@ Namespace DataLayer
             End Try
         End Function
 
-        Private Shared Function RowValues(R As DataRow) As Dictionary(Of String, Object)
-            Dim D As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        ''' <summary>The values a book row holds, housekeeping columns left out; a date goes as yyyy-MM-dd HH:mm:ss.</summary>
+        Private Shared Function RowValues(R As DataRow) As List(Of CLS_FieldValues)
+            Dim Values As New List(Of CLS_FieldValues)
             For Each C As DataColumn In R.Table.Columns
-                If Not IsDBNull(R(C)) AndAlso Not Keys.Contains(C.ColumnName.ToUpper) Then D(C.ColumnName) = R(C)
+                If IsDBNull(R(C)) OrElse Keys.Contains(C.ColumnName.ToUpper) Then Continue For
+                If TypeOf R(C) Is Date Then
+                    Values.Add(New CLS_FieldValues(C.ColumnName, CDate(R(C)).ToString("yyyy-MM-dd HH:mm:ss"), ModEnums.FieldType.DateTime))
+                ElseIf TypeOf R(C) Is String Then
+                    Values.Add(New CLS_FieldValues(C.ColumnName, R(C), ModEnums.FieldType.Texto))
+                Else
+                    Values.Add(New CLS_FieldValues(C.ColumnName, R(C), ModEnums.FieldType.Numeric))
+                End If
             Next
-            Return D
+            Return Values
         End Function
 
         ''' <summary>UUIDs of the quoted list already in gMaestra (column UUID).</summary>
@@ -867,42 +1436,252 @@ Namespace DataLayer
         End Function
 
         ''' <summary>
-        ''' Fills an object from an XML element: attributes go to same-named scalar properties, child
-        ''' elements to same-named parts or list properties (a wrapper such as Mercancias holds the
-        ''' items); DoctoRelacionado elements go to Documentos.
+        ''' The elements a list part holds: its children when each is an item of it (Mercancia in
+        ''' Mercancias, Traslado in Traslados), else the element itself (DoctoRelacionado, Impuestos).
         ''' </summary>
-        Private Shared Function FromXml(Of T)(Obj As T, El As XmlElement) As T
-            For Each A As XmlAttribute In El.Attributes
-                SetProp(Obj, A.LocalName, A.Value)
-            Next
-            For Each Child In El.ChildNodes.OfType(Of XmlElement)
-                Dim P = Obj.GetType.GetProperty(If(Child.LocalName = "DoctoRelacionado", "Documentos", Child.LocalName), BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
-                If P Is Nothing OrElse Scalar(P.PropertyType) Then Continue For
-                Dim V = If(P.GetValue(Obj, Nothing), Activator.CreateInstance(P.PropertyType))
-                P.SetValue(Obj, V, Nothing)
-                If P.PropertyType.IsGenericType Then
-                    Dim Items = Child.ChildNodes.OfType(Of XmlElement).ToList
-                    If Items.Count = 0 OrElse Not Items.All(Function(i) Child.LocalName.StartsWith(i.LocalName)) Then Items = New List(Of XmlElement) From {Child}
-                    For Each It In Items
-                        V.Add(FromXml(Activator.CreateInstance(P.PropertyType.GetGenericArguments(0)), It))
-                    Next
-                Else
-                    FromXml(V, Child)
+        Private Shared Function GetItemsG(Element As XmlElement) As List(Of XmlElement)
+            Dim Items As New List(Of XmlElement)
+            For Each Child As XmlNode In Element.ChildNodes
+                If TypeOf Child Is XmlElement Then
+                    If Not Element.LocalName.StartsWith(Child.LocalName) Then Return New List(Of XmlElement) From {Element}
+                    Items.Add(CType(Child, XmlElement))
                 End If
             Next
-            Return Obj
+            If Items.Count = 0 Then Items.Add(Element)
+            Return Items
         End Function
+
+        ''' <summary>A payment of the payment complement with its related documents and taxes; texts are trimmed.</summary>
+        Private Shared Function GetPagoG(Element As XmlElement) As EntityObjects.Complementos.CLS_Pago
+            Try
+                Dim Pago As New EntityObjects.Complementos.CLS_Pago
+                With Pago
+                    If Element.HasAttribute("FechaPago") Then .FechaPago = Element.GetAttribute("FechaPago").Trim
+                    If Element.HasAttribute("FormaDePagoP") Then .FormaDePagoP = Element.GetAttribute("FormaDePagoP").Trim
+                    If Element.HasAttribute("MonedaP") Then .MonedaP = Element.GetAttribute("MonedaP").Trim
+                    If Element.HasAttribute("TipoCambioP") Then .TipoCambioP = Element.GetAttribute("TipoCambioP").Trim
+                    If Element.HasAttribute("Monto") Then .Monto = Element.GetAttribute("Monto").Trim
+                    If Element.HasAttribute("NumOperacion") Then .NumOperacion = Element.GetAttribute("NumOperacion").Trim
+                    If Element.HasAttribute("RfcEmisorCtaOrd") Then .RfcEmisorCtaOrd = Element.GetAttribute("RfcEmisorCtaOrd").Trim
+                    If Element.HasAttribute("NomBancoOrdExt") Then .NomBancoOrdExt = Element.GetAttribute("NomBancoOrdExt").Trim
+                    If Element.HasAttribute("CtaOrdenante") Then .CtaOrdenante = Element.GetAttribute("CtaOrdenante").Trim
+                    If Element.HasAttribute("RfcEmisorCtaBen") Then .RfcEmisorCtaBen = Element.GetAttribute("RfcEmisorCtaBen").Trim
+                    If Element.HasAttribute("CtaBeneficiario") Then .CtaBeneficiario = Element.GetAttribute("CtaBeneficiario").Trim
+                    If Element.HasAttribute("TipoCadPago") Then .TipoCadPago = Element.GetAttribute("TipoCadPago").Trim
+                    If Element.HasAttribute("CertPago") Then .CertPago = Element.GetAttribute("CertPago").Trim
+                    If Element.HasAttribute("CadPago") Then .CadPago = Element.GetAttribute("CadPago").Trim
+                    If Element.HasAttribute("SelloPago") Then .SelloPago = Element.GetAttribute("SelloPago").Trim
+                    For Each Child As XmlNode In Element.ChildNodes
+                        If Child.LocalName = "DoctoRelacionado" Then
+                            For Each Item As XmlElement In GetItemsG(CType(Child, XmlElement))
+                                .Documentos.Add(GetDoctoRelacionadoG(Item))
+                            Next
+                        ElseIf Child.LocalName = "Impuestos" Then
+                            For Each Item As XmlElement In GetItemsG(CType(Child, XmlElement))
+                                .Impuestos.Add(GetImpuestosG(Item))
+                            Next
+                        End If
+                    Next
+                End With
+                Return Pago
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetPagoG: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Shared Function GetDoctoRelacionadoG(Element As XmlElement) As EntityObjects.Complementos.CLS_DoctoRelacionado
+            Dim Documento As New EntityObjects.Complementos.CLS_DoctoRelacionado
+            With Documento
+                If Element.HasAttribute("IdDocumento") Then .IdDocumento = Element.GetAttribute("IdDocumento").Trim
+                If Element.HasAttribute("Serie") Then .Serie = Element.GetAttribute("Serie").Trim
+                If Element.HasAttribute("Folio") Then .Folio = Element.GetAttribute("Folio").Trim
+                If Element.HasAttribute("MonedaDR") Then .MonedaDR = Element.GetAttribute("MonedaDR").Trim
+                If Element.HasAttribute("TipoCambioDR") Then .TipoCambioDR = Element.GetAttribute("TipoCambioDR").Trim
+                If Element.HasAttribute("MetodoDePagoDR") Then .MetodoDePagoDR = Element.GetAttribute("MetodoDePagoDR").Trim
+                If Element.HasAttribute("NumParcialidad") Then .NumParcialidad = Element.GetAttribute("NumParcialidad").Trim
+                If Element.HasAttribute("ImpSaldoAnt") Then .ImpSaldoAnt = Element.GetAttribute("ImpSaldoAnt").Trim
+                If Element.HasAttribute("ImpPagado") Then .ImpPagado = Element.GetAttribute("ImpPagado").Trim
+                If Element.HasAttribute("ImpSaldoInsoluto") Then .ImpSaldoInsoluto = Element.GetAttribute("ImpSaldoInsoluto").Trim
+            End With
+            Return Documento
+        End Function
+
+        ''' <summary>The taxes of a payment (complement 1.0) with their withholdings and transfers.</summary>
+        Private Shared Function GetImpuestosG(Element As XmlElement) As EntityObjects.Complementos.CLS_Impuestos
+            Dim Impuestos As New EntityObjects.Complementos.CLS_Impuestos
+            With Impuestos
+                If Element.HasAttribute("TotalImpuestosRetenidos") Then .TotalImpuestosRetenidos = Element.GetAttribute("TotalImpuestosRetenidos").Trim
+                If Element.HasAttribute("TotalImpuestosTrasladados") Then .TotalImpuestosTrasladados = Element.GetAttribute("TotalImpuestosTrasladados").Trim
+                For Each Child As XmlNode In Element.ChildNodes
+                    If Child.LocalName = "Retenciones" Then
+                        For Each Item As XmlElement In GetItemsG(CType(Child, XmlElement))
+                            Dim Retencion As New EntityObjects.Complementos.CLS_Retencion
+                            If Item.HasAttribute("Impuesto") Then Retencion.Impuesto = Item.GetAttribute("Impuesto").Trim
+                            If Item.HasAttribute("Importe") Then Retencion.Importe = Item.GetAttribute("Importe").Trim
+                            .Retenciones.Add(Retencion)
+                        Next
+                    ElseIf Child.LocalName = "Traslados" Then
+                        For Each Item As XmlElement In GetItemsG(CType(Child, XmlElement))
+                            Dim Traslado As New EntityObjects.Complementos.CLS_Traslado
+                            If Item.HasAttribute("Impuesto") Then Traslado.Impuesto = Item.GetAttribute("Impuesto").Trim
+                            If Item.HasAttribute("TipoFactor") Then Traslado.TipoFactor = Item.GetAttribute("TipoFactor").Trim
+                            If Item.HasAttribute("TasaOCuota") Then Traslado.TasaOCuota = Item.GetAttribute("TasaOCuota").Trim
+                            If Item.HasAttribute("Importe") Then Traslado.Importe = Item.GetAttribute("Importe").Trim
+                            .Traslados.Add(Traslado)
+                        Next
+                    End If
+                Next
+            End With
+            Return Impuestos
+        End Function
+
+        ''' <summary>
+        ''' A foreign-trade complement with its issuer, owner, receiver, addressee (each with its
+        ''' address) and goods; texts are trimmed, a blank number is 0.
+        ''' </summary>
+        Private Shared Function GetComercioExteriorG(Element As XmlElement) As EntityObjects.Complementos.CLS_ComercioExteriorInfo
+            Try
+                Dim ComercioExterior As New EntityObjects.Complementos.CLS_ComercioExteriorInfo
+                With ComercioExterior
+                    If Element.HasAttribute("Version") Then .Version = Element.GetAttribute("Version").Trim
+                    If Element.HasAttribute("MotivoTraslado") Then .MotivoTraslado = Element.GetAttribute("MotivoTraslado").Trim
+                    If Element.HasAttribute("TipoOperacion") Then .TipoOperacion = Element.GetAttribute("TipoOperacion").Trim
+                    If Element.HasAttribute("ClaveDePedimento") Then .ClaveDePedimento = Element.GetAttribute("ClaveDePedimento").Trim
+                    If Element.HasAttribute("CertificadoOrigen") Then .CertificadoOrigen = If(Element.GetAttribute("CertificadoOrigen").Trim = "", 0, Convert.ToInt32(Element.GetAttribute("CertificadoOrigen"), CultureInfo.InvariantCulture))
+                    If Element.HasAttribute("NumCertificadoOrigen") Then .NumCertificadoOrigen = Element.GetAttribute("NumCertificadoOrigen").Trim
+                    If Element.HasAttribute("NumeroExportadorConfiable") Then .NumeroExportadorConfiable = Element.GetAttribute("NumeroExportadorConfiable").Trim
+                    If Element.HasAttribute("Incoterm") Then .Incoterm = Element.GetAttribute("Incoterm").Trim
+                    If Element.HasAttribute("Subdivision") Then .Subdivision = If(Element.GetAttribute("Subdivision").Trim = "", 0, Convert.ToInt32(Element.GetAttribute("Subdivision"), CultureInfo.InvariantCulture))
+                    If Element.HasAttribute("Observaciones") Then .Observaciones = Element.GetAttribute("Observaciones").Trim
+                    If Element.HasAttribute("TipoCambioUSD") Then .TipoCambioUSD = If(Element.GetAttribute("TipoCambioUSD").Trim = "", 0, Convert.ToDecimal(Element.GetAttribute("TipoCambioUSD"), CultureInfo.InvariantCulture))
+                    If Element.HasAttribute("TotalUSD") Then .TotalUSD = If(Element.GetAttribute("TotalUSD").Trim = "", 0, Convert.ToDecimal(Element.GetAttribute("TotalUSD"), CultureInfo.InvariantCulture))
+                    For Each Child As XmlNode In Element.ChildNodes
+                        Dim Part As XmlElement = TryCast(Child, XmlElement)
+                        If Part Is Nothing Then Continue For
+                        Select Case Part.LocalName
+                            Case "Emisor"
+                                If Part.HasAttribute("Curp") Then .Emisor.Curp = Part.GetAttribute("Curp").Trim
+                                For Each Domicilio As XmlNode In Part.ChildNodes
+                                    If Domicilio.LocalName = "Domicilio" Then SetDomicilioG(.Emisor.Domicilio, CType(Domicilio, XmlElement))
+                                Next
+                            Case "Propietario"
+                                If Part.HasAttribute("NumRegIdTrib") Then .Propietario.NumRegIdTrib = Part.GetAttribute("NumRegIdTrib").Trim
+                                If Part.HasAttribute("ResidenciaFiscal") Then .Propietario.ResidenciaFiscal = Part.GetAttribute("ResidenciaFiscal").Trim
+                            Case "Receptor"
+                                If Part.HasAttribute("Curp") Then .Receptor.Curp = Part.GetAttribute("Curp").Trim
+                                If Part.HasAttribute("NumRegIdTrib") Then .Receptor.NumRegIdTrib = Part.GetAttribute("NumRegIdTrib").Trim
+                                For Each Domicilio As XmlNode In Part.ChildNodes
+                                    If Domicilio.LocalName = "Domicilio" Then SetDomicilioG(.Receptor.Domicilio, CType(Domicilio, XmlElement))
+                                Next
+                            Case "Destinatario"
+                                If Part.HasAttribute("NumRegIdTrib") Then .Destinatario.NumRegIdTrib = Part.GetAttribute("NumRegIdTrib").Trim
+                                If Part.HasAttribute("Rfc") Then .Destinatario.Rfc = Part.GetAttribute("Rfc").Trim
+                                If Part.HasAttribute("Curp") Then .Destinatario.Curp = Part.GetAttribute("Curp").Trim
+                                If Part.HasAttribute("Nombre") Then .Destinatario.Nombre = Part.GetAttribute("Nombre").Trim
+                                For Each Domicilio As XmlNode In Part.ChildNodes
+                                    If Domicilio.LocalName = "Domicilio" Then SetDomicilioG(.Destinatario.Domicilio, CType(Domicilio, XmlElement))
+                                Next
+                            Case "Mercancias"
+                                For Each Item As XmlElement In GetItemsG(Part)
+                                    .Mercancias.Add(GetMercanciaG(Item))
+                                Next
+                        End Select
+                    Next
+                End With
+                Return ComercioExterior
+            Catch ex As Exception
+                Throw New Exception(String.Format("GetComercioExteriorG: {0}", ex.Message))
+            End Try
+        End Function
+
+        Private Shared Function GetMercanciaG(Element As XmlElement) As EntityObjects.Complementos.CLS_Mercancia
+            Dim Mercancia As New EntityObjects.Complementos.CLS_Mercancia
+            With Mercancia
+                If Element.HasAttribute("NoIdentificacion") Then .NoIdentificacion = Element.GetAttribute("NoIdentificacion").Trim
+                If Element.HasAttribute("FraccionArancelaria") Then .FraccionArancelaria = Element.GetAttribute("FraccionArancelaria").Trim
+                If Element.HasAttribute("CantidadAduana") Then .CantidadAduana = If(Element.GetAttribute("CantidadAduana").Trim = "", 0, Convert.ToDecimal(Element.GetAttribute("CantidadAduana"), CultureInfo.InvariantCulture))
+                If Element.HasAttribute("UnidadAduana") Then .UnidadAduana = Element.GetAttribute("UnidadAduana").Trim
+                If Element.HasAttribute("ValorUnitarioAduana") Then .ValorUnitarioAduana = If(Element.GetAttribute("ValorUnitarioAduana").Trim = "", 0, Convert.ToDecimal(Element.GetAttribute("ValorUnitarioAduana"), CultureInfo.InvariantCulture))
+                If Element.HasAttribute("ValorDolares") Then .ValorDolares = If(Element.GetAttribute("ValorDolares").Trim = "", 0, Convert.ToDecimal(Element.GetAttribute("ValorDolares"), CultureInfo.InvariantCulture))
+                For Each Child As XmlNode In Element.ChildNodes
+                    If Child.LocalName = "DescripcionesEspecificas" Then
+                        For Each Item As XmlElement In GetItemsG(CType(Child, XmlElement))
+                            Dim Descripcion As New EntityObjects.Complementos.CLS_DescripcionEspecifica
+                            If Item.HasAttribute("Marca") Then Descripcion.Marca = Item.GetAttribute("Marca").Trim
+                            If Item.HasAttribute("Modelo") Then Descripcion.Modelo = Item.GetAttribute("Modelo").Trim
+                            If Item.HasAttribute("SubModelo") Then Descripcion.SubModelo = Item.GetAttribute("SubModelo").Trim
+                            If Item.HasAttribute("NumeroSerie") Then Descripcion.NumeroSerie = Item.GetAttribute("NumeroSerie").Trim
+                            .DescripcionesEspecificas.Add(Descripcion)
+                        Next
+                    End If
+                Next
+            End With
+            Return Mercancia
+        End Function
+
+        Private Shared Sub SetDomicilioG(Domicilio As EntityObjects.Complementos.CLS_DomicilioEmisor, Element As XmlElement)
+            With Domicilio
+                If Element.HasAttribute("Calle") Then .Calle = Element.GetAttribute("Calle").Trim
+                If Element.HasAttribute("NumeroExterior") Then .NumeroExterior = Element.GetAttribute("NumeroExterior").Trim
+                If Element.HasAttribute("NumeroInterior") Then .NumeroInterior = Element.GetAttribute("NumeroInterior").Trim
+                If Element.HasAttribute("Colonia") Then .Colonia = Element.GetAttribute("Colonia").Trim
+                If Element.HasAttribute("Localidad") Then .Localidad = Element.GetAttribute("Localidad").Trim
+                If Element.HasAttribute("Referencia") Then .Referencia = Element.GetAttribute("Referencia").Trim
+                If Element.HasAttribute("Municipio") Then .Municipio = Element.GetAttribute("Municipio").Trim
+                If Element.HasAttribute("Estado") Then .Estado = Element.GetAttribute("Estado").Trim
+                If Element.HasAttribute("Pais") Then .Pais = Element.GetAttribute("Pais").Trim
+                If Element.HasAttribute("CodigoPostal") Then .CodigoPostal = Element.GetAttribute("CodigoPostal").Trim
+            End With
+        End Sub
+
+        Private Shared Sub SetDomicilioG(Domicilio As EntityObjects.Complementos.CLS_DomicilioReceptor, Element As XmlElement)
+            With Domicilio
+                If Element.HasAttribute("Calle") Then .Calle = Element.GetAttribute("Calle").Trim
+                If Element.HasAttribute("NumeroExterior") Then .NumeroExterior = Element.GetAttribute("NumeroExterior").Trim
+                If Element.HasAttribute("NumeroInterior") Then .NumeroInterior = Element.GetAttribute("NumeroInterior").Trim
+                If Element.HasAttribute("Colonia") Then .Colonia = Element.GetAttribute("Colonia").Trim
+                If Element.HasAttribute("Localidad") Then .Localidad = Element.GetAttribute("Localidad").Trim
+                If Element.HasAttribute("Referencia") Then .Referencia = Element.GetAttribute("Referencia").Trim
+                If Element.HasAttribute("Municipio") Then .Municipio = Element.GetAttribute("Municipio").Trim
+                If Element.HasAttribute("Estado") Then .Estado = Element.GetAttribute("Estado").Trim
+                If Element.HasAttribute("Pais") Then .Pais = Element.GetAttribute("Pais").Trim
+                If Element.HasAttribute("CodigoPostal") Then .CodigoPostal = Element.GetAttribute("CodigoPostal").Trim
+            End With
+        End Sub
+
+        Private Shared Sub SetDomicilioG(Domicilio As EntityObjects.Complementos.CLS_DomicilioDestinatario, Element As XmlElement)
+            With Domicilio
+                If Element.HasAttribute("Calle") Then .Calle = Element.GetAttribute("Calle").Trim
+                If Element.HasAttribute("NumeroExterior") Then .NumeroExterior = Element.GetAttribute("NumeroExterior").Trim
+                If Element.HasAttribute("NumeroInterior") Then .NumeroInterior = Element.GetAttribute("NumeroInterior").Trim
+                If Element.HasAttribute("Colonia") Then .Colonia = Element.GetAttribute("Colonia").Trim
+                If Element.HasAttribute("Localidad") Then .Localidad = Element.GetAttribute("Localidad").Trim
+                If Element.HasAttribute("Referencia") Then .Referencia = Element.GetAttribute("Referencia").Trim
+                If Element.HasAttribute("Municipio") Then .Municipio = Element.GetAttribute("Municipio").Trim
+                If Element.HasAttribute("Estado") Then .Estado = Element.GetAttribute("Estado").Trim
+                If Element.HasAttribute("Pais") Then .Pais = Element.GetAttribute("Pais").Trim
+                If Element.HasAttribute("CodigoPostal") Then .CodigoPostal = Element.GetAttribute("CodigoPostal").Trim
+            End With
+        End Sub
 
         ''' <summary>Payments of the payment complement of a CFDI file.</summary>
         Public Function GetPagosG(FileName As String) As List(Of EntityObjects.Complementos.CLS_Pago)
             Dim Doc As New XmlDocument
             Doc.Load(FileName)
-            Return Doc.GetElementsByTagName("Pago", "*").OfType(Of XmlElement).Where(Function(e) e.ParentNode.LocalName = "Pagos").Select(Function(e) FromXml(New EntityObjects.Complementos.CLS_Pago, e)).ToList
+            Dim Pagos As New List(Of EntityObjects.Complementos.CLS_Pago)
+            For Each Pago As XmlElement In Doc.GetElementsByTagName("Pago", "*")
+                If Pago.ParentNode.LocalName = "Pagos" Then Pagos.Add(GetPagoG(Pago))
+            Next
+            Return Pagos
         End Function
 
         ''' <summary>Foreign-trade complements (ComercioExterior) of a CFDI.</summary>
         Public Function GetComercioExterior(Comprobante As EntityObjects.cfdv3_3.Comprobante) As List(Of EntityObjects.Complementos.CLS_ComercioExteriorInfo)
-            Return Comprobante.Complemento.Any.Where(Function(e) e.LocalName = "ComercioExterior").Select(Function(e) FromXml(New EntityObjects.Complementos.CLS_ComercioExteriorInfo, e)).ToList
+            Dim Complementos As New List(Of EntityObjects.Complementos.CLS_ComercioExteriorInfo)
+            For Each Complemento As XmlElement In Comprobante.Complemento.Any
+                If Complemento.LocalName = "ComercioExterior" Then Complementos.Add(GetComercioExteriorG(Complemento))
+            Next
+            Return Complementos
         End Function
 #End Region
 
@@ -964,19 +1743,19 @@ Namespace DataLayer
 
 #Region "Indexes"
         Public Function BuidQueryAnioMesOrigenIndex() As String
-            Return IndexQuery(HT(BookName), "AnioMesOrigen", "Anio, Mes, Origen")
+            Return String.Format("IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'idx_{0}_AnioMesOrigen') CREATE INDEX [idx_{0}_AnioMesOrigen] ON [dbo].[{0}] (Anio, Mes, Origen)", HT(BookName))
         End Function
 
         Public Function BuildQueryResumenAnualIndex() As String
-            Return IndexQuery(HT(BookName), "ResumenAnual", "Anio, Origen, Cancelado")
+            Return String.Format("IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'idx_{0}_ResumenAnual') CREATE INDEX [idx_{0}_ResumenAnual] ON [dbo].[{0}] (Anio, Origen, Cancelado)", HT(BookName))
         End Function
 
         Public Function BuildQueryComprobantesImportadosIndex() As String
-            Return IndexQuery(HT(BookName), "UUID", "UUID")
+            Return String.Format("IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'idx_{0}_UUID') CREATE INDEX [idx_{0}_UUID] ON [dbo].[{0}] (UUID)", HT(BookName))
         End Function
 
         Public Function BuildQueryComprobantesConPagoIndex() As String
-            Return IndexQuery(HT("ComplementosPagosDoctoRelacionado"), "IdDocumento", "IdDocumento")
+            Return String.Format("IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'idx_{0}_IdDocumento') CREATE INDEX [idx_{0}_IdDocumento] ON [dbo].[{0}] (IdDocumento)", HT("ComplementosPagosDoctoRelacionado"))
         End Function
 
         Public Function CreateAnioMesOrigenIndex() As Boolean
@@ -1046,7 +1825,11 @@ Namespace DataLayer
 
         Public Function GetNominaExcel(Satellite As Integer, FieldsMaestra As CLS_gMaestraInfo.FieldNames, FieldsComprobante As CLS_gComprobanteInfo.FieldNames, FieldsRecibo As CLS_ReciboInfo.FieldNames) As String
             Dim Fm = FieldsMaestra
-            Return $"SELECT {Sel("m", Fm, "uuid", "Serie", "Folio", "FechaFacturacion", "RFCReceptor", "RazonSocialReceptor", "Subtotal", "Descuento", "Total")}, {Sel("r", FieldsRecibo, "NumEmpleado", "CURP", "Departamento", "Puesto", "FechaPago", "FechaInicialPago", "FechaFinalPago", "NumDiasPagados")} " &
+            Return $"SELECT m.{Fm.uuid} AS UUID, m.{Fm.Serie} AS Serie, m.{Fm.Folio} AS Folio, m.{Fm.FechaFacturacion} AS FechaFacturacion, m.{Fm.RFCReceptor} AS RFCReceptor, " &
+                   $"m.{Fm.RazonSocialReceptor} AS RazonSocialReceptor, m.{Fm.Subtotal} AS Subtotal, m.{Fm.Descuento} AS Descuento, m.{Fm.Total} AS Total, " &
+                   $"r.{FieldsRecibo.NumEmpleado} AS NumEmpleado, r.{FieldsRecibo.CURP} AS CURP, r.{FieldsRecibo.Departamento} AS Departamento, r.{FieldsRecibo.Puesto} AS Puesto, " &
+                   $"r.{FieldsRecibo.FechaPago} AS FechaPago, r.{FieldsRecibo.FechaInicialPago} AS FechaInicialPago, r.{FieldsRecibo.FechaFinalPago} AS FechaFinalPago, " &
+                   $"r.{FieldsRecibo.NumDiasPagados} AS NumDiasPagados " &
                    $"{Joins(Satellite, FieldsComprobante)} JOIN {Tbl(Satellite, "gRecibos")} r ON r.{FieldsRecibo.ComprobanteId} = c.NUM_DOC WHERE {Vigente(Fm)} AND m.{Fm.Origen} = 'Recibos de Nómina' AND {Entre(Fm, "@FECHA_I", "@FECHA_F")} ORDER BY m.{Fm.RazonSocialReceptor}"
         End Function
 
@@ -1062,28 +1845,43 @@ Namespace DataLayer
 
         Public Function GetPagosProveedoresClientes(Satellite As Integer, Origen As String, FieldsMaestra As CLS_gMaestraInfo.FieldNames, FieldsPagosPago As CLS_Pago.FieldNames, FieldsDocumenRel As CLS_DoctoRelacionado.FieldNames) As String
             Dim Fm = FieldsMaestra, Fp = FieldsPagosPago, Fd = FieldsDocumenRel
-            Return $"SELECT {Sel("m", Fm, "uuid", "Serie", "Folio", "RFCEmisor", "RazonSocialEmisor", "RFCReceptor", "RazonSocialReceptor", "Cancelado")}, {Sel("p", Fp, "FechaPago", "FormaDePagoP", "MonedaP", "TipoCambioP", "Monto")}, " &
-                   $"{Sel("d", Fd, "IdDocumento", "Serie", "Folio", "NumParcialidad", "ImpSaldoAnt", "ImpPagado", "ImpSaldoInsoluto")} {PagosFrom(Satellite, Fm, Fp, Fd)} WHERE m.{Fm.Origen} = {Con(Origen)} AND {PagosWhere(Fm, Fp)} ORDER BY p.{Fp.FechaPago}"
+            Return $"SELECT m.{Fm.uuid} AS UUID, m.{Fm.Serie} AS Serie, m.{Fm.Folio} AS Folio, m.{Fm.RFCEmisor} AS RFCEmisor, m.{Fm.RazonSocialEmisor} AS RazonSocialEmisor, " &
+                   $"m.{Fm.RFCReceptor} AS RFCReceptor, m.{Fm.RazonSocialReceptor} AS RazonSocialReceptor, m.{Fm.Cancelado} AS Cancelado, p.{Fp.FechaPago} AS FechaPago, " &
+                   $"p.{Fp.FormaDePagoP} AS FormaDePagoP, p.{Fp.MonedaP} AS MonedaP, p.{Fp.TipoCambioP} AS TipoCambioP, p.{Fp.Monto} AS Monto, " &
+                   $"d.{Fd.IdDocumento} AS IdDocumento, d.{Fd.Serie} AS Serie, d.{Fd.Folio} AS Folio, d.{Fd.NumParcialidad} AS NumParcialidad, d.{Fd.ImpSaldoAnt} AS ImpSaldoAnt, " &
+                   $"d.{Fd.ImpPagado} AS ImpPagado, " &
+                   $"d.{Fd.ImpSaldoInsoluto} AS ImpSaldoInsoluto {PagosFrom(Satellite, Fm, Fp, Fd)} WHERE m.{Fm.Origen} = {Con(Origen)} AND {PagosWhere(Fm, Fp)} ORDER BY p.{Fp.FechaPago}"
         End Function
 
         Public Function GetFacturasPagosProveedoresClientesScript(Satellite As Integer, Origen As String, FieldsMaestra As CLS_gMaestraInfo.FieldNames, FieldsPagosPago As CLS_Pago.FieldNames, FieldsDocumenRel As CLS_DoctoRelacionado.FieldNames) As String
             Dim Fm = FieldsMaestra, Fp = FieldsPagosPago, Fd = FieldsDocumenRel
-            Return $"SELECT {Sel("f", Fm, "uuid", "Serie", "Folio", "FechaFacturacion", "RFCEmisor", "RazonSocialEmisor", "RFCReceptor", "RazonSocialReceptor", "Moneda", "Total")}, {Sel("d", Fd, "NumParcialidad", "ImpSaldoAnt", "ImpPagado", "ImpSaldoInsoluto")}, " &
+            Return $"SELECT f.{Fm.uuid} AS UUID, f.{Fm.Serie} AS Serie, f.{Fm.Folio} AS Folio, f.{Fm.FechaFacturacion} AS FechaFacturacion, f.{Fm.RFCEmisor} AS RFCEmisor, " &
+                   $"f.{Fm.RazonSocialEmisor} AS RazonSocialEmisor, f.{Fm.RFCReceptor} AS RFCReceptor, f.{Fm.RazonSocialReceptor} AS RazonSocialReceptor, f.{Fm.Moneda} AS Moneda, " &
+                   $"f.{Fm.Total} AS Total, d.{Fd.NumParcialidad} AS NumParcialidad, d.{Fd.ImpSaldoAnt} AS ImpSaldoAnt, d.{Fd.ImpPagado} AS ImpPagado, " &
+                   $"d.{Fd.ImpSaldoInsoluto} AS ImpSaldoInsoluto, " &
                    $"m.{Fm.uuid} AS UUIDPago, p.{Fp.FechaPago} AS FechaPago, p.{Fp.Monto} AS Monto, m.{Fm.Cancelado} AS PagoCancelado {PagosFrom(Satellite, Fm, Fp, Fd)} JOIN {Tbl(Satellite, BookName)} f ON f.{Fm.uuid} = d.{Fd.IdDocumento} " &
                    $"WHERE f.NUM_DOC > 0 AND f.{Fm.Origen} = {Con(Origen)} AND {PagosWhere(Fm, Fp)} ORDER BY f.{Fm.FechaFacturacion}"
         End Function
 
         Public Function GetGenericScriptComprobantes(Satellite As Integer, FieldsMaestra As CLS_gMaestraInfo.FieldNames, FieldsComprobante As CLS_gComprobanteInfo.FieldNames) As String
             Dim Fm = FieldsMaestra, Fc = FieldsComprobante
-            Return $"SELECT {Sel("m", Fm, "Origen", "TipoComprobante", "uuid", "Serie", "Folio", "FechaFacturacion", "FechaTimbrado", "RFCEmisor", "RazonSocialEmisor", "RFCReceptor", "RazonSocialReceptor", "Moneda", "TipoDeCambio", "Subtotal", "Descuento", "Iva", "Total", "Cancelado")}, " &
-                   $"{Sel("c", Fc, "FormaDePago", "CondicionesDePago", "NoCertificadoSAT")}, CASE WHEN @SELLOS = 'S' THEN c.{Fc.SelloCFD} ELSE '' END AS SelloCFD, CASE WHEN @SELLOS = 'S' THEN c.{Fc.SelloSAT} ELSE '' END AS SelloSAT " &
+            Return $"SELECT m.{Fm.Origen} AS Origen, m.{Fm.TipoComprobante} AS TipoComprobante, m.{Fm.uuid} AS UUID, m.{Fm.Serie} AS Serie, m.{Fm.Folio} AS Folio, " &
+                   $"m.{Fm.FechaFacturacion} AS FechaFacturacion, m.{Fm.FechaTimbrado} AS FechaTimbrado, m.{Fm.RFCEmisor} AS RFCEmisor, m.{Fm.RazonSocialEmisor} AS RazonSocialEmisor, " &
+                   $"m.{Fm.RFCReceptor} AS RFCReceptor, m.{Fm.RazonSocialReceptor} AS RazonSocialReceptor, m.{Fm.Moneda} AS Moneda, m.{Fm.TipoDeCambio} AS TipoCambio, " &
+                   $"m.{Fm.Subtotal} AS Subtotal, m.{Fm.Descuento} AS Descuento, m.{Fm.Iva} AS Iva, m.{Fm.Total} AS Total, m.{Fm.Cancelado} AS Cancelado, " &
+                   $"c.{Fc.FormaDePago} AS FormaDePago, c.{Fc.CondicionesDePago} AS CondicionesDePago, c.{Fc.NoCertificadoSAT} AS NoCertificadoSAT, CASE WHEN @SELLOS = 'S' THEN c.{Fc.SelloCFD} ELSE '' END AS SelloCFD, CASE WHEN @SELLOS = 'S' THEN c.{Fc.SelloSAT} ELSE '' END AS SelloSAT " &
                    $"{Joins(Satellite, Fc)} WHERE m.NUM_DOC > 0 AND {Entre(Fm, "@FHAINI", "@FHAFIN")} AND CHARINDEX(m.{Fm.Origen}, @ORIGEN) > 0 ORDER BY m.{Fm.FechaFacturacion}"
         End Function
 
         Public Function GetFacturasDetallado(Satellite As Integer, FieldsMaestra As CLS_gMaestraInfo.FieldNames, FieldsComprobante As CLS_gComprobanteInfo.FieldNames, FieldsComprobanteDet As CLS_gComprobanteDetalleInfo.FieldNames) As String
             Dim Fm = FieldsMaestra
-            Return $"SELECT {Sel("m", Fm, "Origen", "TipoComprobante", "uuid", "Serie", "Folio", "FechaFacturacion", "RFCEmisor", "RazonSocialEmisor", "RFCReceptor", "RazonSocialReceptor", "Moneda", "TipoDeCambio")}, " &
-                   $"{Sel("d", FieldsComprobanteDet, "ClaveProdServ", "NoIdentificacion", "Descripcion", "Cantidad", "Unidad", "valorUnitario", "Importe", "DescuentoC", "Tras_Importe", "Ret_Importe")} " &
+            Return $"SELECT m.{Fm.Origen} AS Origen, m.{Fm.TipoComprobante} AS TipoComprobante, m.{Fm.uuid} AS UUID, m.{Fm.Serie} AS Serie, m.{Fm.Folio} AS Folio, " &
+                   $"m.{Fm.FechaFacturacion} AS FechaFacturacion, m.{Fm.RFCEmisor} AS RFCEmisor, m.{Fm.RazonSocialEmisor} AS RazonSocialEmisor, m.{Fm.RFCReceptor} AS RFCReceptor, " &
+                   $"m.{Fm.RazonSocialReceptor} AS RazonSocialReceptor, m.{Fm.Moneda} AS Moneda, m.{Fm.TipoDeCambio} AS TipoCambio, " &
+                   $"d.{FieldsComprobanteDet.ClaveProdServ} AS ClaveProdServ, d.{FieldsComprobanteDet.NoIdentificacion} AS noIdentificacion, " &
+                   $"d.{FieldsComprobanteDet.Descripcion} AS Descripcion, d.{FieldsComprobanteDet.Cantidad} AS Cantidad, d.{FieldsComprobanteDet.Unidad} AS unidad, " &
+                   $"d.{FieldsComprobanteDet.valorUnitario} AS valorUnitario, d.{FieldsComprobanteDet.Importe} AS Importe, d.{FieldsComprobanteDet.DescuentoC} AS DescuentoConcepto, " &
+                   $"d.{FieldsComprobanteDet.Tras_Importe} AS TrasladoImporte, d.{FieldsComprobanteDet.Ret_Importe} AS RetencionImporte " &
                    $"{Joins(Satellite, FieldsComprobante, FieldsComprobanteDet)} WHERE {Vigente(Fm)} AND {Entre(Fm, "@FECHA_I", "@FECHA_F")} AND CHARINDEX(m.{Fm.Origen}, @ORIGEN) > 0 ORDER BY m.{Fm.FechaFacturacion}"
         End Function
 
