@@ -250,12 +250,13 @@ Public Class BulkImportTests
     Public Sub ImportsAFolderOfCfdis()
         InstallImportBooks(m_Conn)
         Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
-        bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Folder("cfdi33.xml", "ioxml/ieps33.xml", "ioxml/other33.xml", "ioxml/pago33.xml", "ioxml/nomina33.xml", "no_cfdi.xml"), False)
-        Assert.Equal({"cfdi33.xml", "ieps33.xml", "pago33.xml", "nomina33.xml"}, bal.ListXMLImport)
+        bal.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, Folder("cfdi33.xml", "ioxml/ieps33.xml", "ioxml/other33.xml", "ioxml/pago33.xml", "ioxml/nomina33.xml", "no_cfdi.xml", "ioxml/cce33.xml"), False)
+        Assert.Equal({"cfdi33.xml", "ieps33.xml", "pago33.xml", "nomina33.xml", "cce33.xml"}, bal.ListXMLImport)
         Assert.Equal("'other33.xml'", bal.XLMErrorImport)
-        Assert.Equal("240 36 0 0", String.Join(" ", Rows("gComprobanteENC", "Iva")))
-        Assert.Equal("4 4 3 1 1 2 2", String.Join(" ", {"gMaestra", "gComprobanteENC", "gTraslados", "gRetenciones", "ComplementosPagosPago", "ComplementosPagosDoctoRelacionado", "gRecibos"}.Select(Function(b) Count(b))))
-        Assert.Equal("Recibos de Nómina", Rows("gMaestra", "Origen").Last)
+        Assert.Equal("240 36 0 0 240", String.Join(" ", Rows("gComprobanteENC", "Iva")))
+        Assert.Equal("5 5 4 2 1 2 2 1 1", String.Join(" ", {"gMaestra", "gComprobanteENC", "gTraslados", "gRetenciones", "ComplementosPagosPago", "ComplementosPagosDoctoRelacionado", "gRecibos", "gComercioExterior", "gComercioExteriorMercancia"}.Select(Function(b) Count(b))))
+        Assert.Equal({"AAAA800101HNLRRR01", "Av. Juarez", "Main St", "123456789"}, {Rows("gComercioExterior", "EmisorCurp").Single, Rows("gComercioExterior", "EmisorCalle").Single, Rows("gComercioExterior", "ReceptorCalle").Single, Rows("gComercioExterior", "ReceptorNumRegIdTrib").Single})
+        Assert.Equal("Recibos de Nómina", Rows("gMaestra", "Origen")(3))
     End Sub
 
     Private Function Rows(Book As String, Column As String) As List(Of String)
