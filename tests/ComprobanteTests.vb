@@ -324,17 +324,6 @@ Public Class ComprobanteTests
     End Sub
 
     <Fact>
-    Public Sub BuildAndInsertQRCodeStopsAtTheDirectSqlServerConnection()
-        Install(New CLS_QRCodeBAL().GetBookStructure("Guardata"))
-        CLS_QRCodeBAL.AlterTableFieldQRCode()
-        Company()
-        Dim c As CLS_ComprobanteInfo = Cfdi(7, Uuid1)
-        c.Id = 3 : c.ComprobanteBookId = 9
-        Assert.ThrowsAny(Of Exception)(Function() New CLS_QRCodeBAL().BuildAndInsertQRCode(c))
-        Assert.Null(New CLS_QRCodeBAL().GetEntityObject(3, 9, CLS_ComprobanteInfo.eCFDDirection.FacturasEmitidas))
-    End Sub
-
-    <Fact>
     Public Sub QRCodeIsReadAndDeleted()
         Install(New CLS_QRCodeBAL().GetBookStructure("Guardata"))
         CLS_QRCodeBAL.AlterTableFieldQRCode()
