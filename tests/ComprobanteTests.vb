@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.StandIns.SAT
 
-''' <summary>Issue 4: issued and received CFDI, series and folios, operations, QR codes, addenda.</summary>
+''' <summary>Issued and received CFDI, series and folios, operations, QR codes, addenda.</summary>
 Public Class ComprobanteTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
     Private ReadOnly m_Temp As String = Path.Combine(Path.GetTempPath, "gdt4_" & Guid.NewGuid.ToString("N"))
@@ -237,7 +237,7 @@ Public Class ComprobanteTests
 
     <Fact>
     Public Sub SendFoliosRequestMailsTheRequest()
-        LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.MOD_General.gSystemConfig.TempDirectory = m_Temp & Path.DirectorySeparatorChar
+        LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.MOD_General.gSystemConfig.TempDirectory = Path.Combine(m_Temp, "tmp-ana") & Path.DirectorySeparatorChar   ' a hyphen in the folder, as the start script's
         Company()
         Dim s As New CLS_SerieInfo With {.Serie = "A", .Rfc = "AAA010101AAA", .ApprovalNumber = 11, .ApprovalYear = 2024, .FirstFolio = 1, .LastFolio = 100}
         Assert.Equal(1, New CLS_SerieBAL().SendFoliosRequest(s))

@@ -5,7 +5,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.Classes
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 3: the host console's start of the module, option GAV, and its error paths.</summary>
+''' <summary>The host console's start of the module, option GAV, and its error paths.</summary>
 Public Class ConsoleStartTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
     Private ReadOnly m_Exec As String = Path.Combine(Path.GetTempPath, "gdt_gav_" & Guid.NewGuid.ToString("N"))

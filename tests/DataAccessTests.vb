@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
-''' <summary>Issue 2: the module's own SQL on the host's data access stand-in.</summary>
+''' <summary>The module's own SQL on the host's data access stand-in.</summary>
 Public Class DataAccessTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 

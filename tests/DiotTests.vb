@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer.DIOT
 Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 6: customs files and the DIOT reports.</summary>
+''' <summary>Customs files and the DIOT reports.</summary>
 Public Class DiotTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
     Private ReadOnly m_Events As New List(Of CLS_BackgroundResponseInfo)

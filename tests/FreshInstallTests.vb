@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
-''' <summary>Issue 13: jobs on a database made by the module install (CLS_Guardata), with no book made by hand.</summary>
+''' <summary>Jobs on a database made by the module install (CLS_Guardata), with no book made by hand.</summary>
 Public Class FreshInstallTests
     Implements IClassFixture(Of InstalledDatabase)
     Private ReadOnly m_Conn As String

@@ -1,7 +1,7 @@
 Imports LORVAVEX.PROCNASA.GLOBAL
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 
-''' <summary>Issue 3: the field rules of the TXT layout that option GAV reads.</summary>
+''' <summary>The field rules of the TXT layout that option GAV reads.</summary>
 Public Class ImportTxtFileTests
     Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath, "gdt_txt_" & Guid.NewGuid.ToString("N"))
 

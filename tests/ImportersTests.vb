@@ -9,7 +9,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Importacion
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 7: importers and outside-source interfaces.</summary>
+''' <summary>Importers and outside-source interfaces.</summary>
 Public Class ImportersTests
     Private ReadOnly m_Ext As String = TestDb.NewDatabase()
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()

@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 Imports LORVAVEX.PROCNASA.GLOBAL
 
-''' <summary>Issue 9: the module install (CLS_Guardata) on the host stand-in.</summary>
+''' <summary>The module install (CLS_Guardata) on the host stand-in.</summary>
 Public Class InstallTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 

@@ -6,7 +6,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
-''' <summary>Issue 5: CFDI XML import, the host-to-Guardata interface, payment complements, additional components.</summary>
+''' <summary>CFDI XML import, the host-to-Guardata interface, payment complements, additional components.</summary>
 Public Class IoXmlTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 
@@ -83,7 +83,7 @@ Public Class IoXmlTests
     End Sub
 End Class
 
-''' <summary>Issue 5: payment complements (ComplementosPagos) and payment reception (RecepcionPagos).</summary>
+''' <summary>Payment complements (ComplementosPagos) and payment reception (RecepcionPagos).</summary>
 Public Class PagosTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 
@@ -174,7 +174,7 @@ Public Class PagosTests
     End Sub
 End Class
 
-''' <summary>Issue 5: additional components fill the host's catalog books from CFDI files.</summary>
+''' <summary>Additional components fill the host's catalog books from CFDI files.</summary>
 Public Class AdditionalComponentsTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 
@@ -213,7 +213,7 @@ Public Class AdditionalComponentsTests
     End Sub
 End Class
 
-''' <summary>Issue 5: bulk import of CFDI files into the module's books.</summary>
+''' <summary>Bulk import of CFDI files into the module's books.</summary>
 Public Class BulkImportTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
     Private ReadOnly m_Dir As String = Path.Combine(Path.GetTempPath, "gdt_bulk_" & Guid.NewGuid.ToString("N"))
@@ -306,7 +306,7 @@ Public Class XFactAttribute
     End Sub
 End Class
 
-''' <summary>Issue 5: the host-to-Guardata interface (CLS_Interface2GuardataCore) over the host's invoice book.</summary>
+''' <summary>The host-to-Guardata interface (CLS_Interface2GuardataCore) over the host's invoice book.</summary>
 Public Class InterfaceTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 
@@ -383,5 +383,7 @@ Public Class InterfaceTests
         ' Save_Pago_Guardata looks for the payment's UUID among the related documents, so a repeat call stores the payment again.
         Assert.Equal(1, core.Save_Pago_Guardata("Clientes", m_Conn, maestraId, Uuid3, c.CFDXML))
         Assert.Equal({maestraId, maestraId}, Rows("ComplementosPagosPago", "ComprobanteId"))
+        ' A non-numeric Num_Doc fails after the commit: the rollback leaves the committed transaction and the job returns 0.
+        Assert.Equal(0, core.Save_Pago_Guardata("Clientes", m_Conn, "x", Uuid3, c.CFDXML))
     End Sub
 End Class

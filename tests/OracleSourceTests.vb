@@ -3,7 +3,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 3: gMaestra records imported from another company's database (the Oracle source, served by PostgreSQL here).</summary>
+''' <summary>gMaestra records imported from another company's database (the Oracle source, served by PostgreSQL here).</summary>
 Public Class OracleSourceTests
     <Fact>
     Public Sub ImportsTheCompanysRecordsOnce()

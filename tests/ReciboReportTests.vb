@@ -4,7 +4,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 15: the payroll receipt procedures and functions over the gRecibos book.</summary>
+''' <summary>The payroll receipt procedures and functions over the gRecibos book.</summary>
 Public Class ReciboReportTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 

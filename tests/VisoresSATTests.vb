@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.EntityObjects.InternalBooks
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.BusinessLayer
 Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects
 
-''' <summary>Issue 8: SAT viewers, saved reports, dashboards and SQL helper functions on the stand-in.</summary>
+''' <summary>SAT viewers, saved reports, dashboards and SQL helper functions on the stand-in.</summary>
 Public Class VisoresSATTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 

@@ -107,7 +107,7 @@ Public Class CLS_SerieBAL
                 Else
                     ' TempDirectory is joined by plain concatenation, so it must already end with
                     ' a path separator or the name runs into the last folder name.
-                    FileName = Replace($"{gSystemConfig.TempDirectory}{FileName}", "-", "")
+                    FileName = gSystemConfig.TempDirectory & Replace(FileName, "-", "")
                     If Not Directory.Exists(gSystemConfig.TempDirectory) Then
                         Directory.CreateDirectory(gSystemConfig.TempDirectory)
                     End If
@@ -174,7 +174,7 @@ Public Class CLS_SerieBAL
             If Not SerieInfo Is Nothing Then
                 ' The request file name is the RFC plus "Request.lf" with hyphens removed. Two
                 ' requests for the same RFC use the same file name.
-                FileName = Replace($"{gSystemConfig.TempDirectory}{SerieInfo.Rfc}Request.lf", "-", "")
+                FileName = gSystemConfig.TempDirectory & Replace($"{SerieInfo.Rfc}Request.lf", "-", "")
 
                 Dim EstuderCfg As CLS_EstuderConfigurationInfo
                 EstuderCfg = (New CLS_ClientConfiguration).GetConfig

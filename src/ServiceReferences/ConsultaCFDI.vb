@@ -34,7 +34,7 @@ End Namespace
 
 Namespace My
     Partial Friend NotInheritable Class MySettings
-        ''' <summary>Address of the SAT's CFDI status service; here the stand-in on this machine (stubs/Issue4/SatConsulta.vb).</summary>
+        ''' <summary>Address of the SAT's CFDI status service; here the stand-in on this machine (stubs/SAT/SatConsulta.vb).</summary>
         <Global.System.Configuration.ApplicationScopedSetting(),
          Global.System.Configuration.SpecialSetting(Global.System.Configuration.SpecialSetting.WebServiceUrl),
          Global.System.Configuration.DefaultSettingValue("http://127.0.0.1:8941/ConsultaCFDIService.svc")>

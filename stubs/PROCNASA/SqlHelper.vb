@@ -109,12 +109,17 @@ Namespace LORVAVEX.PROCNASA.DataAccess
             End Using
         End Function
 
+        ''' <summary>True once CommitTransaction has run.</summary>
+        Private m_Committed As Boolean
+
         Public Sub CommitTransaction()
             Transaction.Commit()
+            m_Committed = True
         End Sub
 
+        ''' <summary>Rolls back the open transaction; one already committed is left as it is.</summary>
         Public Sub RollBackTransaction()
-            Transaction.Rollback()
+            If Not m_Committed Then Transaction.Rollback()
         End Sub
 
         ''' <summary>Closes the connection; work not committed is rolled back.</summary>

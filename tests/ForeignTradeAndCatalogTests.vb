@@ -13,8 +13,8 @@ Imports LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.Complementos
 Imports LORVAVEX.PROCNASA.BackgroundTask
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>Issue 6: foreign trade, third-party accounts, SAT catalogs, groups, product taxes, vouchers and SQL import settings.</summary>
-Public Class Issue6Tests
+''' <summary>Foreign trade, third-party accounts, SAT catalogs, groups, product taxes, vouchers and SQL import settings.</summary>
+Public Class ForeignTradeAndCatalogTests
     Private ReadOnly m_Conn As String = TestDb.NewDatabase()
 
     Private Sub Install(Structure_ As CLS_BookStructure)
