@@ -187,7 +187,12 @@ Namespace BusinessLayer
                     Dim deatilsTable As DataTable
                     If TableName.ToLower.Trim = "details" Then
                         'Considerar solo elementos permitidos
-                        deatilsTable = sourceTable.Copy().Select(String.Format("(ExcluirDelCFD<>{0} or ExcluirDelCFD is {1})", "1", "null")).CopyToDataTable()
+                        Dim keptRows As DataRow() = sourceTable.Copy().Select(String.Format("(ExcluirDelCFD<>{0} or ExcluirDelCFD is {1})", "1", "null"))
+                        If keptRows.Length > 0 Then
+                            deatilsTable = keptRows.CopyToDataTable()
+                        Else
+                            deatilsTable = sourceTable.Clone()
+                        End If
                     Else
                         ' A copy is needed because the loop below clears the original table.
                         deatilsTable = sourceTable.Copy()
@@ -243,6 +248,7 @@ Namespace BusinessLayer
                     NodeNotaSalida = Node.SelectSingleNode("//PedidoEmitidoProveedor")
                     If NodeFolioNotaEntrada IsNot Nothing Then
                         NodeFolioNotaEntrada.ParentNode.RemoveChild(NodeFolioNotaEntrada)
+                        NodeFolioNotaEntrada = Nothing
                     End If
 
                     If NodeNotaSalida IsNot Nothing Then
