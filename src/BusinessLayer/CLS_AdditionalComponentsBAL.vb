@@ -46,15 +46,18 @@ Public Class CLS_AdditionalComponentsBAL
                     ' Records with no XML reference are skipped without downloading anything.
                     If Not [String].IsNullOrEmpty(GMaestraInfo.XML) Then
                         Dim xmlPath = GMaestraBAL.DownloadXml(GMaestraInfo.XML)
-                        ' This is the overload without AutoImport, so both the entity and its
-                        ' products are imported for every record.
-                        FillAdditionalBooks(GMaestraInfo.Origen, xmlPath)
                         Try
-                            ' The downloaded file is only a working copy. A failed delete is
-                            ' ignored so that one locked file does not stop the rest of the list.
-                            IO.File.Delete(xmlPath)
-                        Catch ex As Exception
+                            ' This is the overload without AutoImport, so both the entity and its
+                            ' products are imported for every record.
+                            FillAdditionalBooks(GMaestraInfo.Origen, xmlPath)
+                        Finally
+                            Try
+                                ' The downloaded file is only a working copy. A failed delete is
+                                ' ignored so that one locked file does not stop the rest of the list.
+                                IO.File.Delete(xmlPath)
+                            Catch ex As Exception
 
+                            End Try
                         End Try
                     End If
                 Next
@@ -1121,6 +1124,9 @@ Public Class CLS_AdditionalComponentsBAL
                     End If
                 End If
 
+                If ComprobanteObject Is Nothing Then
+                    Return Nothing
+                End If
                 Dim employeeBAL As New DefaultBooks.CLS_EmployeeBAL With {
                     .ConnectionString = ConnectionString
                     }
@@ -1431,12 +1437,11 @@ Public Class CLS_AdditionalComponentsBAL
                         Dim CodesProducts As List(Of CLS_ProductInfo) = New CLS_ProductBAL With {.ConnectionString = ConnectionString}.FindByCodes(Codes)
 
                         For Each concept As cfdv3_2.ComprobanteConcepto In oComprobante.Conceptos
-                            concept.noIdentificacion = Funciones.sqlEscape(concept.noIdentificacion)
                             Dim tmp As String = If([String].IsNullOrEmpty(concept.noIdentificacion), "Sin clasificar", concept.noIdentificacion)
                             ' The comparison upper-cases both sides, so "a1" in the invoice
                             ' matches an existing "A1" and is not added again.
                             If (Not CodesProducts.Exists(Function(x) x.Code.ToUpper() = tmp.ToUpper())) Then
-                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + concept.noIdentificacion + "'")
+                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + tmp + "'")
                                 ' The Select on the local table keeps a code that repeats within
                                 ' the same invoice from producing two rows.
                                 If (rows Is Nothing OrElse rows.Count <= 0) Then
@@ -1475,10 +1480,9 @@ Public Class CLS_AdditionalComponentsBAL
                         Dim CodesProducts As List(Of CLS_ProductInfo) = New CLS_ProductBAL With {.ConnectionString = ConnectionString}.FindByCodes(Codes)
 
                         For Each concept As cfdv3_3.ComprobanteConcepto In oComprobante.Conceptos
-                            concept.NoIdentificacion = Funciones.sqlEscape(concept.NoIdentificacion)
                             Dim tmp As String = If([String].IsNullOrEmpty(concept.NoIdentificacion), "Sin clasificar", concept.NoIdentificacion)
                             If (Not CodesProducts.Exists(Function(x) x.Code.ToUpper() = tmp.ToUpper())) Then
-                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + concept.NoIdentificacion + "'")
+                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + tmp + "'")
                                 If (rows Is Nothing OrElse rows.Count <= 0) Then
                                     ' Concepts whose ClaveProdServ is 01010101 are never added
                                     ' here. Only this overload has this filter; the transaction
@@ -1537,7 +1541,7 @@ Public Class CLS_AdditionalComponentsBAL
                             ' writes the caller makes in that transaction.
                             Dim products As List(Of CLS_ProductInfo) = ProductBAL.FindBy(New CLS_ProductInfo With {.Code = Code}, Transaction)
                             If (products Is Nothing OrElse products.Count <= 0) Then
-                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + concept.noIdentificacion + "'")
+                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + Code + "'")
                                 If (rows Is Nothing OrElse rows.Count <= 0) Then
                                     Dim ProductRow As DataRow = ProductsBookDataset.HeaderTable.NewRow()
                                     ProductRow("Clave") = Code
@@ -1571,7 +1575,7 @@ Public Class CLS_AdditionalComponentsBAL
                             Dim ProductBAL As New CLS_ProductBAL
                             Dim products As List(Of CLS_ProductInfo) = ProductBAL.FindBy(New CLS_ProductInfo With {.Code = Code}, Transaction)
                             If (products Is Nothing OrElse products.Count <= 0) Then
-                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + concept.NoIdentificacion + "'")
+                                Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + Code + "'")
                                 If (rows Is Nothing OrElse rows.Count <= 0) Then
                                     Dim ProductRow As DataRow = ProductsBookDataset.HeaderTable.NewRow()
                                     ProductRow("Clave") = Code
@@ -1624,17 +1628,19 @@ Public Class CLS_AdditionalComponentsBAL
             If BookDataSet IsNot Nothing AndAlso BookDataSet.HeaderTable IsNot Nothing AndAlso BookDataSet.HeaderTable.Rows.Count > 0 Then
                 If ProductDataset IsNot Nothing AndAlso ProductDataset.HeaderTable IsNot Nothing AndAlso ProductDataset.HeaderTable.Rows.Count > 0 Then
                     'VERIFICAMOS SI YA EXISTE EN EL DATASET
-                    Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
-                    For Each column As DataColumn In ProductDataset.HeaderTable.Columns()
-                        row(column.ColumnName) = ProductDataset.HeaderTable.Rows(0)(column.ColumnName)
-                    Next
+                    For Each sourceRow As DataRow In ProductDataset.HeaderTable.Rows
+                        Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
+                        For Each column As DataColumn In ProductDataset.HeaderTable.Columns()
+                            row(column.ColumnName) = sourceRow(column.ColumnName)
+                        Next
 
-                    ' The batch check uses Clave, so a code already collected from an earlier file
-                    ' is not added twice.
-                    Dim ProductsRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "'")
-                    If ProductsRows Is Nothing OrElse ProductsRows.Count < 1 Then
-                        BookDataSet.HeaderTable.Rows.Add(row)
-                    End If
+                        ' The batch check uses Clave, so a code already collected from an earlier file
+                        ' is not added twice.
+                        Dim ProductsRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "'")
+                        If ProductsRows Is Nothing OrElse ProductsRows.Count < 1 Then
+                            BookDataSet.HeaderTable.Rows.Add(row)
+                        End If
+                    Next
                 End If
             Else
                 BookDataSet = ProductDataset
@@ -1976,17 +1982,19 @@ Public Class CLS_AdditionalComponentsBAL
             If BookDataSet IsNot Nothing AndAlso BookDataSet.HeaderTable IsNot Nothing AndAlso BookDataSet.HeaderTable.Rows.Count > 0 Then
                 If ProductSupplierDataset IsNot Nothing AndAlso ProductSupplierDataset.HeaderTable IsNot Nothing AndAlso ProductSupplierDataset.HeaderTable.Rows.Count > 0 Then
                     'VERIFICAMOS SI YA EXISTE EN EL DATASET
-                    Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
-                    For Each column As DataColumn In ProductSupplierDataset.HeaderTable.Columns()
-                        row(column.ColumnName) = ProductSupplierDataset.HeaderTable.Rows(0)(column.ColumnName)
-                    Next
+                    For Each sourceRow As DataRow In ProductSupplierDataset.HeaderTable.Rows
+                        Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
+                        For Each column As DataColumn In ProductSupplierDataset.HeaderTable.Columns()
+                            row(column.ColumnName) = sourceRow(column.ColumnName)
+                        Next
 
-                    ' The batch check uses Clave only, without the supplier RFC. A code collected
-                    ' earlier for another supplier counts as already present here.
-                    Dim ProductSuppliersRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "'")
-                    If ProductSuppliersRows Is Nothing OrElse ProductSuppliersRows.Count < 1 Then
-                        BookDataSet.HeaderTable.Rows.Add(row)
-                    End If
+                        ' The batch check uses Clave only, without the supplier RFC. A code collected
+                        ' earlier for another supplier counts as already present here.
+                        Dim ProductSuppliersRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "'")
+                        If ProductSuppliersRows Is Nothing OrElse ProductSuppliersRows.Count < 1 Then
+                            BookDataSet.HeaderTable.Rows.Add(row)
+                        End If
+                    Next
                 End If
             Else
                 BookDataSet = ProductSupplierDataset
@@ -2191,7 +2199,7 @@ Public Class CLS_AdditionalComponentsBAL
                                     }
                                 Dim products As List(Of CLS_ProductInfo) = ProductBAL.FindBy(New CLS_ProductInfo With {.Code = Code, .BarCode = "D"})
                                 If (products Is Nothing OrElse products.Count <= 0) Then
-                                    Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + Code + "' ")
+                                    Dim rows() As DataRow = ProductsBookDataset.HeaderTable.Select("Clave = '" + Code + "' AND CodigoProducto = 'D'")
                                     If (rows Is Nothing OrElse rows.Count <= 0) Then
                                         Dim ProductRow As DataRow = ProductsBookDataset.HeaderTable.NewRow()
                                         ProductRow("Clave") = Code
@@ -2426,16 +2434,18 @@ Public Class CLS_AdditionalComponentsBAL
             If BookDataSet IsNot Nothing AndAlso BookDataSet.HeaderTable IsNot Nothing AndAlso BookDataSet.HeaderTable.Rows.Count > 0 Then
                 If ProductTrabajadorDataset IsNot Nothing AndAlso ProductTrabajadorDataset.HeaderTable IsNot Nothing AndAlso ProductTrabajadorDataset.HeaderTable.Rows.Count > 0 Then
                     'VERIFICAMOS SI YA EXISTE EN EL DATASET
-                    Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
-                    For Each column As DataColumn In ProductTrabajadorDataset.HeaderTable.Columns()
-                        row(column.ColumnName) = ProductTrabajadorDataset.HeaderTable.Rows(0)(column.ColumnName)
-                    Next
+                    For Each sourceRow As DataRow In ProductTrabajadorDataset.HeaderTable.Rows
+                        Dim row As DataRow = BookDataSet.HeaderTable.NewRow()
+                        For Each column As DataColumn In ProductTrabajadorDataset.HeaderTable.Columns()
+                            row(column.ColumnName) = sourceRow(column.ColumnName)
+                        Next
 
-                    ' The batch check compares Clave only, not the type letter in CodigoProducto.
-                    Dim ProductTrabajadorsRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "'")
-                    If ProductTrabajadorsRows Is Nothing OrElse ProductTrabajadorsRows.Count < 1 Then
-                        BookDataSet.HeaderTable.Rows.Add(row)
-                    End If
+                        ' The batch check compares Clave and the type letter in CodigoProducto.
+                        Dim ProductTrabajadorsRows() As DataRow = BookDataSet.HeaderTable.Select("Clave = '" + row("Clave") + "' AND CodigoProducto = '" + row("CodigoProducto") + "'")
+                        If ProductTrabajadorsRows Is Nothing OrElse ProductTrabajadorsRows.Count < 1 Then
+                            BookDataSet.HeaderTable.Rows.Add(row)
+                        End If
+                    Next
                 End If
             Else
                 BookDataSet = ProductTrabajadorDataset
