@@ -44,9 +44,9 @@ Namespace BusinessLayer
         Public Const m_BookNameOperacionENC As String = "gOperacionENC"
 
         ''' <summary>
-        ''' Shared, so there is one value for every instance in the process, not one per invoice.
+        ''' Held per instance, so each invoice object keeps its own value.
         ''' </summary>
-        Private Shared m_CanceloDocumento As Boolean
+        Private m_CanceloDocumento As Boolean
 
         Private _EsSolicitudCancelacion As Boolean
         Private m_IFileName As String
@@ -113,12 +113,13 @@ Namespace BusinessLayer
         End Sub
 
         ''' <summary>
-        ''' Exceptions are discarded, and the function then returns the Integer default, 0.
+        ''' Exceptions are passed on to the caller.
         ''' </summary>
         Public Function UpdateEmail(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
             Try
                 Return m_ComprobanteDAO.UpdateEmail(ComprobanteInfo)
             Catch ex As Exception
+                Throw
             End Try
         End Function
         ''' <summary>
@@ -155,9 +156,7 @@ Namespace BusinessLayer
                         ' Contains is case-sensitive and matches "TMP" anywhere in the series, not
                         ' only as a prefix.
                         If ComprobanteInfo.FolioSeries.Contains("TMP") Then
-                            ' When this check is False the Select ends without a Return, so the
-                            ' function yields the Integer default 0 and nothing is inserted or
-                            ' updated.
+                            ' When this check is False the matched row is updated.
                             If FolioRepetidoMensual(ComprobanteInfo.FolioNumber, ComprobanteInfo.InvoiceDate) Then
 
                                 If UniqueUUIDBMes(ComprobanteInfo.UUID, ComprobanteInfo.InvoiceDate) Then
@@ -172,6 +171,8 @@ Namespace BusinessLayer
                                     Return m_ComprobanteDAO.Update(ComprobanteInfo, Transaction, Fechafacturacion)
 
                                 End If
+                            Else
+                                Return m_ComprobanteDAO.Update(ComprobanteInfo, Transaction, Fechafacturacion)
                             End If
                         Else
                             Return m_ComprobanteDAO.Update(ComprobanteInfo, Transaction, Fechafacturacion)
@@ -255,8 +256,8 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Nothing input returns 0 without touching the database. Exceptions are discarded and also
-        ''' return 0, so the result does not tell these cases apart from a zero returned by the DAO.
+        ''' Nothing input returns 0 without touching the database, so the result does not tell that
+        ''' case apart from a zero returned by the DAO. Exceptions are passed on to the caller.
         ''' </summary>
         Public Function SetEstatusComprobante(ByVal ComprobanteInfo As CLS_ComprobanteInfo) As Integer
             Try
@@ -264,6 +265,7 @@ Namespace BusinessLayer
                     Return m_ComprobanteDAO.UpdateStatusComprobante(ComprobanteInfo)
                 End If
             Catch ex As Exception
+                Throw
             End Try
         End Function
 
@@ -576,7 +578,7 @@ Namespace BusinessLayer
                                                ByVal mes As Integer) As StreamWriter
             Try
 
-                Dim FileWriter As New StreamWriter(FileName)
+                Using FileWriter As New StreamWriter(FileName)
 
                 ' Setting Sort changes the caller's DefaultView, and the sort stays in effect
                 ' after return. When the folio columns are text they sort as strings, so "10"
@@ -669,6 +671,7 @@ Namespace BusinessLayer
                 ' throws ObjectDisposedException.
                 FileWriter.Close()
                 Return FileWriter
+                End Using
             Catch ex As Exception
                 Throw ex
             End Try
@@ -868,7 +871,7 @@ Namespace BusinessLayer
         ''' Loads the operation header by document number. Because of num_doc&gt;0, an OperationId
         ''' of 0 or less finds nothing. The table is renamed Book_Header, which is the name
         ''' ChangeMetodoPago and MakeCompatible32And33 read and the name [Book_Header.Column]
-        ''' placeholders use. Not found and any error both return Nothing.
+        ''' placeholders use. Not found returns Nothing; errors are passed on to the caller.
         ''' </summary>
         Public Function GetOperationDataTable(ByVal BookId As Integer, ByVal OperationId As Integer) As DataTable
             Try
@@ -880,7 +883,7 @@ Namespace BusinessLayer
                     Return Nothing
                 End If
             Catch ex As Exception
-                Return Nothing
+                Throw
             End Try
         End Function
 
@@ -926,9 +929,8 @@ Namespace BusinessLayer
         ''' Adds to an invoice dataset the tables and columns of the other CFDI version (3.2 or 3.3)
         ''' and multiplies amounts by TipoCambio. It requires a Comprobante table with at least one
         ''' row. The amount part also requires Book_Header, Book_Detail, Traslado and Concepto. Any
-        ''' exception is swallowed and the dataset is returned as far as it had been changed, so a
-        ''' failure part way leaves some fields converted and others not. Running it twice puts
-        ''' ClaveProdServ in front of the detail descriptions a second time.
+        ''' exception is passed on to the caller, and the dataset may by then be partly changed.
+        ''' Running it twice puts ClaveProdServ in front of the detail descriptions a second time.
         ''' </summary>
         Private Function MakeCompatible32And33(ByVal DS As DataSet) As DataSet
             Try
@@ -1021,9 +1023,9 @@ Namespace BusinessLayer
                     If DS.Tables("Comprobante")(0).Item("Version") = "3.2" Then
                         If Not (DS.Tables("Impuestos").Columns.Contains("Concepto_Id")) Then DS.Tables("Impuestos").Columns.Add("Concepto_Id", System.Type.GetType("System.String"))
                     End If
-                Else
-                    ' Adds an Impuestos table when none exists. If one exists with no rows, Add
-                    ' raises a duplicate-name error, and the conversion ends at this point.
+                ElseIf Not DS.Tables.Contains("Impuestos") Then
+                    ' Adds an Impuestos table when none exists. One that exists with no rows is
+                    ' kept as it is.
                     DS.Tables.Add("Impuestos")
                 End If
 
@@ -1292,7 +1294,7 @@ Namespace BusinessLayer
                 Return DS
 
             Catch ex As Exception
-                Return DS
+                Throw
             End Try
         End Function
         ''' <summary>
@@ -1655,12 +1657,13 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Exceptions are discarded and Nothing is returned, the same as when there is no data.
+        ''' Exceptions are passed on to the caller.
         ''' </summary>
         Public Function GetAyudaPagosCancelados(ByVal RFCCliente As String) As DataTable
             Try
                 Return m_ComprobanteDAO.GetAyudaPagosCancelados(RFCCliente)
             Catch ex As Exception
+                Throw
 
             End Try
         End Function
