@@ -450,7 +450,7 @@ Public Class CLS_GeneralConfigBAL
       _Template_Field = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
       With _Template_Field
         .Coord_X = 5
-        .Coord_Y = 305
+        .Coord_Y = 430
         .Description = "ImportarEspirit"
         .FieldName = "ImportarEspirit"
         .FieldType = "SINO"
@@ -467,7 +467,7 @@ Public Class CLS_GeneralConfigBAL
       _Template_Field = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
       With _Template_Field
         .Coord_X = 5
-        .Coord_Y = 305
+        .Coord_Y = 450
         .Description = "IDProyEspirit"
         .FieldName = "IDProyEspirit"
         .FieldType = "TEXTO"
