@@ -121,10 +121,11 @@ Public Class CLS_Guardata
             mReturn = 1
 
         Catch ex As Exception
-            ' Rollback runs only when the shared SqlHelper.CHKConnections property is set. A
-            ' failure before it is assigned leaves the connections opened above without this
-            ' rollback.
-            If SqlHelper.CHKConnections IsNot Nothing Then chkConn.CloseWithRollBack()
+            ' Rollback runs when the shared SqlHelper.CHKConnections property is set or when
+            ' chkConn holds any started connection, so a failure before the assignment also
+            ' closes the connections opened above.
+            If SqlHelper.CHKConnections IsNot Nothing OrElse
+               Not chkConn.GetType.GetProperties.All(Function(p) p.GetValue(chkConn) Is Nothing) Then chkConn.CloseWithRollBack()
             ' The new exception keeps only the message text. No inner exception or stack trace of
             ' the failing step reaches the caller.
             Throw New Exception(ex.Message)
