@@ -295,11 +295,11 @@ Public Class CLS_ImportLayoutTxt
                     End If
                 Next
             Catch ex As Exception
-
+                Throw
             End Try
 
-            ' If neither RFC maps to a company connection, or the lookup above failed and its
-            ' error was swallowed, the row is imported into the primary database.
+            ' If neither RFC maps to a company connection, the row is imported into the primary
+            ' database.
             If ConnStringEmisor = "" AndAlso ConnStringReceptor = "" Then
                 Call Import(Row, Counter, BitacoraInfo, ProcessedPath, ErrorPath)
             End If
@@ -530,15 +530,15 @@ Public Class CLS_ImportLayoutTxt
 
                     ' Single letters map to full names, e.g. "I" to "ingreso"; any other value is
                     ' stored lowercased.
-                    If Trim(Row("TipoComprobante")) = "I" Then
+                    If UCase(Trim(Row("TipoComprobante"))) = "I" Then
                         .TipoComprobante = "ingreso"
-                    ElseIf Trim(Row("TipoComprobante")) = "E" Then
+                    ElseIf UCase(Trim(Row("TipoComprobante"))) = "E" Then
                         .TipoComprobante = "egreso"
-                    ElseIf Trim(Row("TipoComprobante")) = "T" Then
+                    ElseIf UCase(Trim(Row("TipoComprobante"))) = "T" Then
                         .TipoComprobante = "traslado"
-                    ElseIf Trim(Row("TipoComprobante")) = "N" Then
+                    ElseIf UCase(Trim(Row("TipoComprobante"))) = "N" Then
                         .TipoComprobante = "nomina"
-                    ElseIf Trim(Row("TipoComprobante")) = "P" Then
+                    ElseIf UCase(Trim(Row("TipoComprobante"))) = "P" Then
                         .TipoComprobante = "pago"
                     Else
                         .TipoComprobante = Row("TipoComprobante").ToString.ToLower
@@ -557,7 +557,7 @@ Public Class CLS_ImportLayoutTxt
                     ' "egreso", then any type to "ingreso"; if none exists AgrupacionId stays
                     ' unset.
                     Dim AgrupacionInfo = AgrupacionesBAL.GetAgrupacionSinClasificar(.Origen, .TipoComprobante)
-                    If Trim(Row("TipoComprobante")) = "N" AndAlso AgrupacionInfo Is Nothing Then
+                    If UCase(Trim(Row("TipoComprobante"))) = "N" AndAlso AgrupacionInfo Is Nothing Then
                         AgrupacionInfo = AgrupacionesBAL.GetAgrupacionSinClasificar(.Origen, "egreso")
                     End If
                     If AgrupacionInfo Is Nothing Then AgrupacionInfo = AgrupacionesBAL.GetAgrupacionSinClasificar(.Origen, "ingreso")
