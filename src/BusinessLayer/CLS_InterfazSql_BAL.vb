@@ -532,7 +532,7 @@ Public Class CLS_InterfazSql_BAL
             Dim Columns As String = String.Format("min(dateadd(DD,datediff(DD,0,cast({0} as date)),0)) as [FechaInicial]", BindingFieldDate)
             Dim vComprobantes As DataTable = m_InterfazSqlDal.GetComprobantes(TableName, Columns, Nothing)
 
-            If vComprobantes IsNot Nothing AndAlso vComprobantes.Rows.Count > 0 Then
+            If vComprobantes IsNot Nothing AndAlso vComprobantes.Rows.Count > 0 AndAlso Not IsDBNull(vComprobantes.Rows(0).Item(0)) Then
                 Return CDate(vComprobantes.Rows(0).Item(0))
             Else
                 Return Nothing
