@@ -131,12 +131,13 @@ Partial Public Class CLS_IoXMLBAL
                                 UUID = GetUUID(key.FullName)
                                 Cancelado = DicFiles.Values(j + i)
                                 ' A file without a UUID is counted in countError and never enters
-                                ' the status table. It gets no log detail and is left out of the
+                                ' the status table. It gets an ERROR log detail and is left out of the
                                 ' totals in the progress messages and in the exit test at 612.
                                 If String.IsNullOrEmpty(UUID) Then
                                     countError += 1
+                                    BitacoraDetails.Add(New EntityObjects.Multiempresa.CLS_BitacoraMultiempresa_Info.detailsInfo With {.Archivo = key.FullName, .RealizadoPor = PROCNASA.[GLOBAL].gUsuario.Nombre, .FechaCreacion = Date.Now, .RFCEmpresa = companiaInfoCurrentEnterprise.Rfc, .Status = "ERROR"})
                                 Else
-                                    If Not UUIDList.Contains("UUID") Then
+                                    If Not UUIDList.Contains("'" & UUID.Replace("'", "''") & "'") Then
                                         Dim drRow As DataRow = dtSourceGuardataUUIDStatus.NewRow()
                                         drRow("File") = key.FullName
                                         drRow("UUID") = UUID
@@ -150,6 +151,8 @@ Partial Public Class CLS_IoXMLBAL
                                         Else
                                             UUIDList &= ",'" & drRow("UUID").ToString.Replace("'", "''") & "'"
                                         End If
+                                    Else
+                                        countError += 1
                                     End If
                                 End If
 
@@ -170,8 +173,8 @@ Partial Public Class CLS_IoXMLBAL
                             dtUUIDs = clsMaestraDAL.GetListaUUIDGStatus(UUIDList)
                             Dim Terminado As String = String.Empty
 
-                            ' A fresh gn per block keeps each block's rows and ids apart, so
-                            ' InsertBooksG writes only that block.
+                            ' A fresh gn per block, with its books emptied below, keeps each
+                            ' block's rows and ids apart, so InsertBooksG writes only that block.
                             gn = New CLS_gMaestraDAL
                             gn.BooksList = New List(Of CLS_gMaestraDAL.GuardataBooks)
                             gn.BooksList.Add(gn.AddDTToProcessG(dtMaestraSchema, clsMaestraDAL.BookName))
@@ -196,6 +199,10 @@ Partial Public Class CLS_IoXMLBAL
                                 gn.BooksList.Add(gn.AddDTToProcessG(dtValesDeDespensaDET, "ValesDeDespensaDET"))
                             End If
                             gn.BooksList.Add(gn.AddDTToProcessG(dtFilesAttachedSchema, "dbFILESATTACH"))
+                            For Each book As CLS_gMaestraDAL.GuardataBooks In gn.BooksList
+                                book.DataContent.Clear()
+                            Next
+                            dtRecibosSchema.Clear()
                             ' The code below treats Id - 1 as the row index of the last row added
                             ' to a book. These counters must therefore stay equal to the row
                             ' counts of their books, and they restart at 0 because gn is new for
@@ -325,12 +332,12 @@ Partial Public Class CLS_IoXMLBAL
                                         If Not String.IsNullOrEmpty(drComprobante("ResultMessage").ToString) Then
                                             Throw New Exception(drComprobante("ResultMessage").ToString)
                                         End If
-                                        Dim gImpuestosTras As List(Of EntityObjects.CLS_gTrasladosInfo) = If(VersionCFDI = "3.2", clsMaestraDAL.GetImpuestosTrasladados32G(cfdi32), clsMaestraDAL.GetImpuestosTrasladados33G(cfdi33))
-                                        Dim gImpuestosRet As List(Of EntityObjects.CLS_gRetencionesInfo) = If(VersionCFDI = "3.2", clsMaestraDAL.GetImpuestosRetenidos32G(cfdi32), clsMaestraDAL.GetImpuestosRetenidos33G(cfdi33))
+                                        Dim gImpuestosTras As List(Of EntityObjects.CLS_gTrasladosInfo) = If(VersionCFDI <> "3.3", clsMaestraDAL.GetImpuestosTrasladados32G(cfdi32), clsMaestraDAL.GetImpuestosTrasladados33G(cfdi33))
+                                        Dim gImpuestosRet As List(Of EntityObjects.CLS_gRetencionesInfo) = If(VersionCFDI <> "3.3", clsMaestraDAL.GetImpuestosRetenidos32G(cfdi32), clsMaestraDAL.GetImpuestosRetenidos33G(cfdi33))
                                         ' Payment complements are read only for 3.3. For 3.2,
                                         ' Nothing is passed to BuildDataBooksG.
                                         Dim GetPagosG As List(Of EntityObjects.Complementos.CLS_Pago) = If(VersionCFDI = "3.3", clsMaestraDAL.GetPagosG(UUID), Nothing)
-                                        If VersionCFDI = "3.2" Then
+                                        If VersionCFDI <> "3.3" Then
                                             Dim ImportMessage As String = gn.BuildDataBooksG(clsMaestra, gComprobanteInfo, gImpuestosTras, gImpuestosRet, GetPagosG, lstComercioExterior, "", Nothing, Nothing)
                                             If Not String.IsNullOrEmpty(ImportMessage) Then Throw New Exception(ImportMessage)
                                         End If
@@ -430,7 +437,7 @@ Partial Public Class CLS_IoXMLBAL
 
                                             Dim lstNomina = New List(Of LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset)
                                             Dim DataVersionTable As String = String.Empty
-                                            If (dsXML IsNot Nothing) And dsXML.Tables.Contains("Nomina") And dsXML.Tables("Nomina").Rows.Count > 0 Then
+                                            If (dsXML IsNot Nothing) AndAlso dsXML.Tables.Contains("Nomina") AndAlso dsXML.Tables("Nomina").Rows.Count > 0 Then
                                                 If dsXML.Tables("Nomina").Columns.Contains("Version") Then
                                                     ' Nomina version "1.2" may hold several complements
                                                     ' and yields one dataset each. Any other version
