@@ -194,7 +194,7 @@ Namespace BusinessLayer
 
                                 For x As Integer = 0 To 999 '' Procesamiento por paquetes
                                     'Revisar cuantos si se han procesado
-                                    Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGESPLASH", .MssgGral = "Espere un momento", .MssgDet = String.Format("Verificando XML {0} de {1}", x + 1, DicFiles.Count)})
+                                    Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "MESSAGESPLASH", .MssgGral = "Espere un momento", .MssgDet = String.Format("Verificando XML {0} de {1}", i + x + 1, DicFiles.Count)})
                                     If i + x = DicFiles.Count Then Exit For
                                     Dim fInfo As FileInfo = DicFiles.Keys(i + x)
 
@@ -205,7 +205,7 @@ Namespace BusinessLayer
                                     If String.IsNullOrEmpty(sNewUUID) Then
                                         Contadorerror += 1
                                     Else
-                                        If Not sError.Contains("UUID") Then
+                                        If Not sError.Contains("'" & sNewUUID.Replace("'", "''") & "'") Then
                                             Dim ro As DataRow = dtDesactivados.NewRow
                                             ro("File") = fInfo.FullName
                                             ro("UUID") = sNewUUID
@@ -217,6 +217,8 @@ Namespace BusinessLayer
                                                 sError = sError & ",'" & ro("UUID").ToString.Replace("'", "''") & "'"
                                             End If
 
+                                        Else
+                                            Contadorerror += 1
                                         End If
 
                                     End If
@@ -288,6 +290,7 @@ Namespace BusinessLayer
                                     Dim ImportError As String = String.Empty
                                     '20200813
                                     Dim BitacoraDetailsInfo As New CLS_BitacoraMultiempresa_Info.detailsInfo
+                                    oRow = Nothing
                                     Try
                                         BitacoraDetailsInfo.Archivo = CType(dr("File"), String)
                                         BitacoraDetailsInfo.RealizadoPor = LORVAVEX.PROCNASA.[GLOBAL].gUsuario.Nombre
@@ -758,6 +761,13 @@ Namespace BusinessLayer
 
                                     Catch ex As Exception
                                         ImportError = LORVAVEX.PROCNASA.Funciones.sqlEscape(LORVAVEX.PROCNASA.Funciones.StringLimit(ex.Message, 100, "..."))
+                                        If oRow Is Nothing Then
+                                            oRow = BookComprobanteDT.NewRow
+                                            oRow("FileName") = Path.GetFileName(CStr(dr("File")))
+                                            oRow("FullFileName") = CStr(dr("File"))
+                                            oRow("IsValid") = 2
+                                            Callback.FireEvent(New CLS_BackgroundResponseInfo With {.StepCustom = "NEWROW", .Obj = oRow})
+                                        End If
                                         oRow("ResultMessage") = ImportError
 
                                     Finally
@@ -833,6 +843,7 @@ Namespace BusinessLayer
                                         BinHexString = String.Empty
                                     End If
                                 Catch ex As Exception
+                                    Throw
                                 End Try
 
                                 'Verifica los documentos
