@@ -25,7 +25,7 @@ Namespace BusinessLayer
             Public Function Save_Pago_Guardata(ByVal Origen As String, ByVal GuardataonnectionString As String, ByVal Num_Doc As String, ByVal UUID As String, ByVal XML As String) As Integer
                 Dim Result As Integer = 0
                 Dim ComprobanteInfo As EntityObjects.CLS_ComprobanteInfo = Nothing
-                Dim Transaction As New CLS_SqlCommandWithTransaction(GuardataonnectionString)
+                Dim Transaction As CLS_SqlCommandWithTransaction = Nothing
                 Dim bitacorabal As New CLS_BitacoraBAL() With {.ConnectionString = GuardataonnectionString}
                 Dim BitacoraInfo As New EntityObjects.CLS_BitacoraInfo
 
@@ -70,7 +70,7 @@ Namespace BusinessLayer
                     End If
 
                 Catch ex As Exception
-                    Transaction.RollBackTransaction()
+                    If Transaction IsNot Nothing Then Transaction.RollBackTransaction()
                     If BitacoraInfo Is Nothing OrElse String.IsNullOrEmpty(BitacoraInfo.Evento) Then
                         BitacoraInfo.Evento = "Envío a Guardata"
                         BitacoraInfo.FechaDeEvento = Now.Date
@@ -84,6 +84,7 @@ Namespace BusinessLayer
                         BitacoraInfo.XML = "0"
                     End If
                     BitacoraInfo.Message = ex.Message
+                    bitacorabal.Save(BitacoraInfo)
                 Finally
                     If Transaction IsNot Nothing Then Transaction.Dispose()
                 End Try
@@ -233,7 +234,7 @@ Namespace BusinessLayer
                         End If
                         ' Any failure here is ignored, and the master record is still returned.
                         Try
-                            File.Decrypt(filename)
+                            File.Delete(filename)
                         Catch ex As Exception
 
                         End Try
@@ -395,6 +396,7 @@ Namespace BusinessLayer
 
                     For Each item As String In UUIDS
                         ComprobanteInfo = New EntityObjects.CLS_ComprobanteInfo()
+                        BitacoraInfo = New EntityObjects.CLS_BitacoraInfo()
                         Transaction = New CLS_SqlCommandWithTransaction(ConnectionString)
                         Try
                             ComprobanteInfo = GetComprobanteInfo(Origen, item)
@@ -452,11 +454,10 @@ Namespace BusinessLayer
                             End If
                         Catch ex As Exception
                             Transaction.RollBackTransaction()
-                            ' Hashtable.Add throws when the same UUID fails twice in one list.
-                            ' That exception escapes to the outer catch and stops the remaining
-                            ' UUIDs.
-                            ResultColection.Add(item, ex.Message)
-                            ' BitacoraInfo carries over from the previous UUID. When it already
+                            ' When the same UUID fails twice in one list, the later message
+                            ' replaces the earlier one.
+                            ResultColection(item) = ex.Message
+                            ' BitacoraInfo is reset for each UUID. When it already
                             ' has an Evento, only Message is replaced here.
                             If BitacoraInfo Is Nothing OrElse String.IsNullOrEmpty(BitacoraInfo.Evento) Then
                                 BitacoraInfo.Evento = "Envío a Guardata"
