@@ -86,7 +86,7 @@ Namespace BusinessLayer
                         ElseIf CStr(Trim(Row("TipoComprobante"))) = "T" Then
                             .TipoComprobante = "traslado"
                         ElseIf CStr(Trim(Row("TipoComprobante"))) = "N" Then
-                            .TipoComprobante = "egreso"
+                            .TipoComprobante = "nomina"
                         ElseIf CStr(Trim(Row("TipoComprobante"))) = "P" Then
                             .TipoComprobante = "pago"
                         Else
