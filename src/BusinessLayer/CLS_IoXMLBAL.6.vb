@@ -146,7 +146,7 @@ Partial Public Class CLS_IoXMLBAL
             If gComprobanteInfo Is Nothing Then gComprobanteInfo = New CLS_gComprobanteInfo
             Dim XmlData As New System.Data.DataSet
             XmlData.ReadXml(sr)
-            Comprobante.serie = IIf(Comprobante_ IsNot Nothing, Comprobante.serie, String.Empty)
+            Comprobante.serie = IIf(Comprobante.serie IsNot Nothing, Comprobante.serie, String.Empty)
             If gComprobanteInfo Is Nothing Then gComprobanteInfo = New CLS_gComprobanteInfo
             With gComprobanteInfo
                 .CondicionesDePago = Comprobante.condicionesDePago
