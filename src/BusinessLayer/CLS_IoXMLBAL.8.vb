@@ -37,7 +37,7 @@ Partial Public Class CLS_IoXMLBAL
 						If InStr(node.Name.ToString.ToUpper, "cfdi:Complemento".ToUpper) > 0 AndAlso node.HasChildNodes Then
 
 							Dim Addendanode As XmlNode
-							For Each Addendanode In node.ChildNodes
+							For Each Addendanode In node.ChildNodes.Cast(Of XmlNode)().ToList()
 
 								If InStr(Addendanode.Name.ToString.ToUpper, "pago10:Pago".ToUpper) > 0 _
 								 Or InStr(Addendanode.Name.ToString.ToUpper, "pagos10:Pago".ToUpper) > 0 Then
