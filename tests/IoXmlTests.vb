@@ -283,7 +283,7 @@ Public Class BulkImportTests
         Assert.Equal({"2", "1"}, Rows("BitacoraMultiempresa", "NumImportados"))
     End Sub
 
-    ''' <summary>Rules: a UUID already imported is not imported again; a file that is no CFDI is skipped.</summary>
+    ''' <summary>Rules: a UUID already imported, or twice in one call, is imported once; a file that is no CFDI is skipped.</summary>
     <Fact>
     Public Sub DuplicateUuidAndInvalidFileRules()
         InstallImportBooks(m_Conn)
@@ -295,6 +295,10 @@ Public Class BulkImportTests
             Assert.Empty(bal.ListXMLError)
             Assert.Equal(1, Count("gMaestra"))
         Next
+        Dim twice = Folder("ioxml/ieps33.xml")
+        twice.Add(twice(0).CopyTo(Path.Combine(m_Dir, "copia.xml")))
+        Call New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}.ImportarXMLBULK(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, twice, False)
+        Assert.Equal(2, Count("gMaestra"))
     End Sub
 End Class
 

@@ -144,7 +144,7 @@ Namespace BusinessLayer
                                     If String.IsNullOrEmpty(FileUUID) Then
                                         errorCnt += 1
                                     Else
-                                        If Not rangeStr.Contains("UUID") Then
+                                        If Not rangeStr.Contains($"'{FileUUID.Replace("'", "''")}'") Then
                                             Dim NewTRow As DataRow = UUIDFilesTable.NewRow
                                             NewTRow("File") = itemFile.FullName
                                             NewTRow("UUID") = FileUUID
@@ -160,6 +160,8 @@ Namespace BusinessLayer
                                             Else
                                                 rangeStr &= $",'{NewTRow("UUID").ToString.Replace("'", "''")}'"
                                             End If
+                                        Else
+                                            errorCnt += 1
                                         End If
                                     End If
                                     counter += 1
@@ -472,7 +474,7 @@ Namespace BusinessLayer
                                                     ' a single dataset. If the Nomina table has no rows
                                                     ' or no Version column, dsImportacion33 stays empty
                                                     ' and no receipt data is added.
-                                                    If (docXml IsNot Nothing And docXml.Tables.Contains("Nomina") And docXml.Tables("Nomina").Rows.Count > 0) AndAlso docXml.Tables("Nomina").Columns.Contains("Version") Then
+                                                    If (docXml IsNot Nothing AndAlso docXml.Tables.Contains("Nomina") AndAlso docXml.Tables("Nomina").Rows.Count > 0) AndAlso docXml.Tables("Nomina").Columns.Contains("Version") Then
                                                         If docXml.Tables("Nomina").Rows(0)("Version").ToString() = "1.2" Then
                                                             VersionNomina = "1.2"
                                                             dsImportacion33 = rctBAL.GetNomina12BookDataSet_List(xmlPath, hgCfdi32Comp, maestraInfo.uuid)
