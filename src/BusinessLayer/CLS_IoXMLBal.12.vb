@@ -445,6 +445,7 @@ Namespace BusinessLayer
                     For Each UUID As String In ArrayUUID
 
                         CFDComprobanteInfo = New CLS_ComprobanteInfo
+                        BitacoraInfo = New CLS_BitacoraInfo
 
                         Dim CMDTransaction As CLS_SqlCommandWithTransaction
                         CMDTransaction = New CLS_SqlCommandWithTransaction(ConnectionString)
@@ -642,10 +643,9 @@ Namespace BusinessLayer
                         Catch ex As Exception
                             'Rolback y pasamos al siguiente 
                             CMDTransaction.RollBackTransaction()
-                            ' Hashtable.Add throws when the key is already present. A UUID listed
-                            ' twice that fails both times therefore ends the whole import through
-                            ' the outer Catch, which returns Nothing.
-                            MessageTable.Add(UUID, ex.Message)
+                            ' When the same UUID fails twice in one list, the later message
+                            ' replaces the earlier one.
+                            MessageTable(UUID) = ex.Message
                             BitacoraInfo.Message = ex.Message
                         Finally
                             ' Dispose runs whether or not the UUID succeeded, and the log entry is
@@ -698,6 +698,7 @@ Namespace BusinessLayer
 
                     BitacoraInfo = New CLS_BitacoraInfo
 
+                    CMDTransaction.Dispose()
                     CMDTransaction = New CLS_SqlCommandWithTransaction(GuardataonnectionString)
 
                     If Not String.IsNullOrEmpty(UUID) Then
@@ -784,6 +785,7 @@ Namespace BusinessLayer
                         BitacoraInfo.XML = "0"
                     End If
                     BitacoraInfo.Message = ex.Message
+                    BitacoraBAL.Save(BitacoraInfo)
 
                 Finally
                     If CMDTransaction IsNot Nothing Then
