@@ -233,10 +233,9 @@ Namespace BusinessLayer
 
         Public Function GetOperacionByComprobante(ByVal SerieInfo As CLS_SerieInfo, ByVal OperationBookId As Integer, ByVal OperationId As Integer) As CLS_OperacionInfo
             Try
-                ' This DAO gets no ConnectionString, so the lookup uses whatever a fresh
-                ' CLS_OperacionDAO starts with. Afterwards ConnectionString on this instance also
-                ' reads that value.
-                m_OperacionDAO = New CLS_OperacionDAO()
+                ' ConnectionString is read from the old DAO before the assignment, so the new DAO
+                ' keeps the same connection.
+                m_OperacionDAO = New CLS_OperacionDAO() With {.ConnectionString = ConnectionString}
                 Dim OperationInfo As New CLS_OperacionInfo
                 OperationInfo.Id = OperationId
 
@@ -263,8 +262,8 @@ Namespace BusinessLayer
 
         Public Function GetLastOperacion(ByVal serie As String) As Integer
             Try
-                ' As in GetOperacionByComprobante, the new DAO's connection string is not copied.
-                m_OperacionDAO = New CLS_OperacionDAO()
+                ' As in GetOperacionByComprobante, the new DAO's connection string is copied.
+                m_OperacionDAO = New CLS_OperacionDAO() With {.ConnectionString = ConnectionString}
                 Return m_OperacionDAO.GetLastOperacion(serie)
             Catch ex As Exception
                 Throw ex
