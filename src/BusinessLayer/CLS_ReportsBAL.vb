@@ -179,7 +179,7 @@ Public Class CLS_ReportsBAL
             ' Unlike the other methods, the prefix here is ex.TargetSite.Name. That is the method
             ' where the exception was raised, which can be inside the data layer rather than this
             ' method.
-            Throw New Exception(String.Format(String.Format("{0}: {1}", ex.TargetSite.Name, ex.Message)))
+            Throw New Exception(String.Format("{0}: {1}", ex.TargetSite.Name, ex.Message))
         End Try
     End Function
 
