@@ -1736,7 +1736,7 @@ Public Class CLS_gComercioExteriorBAL
                 ' table name comes only from the DAO's own getters, never from the caller. The
                 ' WHERE column is the same OperacionId that each of the three templates carries as
                 ' a hidden field.
-                regreso = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE OperacionId = {1}", TableName, Id), ConnectionString)
+                regreso = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("DELETE FROM {0} WHERE OperacionId = {1}; SELECT @@ROWCOUNT", TableName, Id), ConnectionString)
             End If
         Catch ex As Exception
 
