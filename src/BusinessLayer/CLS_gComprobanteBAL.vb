@@ -197,15 +197,13 @@ Public Class CLS_gComprobanteBAL
         ' the function ends without a Return and VB yields the Integer default, 0.
         If Not gComprobanteInfo Is Nothing Then
 
-            ' The Integer Id is converted to Boolean, so any non-zero value takes the update
-            ' branch, including a negative one. In the Save overload above, only Id > 0 updates.
-            If gComprobanteInfo.Id Then
+            ' As in the Save overload above, only an Id above zero takes the update branch.
+            If gComprobanteInfo.Id > 0 Then
                 If Transaction Is Nothing Then
                     m_gComprobanteDAL.Update(gComprobanteInfo)
                 Else
                     m_gComprobanteDAL.Update(gComprobanteInfo, Transaction)
                 End If
-                m_gComprobanteDAL.Update(gComprobanteInfo, Transaction)
                 Return gComprobanteInfo.Id
             Else
                 ' Without a Transaction the plain Insert runs. With one, the DAL overload that
@@ -1108,7 +1106,7 @@ Public Class CLS_gComprobanteBAL
 
             m_TMPField = New CLS_Template_Fields
             m_TMPField.Coord_X = 5
-            m_TMPField.Coord_Y = 585
+            m_TMPField.Coord_Y = 605
             m_TMPField.Description = "RegimenFiscalReceptor"
             m_TMPField.FieldName = "RegimenFiscalReceptor"
             m_TMPField.FieldType = "TEXTO"
