@@ -194,7 +194,7 @@ Namespace BusinessLayer
             'Aqui se realizara el loggin de archivos si se anexa XML 
             If Not String.IsNullOrEmpty(FullFileNAme) AndAlso (id > 0 Or Not Transaction Is Nothing) Then
                 'Si no existe el archivo pdf entonces no lo guardamos
-                If Not File.Exists(FullFileNAme.Replace("xml", "pdf")) Then
+                If Not File.Exists(Path.ChangeExtension(FullFileNAme, ".pdf")) Then
                     'No estaban enviando un pdf y se entro en pánico en este punto
                 Else
                     ' Reached only when a file name was given, the id is positive or a transaction
@@ -205,11 +205,11 @@ Namespace BusinessLayer
                     bookInfo.AttachDate = Now.Date
                     bookInfo.IdSec = id
                     bookInfo.ProgramSec = "GuardataPDF"
-                    ' Every "xml" in the path becomes "pdf", and the name is the text after the
+                    ' Only the extension becomes ".pdf", and the name is the text after the
                     ' last backslash. "C:\Facturas\A1.xml" gives the name "A1.pdf", read from
                     ' "C:\Facturas\A1.pdf".
-                    bookInfo.FileName = FullFileNAme.Split("\"c).Last().Replace("xml", "pdf")
-                    bookInfo.FileData = File.ReadAllBytes(FullFileNAme.Replace("xml", "pdf"))
+                    bookInfo.FileName = Path.ChangeExtension(FullFileNAme, ".pdf").Split("\"c).Last()
+                    bookInfo.FileData = File.ReadAllBytes(Path.ChangeExtension(FullFileNAme, ".pdf"))
                     bookInfo.ContentType = "PDF"
 
                     Dim fileattachId As Integer = bookData.Save(bookInfo)
@@ -224,7 +224,7 @@ Namespace BusinessLayer
             ' the insert, such as IdPDF, are stored.
             If Transaction Is Nothing Then
                 'Llamamos al metodo update para asignarle nelas propiedades como idPDF o TipoCambio
-                m_gMaestraDAL.Update(gMaestraInfo)
+                m_gMaestraDAL.Update(gMaestraInfo, conn)
             Else
                 m_gMaestraDAL.Update(gMaestraInfo, Transaction)
             End If
@@ -272,7 +272,7 @@ Namespace BusinessLayer
             'Aqui se realizara el loggin de archivos si se anexa XML 
             If Not String.IsNullOrEmpty(FullFileNAme) AndAlso (id > 0 Or Not Transaction Is Nothing) Then
                 'Si no existe el archivo pdf entonces no lo guardamos
-                If Not File.Exists(FullFileNAme.Replace(".xml", ".pdf")) Then
+                If Not File.Exists(Path.ChangeExtension(FullFileNAme, ".pdf")) Then
                     'No estaban enviando un pdf y se entro en pánico en este punto
                 Else
                     ' The attachment is saved through its own object on
@@ -284,10 +284,10 @@ Namespace BusinessLayer
                     bookInfo.AttachDate = Now.Date
                     bookInfo.IdSec = id
                     bookInfo.ProgramSec = "GuardataPDF"
-                    ' Only the text ".xml" is swapped. "C:\Facturas\A1.xml" gives the name
+                    ' Only the extension is swapped. "C:\Facturas\A1.xml" gives the name
                     ' "A1.pdf", read from "C:\Facturas\A1.pdf".
-                    bookInfo.FileName = FullFileNAme.Split("\"c).Last().Replace(".xml", ".pdf")
-                    bookInfo.FileData = File.ReadAllBytes(FullFileNAme.Replace(".xml", ".pdf"))
+                    bookInfo.FileName = Path.ChangeExtension(FullFileNAme, ".pdf").Split("\"c).Last()
+                    bookInfo.FileData = File.ReadAllBytes(Path.ChangeExtension(FullFileNAme, ".pdf"))
                     bookInfo.ContentType = "PDF"
 
                     Dim fileattachId As Integer = bookData.Save(bookInfo)
