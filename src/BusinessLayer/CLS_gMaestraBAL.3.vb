@@ -508,8 +508,8 @@ Namespace BusinessLayer
             Dim BookDAL As New CLS_MAESTRA
             Dim sSQL As String
             sSQL = If(Satellite = 0,
-            "EXEC SP_RPT_Guardata_Comprobantes @FHAINI,@FHAFIN ,@ORIGEN",
-            "EXEC SP_RPT_AuditaNET_Comprobantes @FHAINI,@FHAFIN ,@ORIGEN")
+            "EXEC SP_RPT_Guardata_Comprobantes @FECHA_I,@FECHA_F ,@ORIGEN",
+            "EXEC SP_RPT_AuditaNET_Comprobantes @FECHA_I,@FECHA_F ,@ORIGEN")
 
             Dim ReportBAL As New CLS_ReportBAL
             Dim ReportName As String = String.Empty
