@@ -243,7 +243,7 @@ Partial Public Class CLS_gMaestraBAL
             End If
 
             fileAttach.AttachDate = Now
-            fileAttach.FileName = If(Satellite = 0, "ResumenIngresoVsEgreso03_Guardata.rpt", "ResumenIngresoVsEgreso01.rpt")
+            fileAttach.FileName = If(Satellite = 0, "ResumenIngresoVsEgreso03_Guardata.rpt", "ResumenIngresoVsEgreso02.rpt")
             fileAttach.FileData = fileBuffer
 
             fileAttachBAL.Save(fileAttach)
