@@ -172,11 +172,12 @@ Namespace BusinessLayer
 
       Dim XML As String
 
-      ' The document is used without a Nothing check, so if storage finds none, reading FileData
-      ' throws.
-      Using XMLFile As New StreamReader(Document.FileData)
-        XML = XMLFile.ReadToEnd
-      End Using
+      ' If storage finds no document, XML is never assigned, so the method returns Nothing.
+      If Document IsNot Nothing Then
+        Using XMLFile As New StreamReader(Document.FileData)
+          XML = XMLFile.ReadToEnd
+        End Using
+      End If
 
       Return XML
     End Function
@@ -243,9 +244,11 @@ Namespace BusinessLayer
       lvobjFilter.ProjectId = CInt([GLOBAL].CONFIG.ProjectCode)
       Document = StorageManager.GetDocument(lvobjFilter)
 
-      Using XMLFile As New StreamReader(Document.FileData)
-        XML = XMLFile.ReadToEnd
-      End Using
+      If Document IsNot Nothing Then
+        Using XMLFile As New StreamReader(Document.FileData)
+          XML = XMLFile.ReadToEnd
+        End Using
+      End If
       Return XML
     End Function
 
