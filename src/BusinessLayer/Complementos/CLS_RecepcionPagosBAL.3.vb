@@ -68,7 +68,9 @@ Partial Public Class CLS_RecepcionPagosBAL
             End Select
 
             ' newbmp always has a value here, because Case Else has already returned.
-            newbmp.Save(FullPath)
+            Using newbmp
+                newbmp.Save(FullPath)
+            End Using
             Return FullPath
         Catch ex As Exception
             Throw ex
