@@ -59,10 +59,10 @@ Partial Public Class CLS_RecepcionPagosBAL
                     .Paridad = IIf(Val(Pago.TipoCambioP) <= 0, 1, Val(Pago.TipoCambioP))
                     .Moneda = Pago.MonedaP
                     If Pago.MonedaP <> Doc.MonedaDR Then
-                        ' When the currencies differ, the rate is replaced by the whole payment
-                        ' amount over this document's paid amount. For example, Monto 1000 and
-                        ' ImpPagado 50 give 20.
-                        .Paridad = CDbl(Pago.Monto) / CDbl(Doc.ImpPagado)
+                        ' When the currencies differ, the rate is replaced by the inverse of this
+                        ' document's exchange rate, defaulting to 1 the same way. For example,
+                        ' TipoCambioDR 0.05 gives 20.
+                        .Paridad = 1 / CDbl(IIf(Val(Doc.TipoCambioDR) <= 0, 1, Val(Doc.TipoCambioDR)))
                     End If
                     ' MontoXML holds the document's exchange rate and defaults to 1 the same way.
                     .MontoXML = CDbl(IIf(Val(Doc.TipoCambioDR) <= 0, 1, Val(Doc.TipoCambioDR)))
@@ -194,6 +194,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 
 
         If PagoList IsNot Nothing AndAlso PagoList.Count > 0 Then
+            For Each pago In PagoList
+                For Each documento In pago.Documentos
+                    ListDocPagos = _RecepcionPagosDAO.GetDocByUUID(documento.IdDocumento)
+                    If ListDocPagos Is Nothing OrElse ListDocPagos.Count = 0 Then
+                        Throw New Exception(String.Format("No se encontró el documento relacionado [{0}].", documento.IdDocumento))
+                    End If
+                Next
+            Next
             For Each pago In PagoList
                 PagoList(0).Id = _RecepcionPagosDAO.UpdatePago(IdPago, pago)
 
