@@ -89,12 +89,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 				' Otherwise the button is saved without one.
 				pathFileName = GetResourceIcon_Path("BtnTimbRet")
 				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
-					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
 					cache.IconPath = pathFileName
 				End If
 
 				'Grabamos el Boton
 				Id = bsButton.Save(cache)
+				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
+					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
+				End If
 			End If
 
 			cache = New CLS_ButtonInfo
@@ -128,12 +130,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 
 				pathFileName = GetResourceIcon_Path("BtnVerXML")
 				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
-					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
 					cache.IconPath = pathFileName
 				End If
 
 				'Grabamos el Boton
 				Id = bsButton.Save(cache)
+				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
+					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
+				End If
 			End If
 
 			cache = New CLS_ButtonInfo
@@ -167,12 +171,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 
 				pathFileName = GetResourceIcon_Path("BtnExpXML")
 				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
-					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
 					cache.IconPath = pathFileName
 				End If
 
 				'Grabamos el Boton
 				Id = bsButton.Save(cache)
+				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
+					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
+				End If
 			End If
 
 			cache = New CLS_ButtonInfo
@@ -206,12 +212,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 
 				pathFileName = GetResourceIcon_Path("BtnExpPDF")
 				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
-					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
 					cache.IconPath = pathFileName
 				End If
 
 				'Grabamos el Boton
 				Id = bsButton.Save(cache)
+				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
+					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
+				End If
 			End If
 			cache = New CLS_ButtonInfo
 
@@ -245,12 +253,14 @@ Partial Public Class CLS_RecepcionPagosBAL
 
 				pathFileName = GetResourceIcon_Path("RPT")
 				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
-					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
 					cache.IconPath = pathFileName
 				End If
 
 				'Grabamos el Boton
 				Id = bsButton.Save(cache)
+				If Not String.IsNullOrEmpty(pathFileName) AndAlso System.IO.File.Exists(pathFileName) Then
+					bsButton.UploadIconImageFile(Id, pathFileName, gUsuario.Iniciales)
+				End If
 			Else
 				' This Else branch exists only for "Visualizar Factura". Its existing enabled
 				' entries get their ExeParameters rewritten on every run, so the trailing flag
