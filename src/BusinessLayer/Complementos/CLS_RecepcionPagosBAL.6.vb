@@ -340,6 +340,7 @@ Partial Public Class CLS_RecepcionPagosBAL
                 MessageBox.Show("Error al suprimir el pago", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If
+        Return _Ret
 
     End Function
     Public Function GetComplementoByNumDocMulti(ByVal Num_Doc As Integer, ByVal BookID As Integer) As List(Of EntityObjects.Complementos.CLS_Pago)
