@@ -395,6 +395,7 @@ Partial Public Class CLS_RecepcionPagosBAL
                 previousButtonId = btnService.Save(oButtonInfo1)
             End If
 
+            Return True
         End If
     End Function
 #End Region
