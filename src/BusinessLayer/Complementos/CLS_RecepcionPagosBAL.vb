@@ -112,7 +112,7 @@ Namespace BusinessLayer.Complementos
                     MessageBox.Show("Error al suprimir el pago", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
             End If
-
+            Return Pres
         End Function
 
         ''' <summary>
