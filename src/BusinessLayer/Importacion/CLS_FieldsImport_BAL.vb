@@ -165,9 +165,9 @@ Public Class CLS_FieldsImport_BAL
 
                 fieldsImportInfo.Detalle = New List(Of CLS_FieldsImportDetail_Info)
 
-                ' Details are picked by BookOrigen alone, so a BookOrigen listed under several
-                ' products or destinations gives every such header all of its rows.
-                For Each drMappingDetail As Data.DataRow In dtEquivalencias.Select(String.Format("BookOrigen = '{0}'", drEquivalencia("BookOrigen").ToString))
+                ' Details are picked by Producto, BookOrigen and BookDestino together, so each
+                ' header gets only the rows of its own combination.
+                For Each drMappingDetail As Data.DataRow In dtEquivalencias.Select(String.Format("Producto = '{0}' AND BookOrigen = '{1}' AND BookDestino = '{2}'", drEquivalencia("Producto").ToString.Replace("'", "''"), drEquivalencia("BookOrigen").ToString.Replace("'", "''"), drEquivalencia("BookDestino").ToString.Replace("'", "''")))
                     fieldsImportDetailInfo = New CLS_FieldsImportDetail_Info
 
                     fieldsImportDetailInfo.CampoOrigen = drMappingDetail("CampoOrigen").ToString
