@@ -295,6 +295,29 @@ Namespace BusinessLayer
                             DOC_GRL01.O_Dato = IIf(Mandatory, "1", "0")
                             intResult = DOC_GRL01.Insert()
                         End If
+                    Case LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.FieldType.SINO
+                        Dim DOC_GRL01_ = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01
+                        DOC_GRL01_.Nombre = FieldName
+                        DOC_GRL01_.Cve_Doc = TemplateId
+
+                        Dim GRlArr As LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01() = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01.SimpleHelp_FindBy(DOC_GRL01_)
+                        If GRlArr Is Nothing OrElse GRlArr.Length = 0 Then
+                            Dim DOC_GRL01 As New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_DOC_GRL01()
+                            DOC_GRL01.CmpBase = SearchField
+                            DOC_GRL01.Coord_Y = nField * 20
+                            DOC_GRL01.Cve_Doc = TemplateId
+                            DOC_GRL01.Dato_Gen = FieldDescription
+                            DOC_GRL01.Documentacion = Documentation
+                            DOC_GRL01.F_Obs = "3"
+                            DOC_GRL01.Idx_Tab = nField * 4
+                            DOC_GRL01.Longitud = Length
+                            DOC_GRL01.Nombre = FieldName
+                            DOC_GRL01.Plantilla = TemplateId
+                            DOC_GRL01.Tipo_Sec = "E"
+
+                            DOC_GRL01.O_Dato = IIf(Mandatory, "1", "0")
+                            intResult = DOC_GRL01.Insert()
+                        End If
                     Case LORVAVEX.MINETRA.Satelites.Guardata.Core.EntityObjects.FieldType.Numero
                         Dim NUM = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.CLS_Doc_Num03
                         NUM.Nombre = FieldName
@@ -665,6 +688,8 @@ Namespace BusinessLayer
                                                 dtrRow(dccColumn.ColumnName) = CDbl(0)
                                             ElseIf dccColumn.DataType Is Type.GetType("System.Boolean") Then
                                                 dtrRow(dccColumn.ColumnName) = False
+                                            ElseIf dccColumn.DataType.IsValueType Then
+                                                dtrRow(dccColumn.ColumnName) = Activator.CreateInstance(dccColumn.DataType)
                                             Else
                                                 dccColumn.DataType = Type.GetType("System.String")
                                                 dtrRow(dccColumn.ColumnName) = "."
