@@ -327,7 +327,7 @@ Namespace BusinessLayer.Multiempresa
                 FieldTemporal.isMandatory = True
                 FieldTemporal.FieldType = "TEXTO"
                 FieldTemporal.ActualizaChecka = True
-                FieldTemporal.TabIndex = 52
+                FieldTemporal.TabIndex = 56
                 FieldTemporal.Length = 800
                 FieldTemporal.FieldName = "Mensaje"
                 FieldTemporal.Coord_X = 5
