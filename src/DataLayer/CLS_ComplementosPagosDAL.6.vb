@@ -332,9 +332,9 @@ Partial Public Class CLS_ComplementosPagosDAL
             ' Both sides are cut to midnight before BETWEEN, so both ends are inclusive of whole
             ' days. A row stamped late on FechaFin's day still matches.
             If ByFechaPago Then
-                ' The payment-date filter reads FECHAPAGOSAT from the master table GM, not from
-                ' PAGO.
-                SBQuery.AppendLine(String.Format("AND dateadd(dd, datediff(dd, 0, GM.FECHAPAGOSAT), 0) BETWEEN dateadd(dd, datediff(dd, 0, '{0}'), 0) AND dateadd(dd, datediff(dd, 0, '{1}'), 0)", FechaInicial.ToString("yyyy-MM-dd"), FechaFin.ToString("yyyy-MM-dd")))
+                ' The payment-date filter reads FECHAPAGOSAT from the payment table PAGO, not from
+                ' GM.
+                SBQuery.AppendLine(String.Format("AND dateadd(dd, datediff(dd, 0, PAGO.FECHAPAGOSAT), 0) BETWEEN dateadd(dd, datediff(dd, 0, '{0}'), 0) AND dateadd(dd, datediff(dd, 0, '{1}'), 0)", FechaInicial.ToString("yyyy-MM-dd"), FechaFin.ToString("yyyy-MM-dd")))
             Else
                 SBQuery.AppendLine(String.Format("AND dateadd(dd, datediff(dd, 0, GM.FECHATIMBRADOSAT), 0) BETWEEN dateadd(dd, datediff(dd, 0, '{0}'), 0) AND dateadd(dd, datediff(dd, 0, '{1}'), 0)", FechaInicial.ToString("yyyy-MM-dd"), FechaFin.ToString("yyyy-MM-dd")))
             End If
@@ -443,14 +443,14 @@ Partial Public Class CLS_ComplementosPagosDAL
                 ' Properties set on a record that was found are not saved here.
                 If .Id_Dato01 = 0 Then
                     Try
-                        If (Not String.IsNullOrWhiteSpace(templateFieldDefinition)) Then
+                        If (Not String.IsNullOrWhiteSpace(templateFieldDefinition)) AndAlso Not TableSchema.Columns.Contains(templateField) Then
                             Dim oTpl As New CLS_MAESTRA() With {
                                         .ConnectionString = Me.ConnectionString
                                     }
                             Dim TablaNombre As String = oTpl.GetHeaderTableName(BookName)
-                            ' ALTER TABLE runs whether or not the schema already has the column.
-                            ' The column and the template record must therefore be missing
-                            ' together, or the ALTER fails.
+                            ' ALTER TABLE runs only when the schema lacks the column, so a
+                            ' missing template record can be written even if the column is
+                            ' already there.
                             Script = String.Format("ALTER TABLE {0} ADD {1}", TablaNombre, templateFieldDefinition)
                             SqlHelper.ExecuteNonQuery(Script, Config.SystemConnectionString, 9999)
                         End If
@@ -544,13 +544,12 @@ Partial Public Class CLS_ComplementosPagosDAL
                 ' when Id_Dato01 is 0.
                 If .Id_Dato01 = 0 Then
                     Try
-                        If (Not String.IsNullOrWhiteSpace(templateFieldDefinition)) Then
+                        If (Not String.IsNullOrWhiteSpace(templateFieldDefinition)) AndAlso Not TableSchema.Columns.Contains(templateField) Then
                             Dim oTpl As New CLS_MAESTRA() With {
                                         .ConnectionString = Me.ConnectionString
                                     }
                             Dim TablaNombre As String = oTpl.GetHeaderTableName(BookName)
-                            ' As above, the column is added without checking the schema, so the
-                            ' column and the template record must be absent together.
+                            ' As above, the column is added only when the schema lacks it.
                             Script = String.Format("ALTER TABLE {0} ADD {1}", TablaNombre, templateFieldDefinition)
                             SqlHelper.ExecuteNonQuery(Script, Config.SystemConnectionString, 9999)
                         End If
