@@ -114,13 +114,13 @@ Namespace DataLayer
 						.Nom_Col = sFieldName
 
 						' Only a record with Id_Dato01 = 0, such as the fresh one created above,
-						' leads to the ALTER TABLE and the insert. This step is driven by the
-						' layout record, not by the schema check above.
+						' leads to the ALTER TABLE and the insert. The ALTER TABLE runs only when
+						' the schema check above found no such column.
 						If .Id_Dato01 = 0 Then
 
 							Try
 
-								If String.IsNullOrWhiteSpace(sFieldScr) = False Then
+								If String.IsNullOrWhiteSpace(sFieldScr) = False AndAlso oData.Columns.Contains(sFieldName) = False Then
 
 									Dim oMaestra = New CLS_MAESTRA With {.ConnectionString = ConnectionString}
 									Dim sTableName As String = oMaestra.GetHeaderTableName(BookName)
