@@ -345,6 +345,7 @@ Partial Public Class CLS_ComplementosPagosDAL
         Try
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
             m_header = m.GetHeaderTableName(Me.m_BookName)
+            If String.IsNullOrEmpty(m_header) Then Return obj
             SQL = String.Format("select * from {0} where (num_doc > 0) and (OperacionGenericId={1});", m_header, GenericOperationId)
             'Detalles
             DTComplementos = Me.ExecuteDatatable(SQL, Nothing, Nothing)
