@@ -83,10 +83,10 @@ Namespace DataLayer
             Try
                 ' Setting the status to 1 removes the employee from every pending query above.
                 SqlHelper.ExecuteNonQuery(String.Format("update eEmployee set EstatusMigracionEspirit = 1 where (num_doc > 0) and (NumEmpleado = '{0}') ;", Replace(CveTrabajador.Trim(), "'", "''")), Me.ConnectionString)
-                ' The result is 0 whether or not the update succeeds or matches a row.
+                ' The result is 0 whether or not the update matches a row.
                 Return 0
             Catch ex As Exception
-                Return 0
+                Throw ex
             End Try
 
         End Function
@@ -285,7 +285,7 @@ Namespace DataLayer
                 ' HasAttachment is 0 when no attachment row matched or the count is zero.
                 strSQL.AppendLine(", (case when bb.ArchivosAdjuntos=0 or bb.ArchivosAdjuntos is null then CAST(0 AS BIT) else CAST(1 AS BIT) end) AS HasAttachment ")
                 ' The left join keeps invoices that have no attachments.
-                strSQL.AppendLine("from #con2 a left join #con1 bb on (a.EmisorRFC=bb.ClavePropietario and convert(numeric(18,0),a.FolioNumberAux)=bb.NoControl) ")
+                strSQL.AppendLine("from #con2 a left join #con1 bb on (a.EmisorRFC=bb.ClavePropietario and convert(numeric(38,0),a.FolioNumberAux)=bb.NoControl) ")
                 ' The temp tables are dropped at the end so a later run in the same session can
                 ' create them again with SELECT INTO.
                 strSQL.AppendLine("drop table #con1 ")
