@@ -27,7 +27,7 @@ Partial Public Class CLS_ComprobanteDAO
                 Next
 
                 irow += 1
-                If irow = dt.Rows.Count - 1 Then
+                If irow = dt.Rows.Count Then
                     Exit For
                 End If
             Next
@@ -247,8 +247,8 @@ Partial Public Class CLS_ComprobanteDAO
     End Function
 
     ''' <summary>
-    ''' Returns 1 when the order number is already in the book and 0 otherwise. Any error also gives
-    ''' 0. Unlike the other lookups, this one does not filter on num_doc &gt; 0.
+    ''' Returns 1 when the order number is already in the book and 0 otherwise. Any error is thrown
+    ''' to the caller. Unlike the other lookups, this one does not filter on num_doc &gt; 0.
     ''' </summary>
     Public Function ValidarOC(ByVal OrdenCompra As String, ByVal Book_Name As String) As Integer
         Try
@@ -262,7 +262,7 @@ Partial Public Class CLS_ComprobanteDAO
                 Return 1
             End If
         Catch ex As Exception
-            Return 0
+            Throw New Exception(ex.Message)
         End Try
         Return 0
     End Function
