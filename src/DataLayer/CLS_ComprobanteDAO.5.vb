@@ -102,7 +102,7 @@ Partial Public Class CLS_ComprobanteDAO
             Return response
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -234,6 +234,7 @@ Partial Public Class CLS_ComprobanteDAO
             Throw ex
         End Try
 
+        Response = Datos.ToString
         Return Response
     End Function
 
