@@ -335,7 +335,7 @@ Partial Public Class CLS_ComprobanteDAO
                 Dim dtXmlResult As New DataTable
                 Dim sqlQuery As New Text.StringBuilder
 
-                Dim dt_BookTables As DataTable = SqlHelper.ExecuteDatatable("select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like '" & m_BookNamePrefix & "%' and b.estatus = 'A' order by b.cve_bloq desc", ConnectionString)
+                Dim dt_BookTables As DataTable = Transaction.ExecuteDatable("select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like '" & m_BookNamePrefix & "%' and b.estatus = 'A' order by b.cve_bloq desc")
                 Dim dr_BookTable As DataRow
                 If dt_BookTables IsNot Nothing AndAlso dt_BookTables.Rows.Count > 0 Then
                     For Each dr_BookTable In dt_BookTables.Rows
@@ -350,7 +350,7 @@ Partial Public Class CLS_ComprobanteDAO
                 End If
 
                 If String.IsNullOrEmpty(sqlQuery.ToString.Trim) Then Return Nothing
-                dtXmlResult = SqlHelper.ExecuteDatatable(sqlQuery.ToString, ConnectionString, 600)
+                dtXmlResult = Transaction.ExecuteDatable(sqlQuery.ToString)
                 If dtXmlResult IsNot Nothing AndAlso dtXmlResult.Rows.Count > 0 Then
                     ComprobanteInfo = Me.GetComprobante(dtXmlResult.Rows(0))
                 End If
@@ -568,7 +568,7 @@ Partial Public Class CLS_ComprobanteDAO
                     ' cutoff day are included. Cancelled invoices are returned too, with their
                     ' flag in EstaCancelado. The columns are renamed to the aliases that callers
                     ' read.
-                    sqlQuery.AppendLine(String.Format("select InvoiceDate as Fecha, FolioSeries as Serie, FolioNumber as Folio, IsCancelled as EstaCancelado, ReceptorRFC as RFC, ReceptorName as RazonSocial, Total, UUID from {0} where dateadd(dd, datediff(dd, 0, invoicedate), 0) <= '{1}' and num_doc > 0", dr_BookTable("tab_enc").ToString().Trim, FechaCorte.ToString("MM/dd/yyyy")))
+                    sqlQuery.AppendLine(String.Format("select InvoiceDate as Fecha, FolioSeries as Serie, FolioNumber as Folio, IsCancelled as EstaCancelado, ReceptorRFC as RFC, ReceptorName as RazonSocial, Total, UUID from {0} where dateadd(dd, datediff(dd, 0, invoicedate), 0) <= '{1}' and num_doc > 0", dr_BookTable("tab_enc").ToString().Trim, FechaCorte.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture)))
                 End If
             Next
         End If
