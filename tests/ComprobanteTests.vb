@@ -99,6 +99,7 @@ Public Class ComprobanteTests
         Assert.Equal(id, bal.GetComprobanteBySerieFolioFecha("A", "7", c.InvoiceDate).Id)
         Assert.Equal(Uuid1, bal.GetComprobanteByUuidFecha(Uuid1, c.InvoiceDate).UUID)
         Assert.Null(bal.GetComprobanteBySerieFolio("A", "9"))
+        Assert.Equal(id, bal.FindBy(New CLS_ComprobanteInfo With {.InvoiceDate = c.InvoiceDate, .FolioSeries = "A", .FolioNumber = 7}).Single.Id)
     End Sub
 
     <Fact>

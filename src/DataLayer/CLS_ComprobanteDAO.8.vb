@@ -52,22 +52,22 @@ Partial Public Class CLS_ComprobanteDAO
       Dim Parameters As CLS_ComprobanteInfo = New CLS_ComprobanteInfo
       Dim sbWhere As New Text.StringBuilder("(num_doc > 0)")
       With ComprobanteInfo
-        If String.Compare(ComprobanteInfo.Email, Parameters.Email, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "Email", sqlEscape(.Email)))
-        If ComprobanteInfo.FolioNumber <> Parameters.FolioNumber Then sbWhere.Append(String.Format("{0} = {1}", "FolioNumber", .FolioNumber))
-        If String.Compare(ComprobanteInfo.FolioSeries, Parameters.FolioSeries, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "FolioSeries", sqlEscape(.FolioSeries)))
-        If ComprobanteInfo.OperationBookId <> Parameters.OperationBookId Then sbWhere.Append(String.Format("{0} = {1}", "OperationBookId", .OperationBookId))
-        If ComprobanteInfo.OperationId <> Parameters.OperationId Then sbWhere.Append(String.Format("{0} = {1}", "OperationId", .OperationId))
-        If ComprobanteInfo.OperationType <> Parameters.OperationType Then sbWhere.Append(String.Format("{0} = {1}", "OperationType", .OperationType))
-        If String.Compare(ComprobanteInfo.ReceptorName, Parameters.ReceptorName, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "ReceptorName", sqlEscape(.ReceptorName)))
-        If String.Compare(ComprobanteInfo.ReceptorRfc, Parameters.ReceptorRfc, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "ReceptorRFC", sqlEscape(.ReceptorRfc)))
-        If ComprobanteInfo.SerieId <> Parameters.SerieId Then sbWhere.Append(String.Format("{0} = {1}", "SerieId", .SerieId))
-        If String.Compare(ComprobanteInfo.UUID, Parameters.UUID, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "UUID", sqlEscape(.UUID)))
-        If String.Compare(ComprobanteInfo.EmisorClave, Parameters.EmisorClave, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "EmisorClave", sqlEscape(.EmisorClave)))
-        If String.Compare(ComprobanteInfo.EmisorRFC, Parameters.EmisorRFC, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "EmisorRFC", sqlEscape(.EmisorRFC)))
-        If String.Compare(ComprobanteInfo.EmisorName, Parameters.EmisorName, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "EmisorName", sqlEscape(.EmisorName)))
+        If String.Compare(ComprobanteInfo.Email, Parameters.Email, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "Email", sqlEscape(.Email)))
+        If ComprobanteInfo.FolioNumber <> Parameters.FolioNumber Then sbWhere.Append(String.Format(" AND {0} = {1}", "FolioNumber", .FolioNumber))
+        If String.Compare(ComprobanteInfo.FolioSeries, Parameters.FolioSeries, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "FolioSeries", sqlEscape(.FolioSeries)))
+        If ComprobanteInfo.OperationBookId <> Parameters.OperationBookId Then sbWhere.Append(String.Format(" AND {0} = {1}", "OperationBookId", .OperationBookId))
+        If ComprobanteInfo.OperationId <> Parameters.OperationId Then sbWhere.Append(String.Format(" AND {0} = {1}", "OperationId", .OperationId))
+        If ComprobanteInfo.OperationType <> Parameters.OperationType Then sbWhere.Append(String.Format(" AND {0} = {1}", "OperationType", .OperationType))
+        If String.Compare(ComprobanteInfo.ReceptorName, Parameters.ReceptorName, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "ReceptorName", sqlEscape(.ReceptorName)))
+        If String.Compare(ComprobanteInfo.ReceptorRfc, Parameters.ReceptorRfc, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "ReceptorRFC", sqlEscape(.ReceptorRfc)))
+        If ComprobanteInfo.SerieId <> Parameters.SerieId Then sbWhere.Append(String.Format(" AND {0} = {1}", "SerieId", .SerieId))
+        If String.Compare(ComprobanteInfo.UUID, Parameters.UUID, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "UUID", sqlEscape(.UUID)))
+        If String.Compare(ComprobanteInfo.EmisorClave, Parameters.EmisorClave, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "EmisorClave", sqlEscape(.EmisorClave)))
+        If String.Compare(ComprobanteInfo.EmisorRFC, Parameters.EmisorRFC, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "EmisorRFC", sqlEscape(.EmisorRFC)))
+        If String.Compare(ComprobanteInfo.EmisorName, Parameters.EmisorName, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "EmisorName", sqlEscape(.EmisorName)))
 
-        If String.Compare(ComprobanteInfo.Moneda, Parameters.Moneda, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "Moneda", sqlEscape(.Moneda)))
-        If String.Compare(ComprobanteInfo.Departamento, Parameters.Departamento, True) <> 0 Then sbWhere.Append(String.Format("{0} = '{1}'", "Departamento", sqlEscape(.Departamento)))
+        If String.Compare(ComprobanteInfo.Moneda, Parameters.Moneda, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "Moneda", sqlEscape(.Moneda)))
+        If String.Compare(ComprobanteInfo.Departamento, Parameters.Departamento, True) <> 0 Then sbWhere.Append(String.Format(" AND {0} = '{1}'", "Departamento", sqlEscape(.Departamento)))
 
       End With
 
@@ -294,12 +294,17 @@ Partial Public Class CLS_ComprobanteDAO
         For Each oRow As DataRow In .Rows
           Dim BookId As Integer = CInt(oRow.Item("cve_bloq"))
           Table = oRow.Item("tab_enc").ToString.Trim
+          If String.IsNullOrEmpty(Table) Then Continue For
+          sql = sql & IIf(sql <> "", String.Format("{0} {1} {0}", vbCrLf, Union), "")
           sql = sql & String.Format("select CVE_BLOQ,NUM_DOC,USUARIO,ULTIMOUSR,Email,FolioSeries,FolioNumber, UUID,InvoiceDate, FechaTimbrado,ReceptorRFC,ReceptorName,SubTotal,Descuento,IVA,Total,isSent, NoControl, NoDeOrden, NoRemision, isCancelled,IsProgramado,isPaid,PaidOn, CVE_BLOQ as BookId, OperationBookId, OperationId, Moneda, Paridad, Departamento, OperationType from {0} where (num_doc>0)and(ReceptorRFC='{1}')", Table, Replace(ClientRFC, "'", "''"))
-          sql = sql & IIf(RowsCount > idx, String.Format("{0} {1} {0}", vbCrLf, Union), "")
           idx += 1
         Next
-        sql = sql & vbCrLf & Space(1) & "ORDER BY InvoiceDate DESC"
-        oResult = ExecuteDatatable(sql, Nothing, Nothing)
+        If String.IsNullOrEmpty(sql) Then
+          oResult = New DataTable
+        Else
+          sql = sql & vbCrLf & Space(1) & "ORDER BY InvoiceDate DESC"
+          oResult = ExecuteDatatable(sql, Nothing, Nothing)
+        End If
       End With
     Catch ex As Exception
       Throw ex
