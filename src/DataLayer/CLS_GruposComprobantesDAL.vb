@@ -388,6 +388,7 @@ Namespace DataLayer
                     Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET NUM_DOC = (NUM_DOC * -1) WHERE NUM_DOC>0 AND {3} = {1} AND {4} = {2} SELECT @@RowCount ", HeaderTableName, gMaestraId, GroupNameId, FieldName.gMaestraId, FieldName.GruposNombreId), Me.ConnectionString, 0)
                 End If
             Catch ex As Exception
+                Throw New Exception(ex.Message)
 
             End Try
             Return 0
@@ -404,6 +405,7 @@ Namespace DataLayer
                     Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET NUM_DOC = (NUM_DOC * -1) WHERE NUM_DOC>0 AND {1} = {2} SELECT @@RowCount ", HeaderTableName, FieldName.GruposNombreId, GroupNameId), conn, 0)
                 End If
             Catch ex As Exception
+                Throw New Exception(ex.Message)
 
             End Try
             Return 0
