@@ -270,6 +270,9 @@ Public Class CLS_ImpuestoProducto_DAL
             sentence.AppendLine("end try ")
             sentence.AppendLine("begin catch ")
             sentence.AppendLine("rollback tran; ")
+            sentence.AppendLine("declare @ErrorMessage nvarchar(4000); ")
+            sentence.AppendLine("set @ErrorMessage = ERROR_MESSAGE(); ")
+            sentence.AppendLine("raiserror('%s', 16, 1, @ErrorMessage); ")
             sentence.AppendLine("end catch ")
 
 
