@@ -171,7 +171,7 @@ Public Class CLS_InterfazSql_DAL
             If Not String.IsNullOrEmpty(List) AndAlso Not String.IsNullOrEmpty(TableName) Then
                 Dim Query As New Text.StringBuilder
                 Query.AppendFormat("UPDATE {0} SET {4} = '{1}' WHERE {2} IN({3})", TableName, Funciones.sqlEscape(If(ValueUpdate, String.Empty)), ColumnKey, List, ColumnUpdate)
-                Return CStr(DataAccess.SqlHelper.ExecuteScalar(Query.ToString, _ConnectionString))
+                Return CStr(DataAccess.SqlHelper.ExecuteNonQuery(Query.ToString, _ConnectionString))
             Else
                 Return CStr(0)
             End If
