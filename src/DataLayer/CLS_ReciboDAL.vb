@@ -367,7 +367,7 @@ Namespace DataLayer
         ''' Marks every live row of the SAT receipts table for this payroll key as inactive by
         ''' negating its NUM_DOC, for example 15 becomes -15. Every query here keeps only NUM_DOC
         ''' &gt; 0, so negated rows drop out of all results while staying in the table. Any
-        ''' exception is caught and discarded, so the caller gets no sign that the update failed.
+        ''' exception is rethrown to the caller with the method name prefixed to its message.
         ''' </summary>
         Public Sub ChkIfIsInDB(ByVal claveNomina As String)
 
@@ -386,7 +386,7 @@ Namespace DataLayer
 
 
             Catch ex As Exception
-
+                Throw New Exception(String.Format("ChkIfIsInDB: {0}", ex.Message))
             End Try
 
         End Sub
