@@ -650,7 +650,7 @@ Public Class CLS_SerieDAO
             End If
             Return strSQL
         Catch ex As Exception
-            Return String.Empty
+            Throw New Exception(String.Format("CLS_SerieDAO.GetSeriesNotasCreditoQueryPart: {0}", ex.Message))
         End Try
     End Function
 
