@@ -195,7 +195,9 @@ Public Class CLS_TipoComprobanteDAO
                 'Busco el TipoComprobante Recibo de nomina e
                 'inserto el siguiente renglon en el arreglo Row
                 Dim Row() As DataRow = Tbl.Select("TypeDescription = 'RECIBOS DE NOMINA'")
-                TipoComprobanteInfo = GetTipoComprobante(Row(0))
+                If Row.Length > 0 Then
+                    TipoComprobanteInfo = GetTipoComprobante(Row(0))
+                End If
             End If
             Return TipoComprobanteInfo
 
