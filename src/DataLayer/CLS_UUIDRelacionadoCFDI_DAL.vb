@@ -82,6 +82,11 @@ Public Class CLS_UUIDRelacionadoCFDI_DAL
                 Else
                     .IdOperacion = 0
                 End If
+                If Not IsDBNull(Row(FieldName.UUIDRelacionado)) Then
+                    .UUIDRelacionado = CType(Row(FieldName.UUIDRelacionado), String)
+                Else
+                    .UUIDRelacionado = ""
+                End If
             End With
             Return tEntityObjects
         Catch ex As Exception
