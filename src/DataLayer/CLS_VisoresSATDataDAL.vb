@@ -147,11 +147,14 @@ Public Class CLS_VisoresSATDataDAL
                 Throw New Exception("Sin datos en DataRow")
             End If
 
-            ' If the column is null or cannot be parsed, TryParse leaves the Date at Nothing,
-            ' which is Date.MinValue. The entity then gets a date with HasValue True, not an empty
-            ' one.
-            Dim _Corte As Date = Nothing : Date.TryParse(Convert.ToString(Row("FECHA_CORTE").ToString), _Corte)
-            Dim _Generacion As Date = Nothing : Date.TryParse(Convert.ToString(Row("FECHA_GENERACION").ToString), _Generacion)
+            ' If the column is null or cannot be parsed, the date stays Nothing, so the entity
+            ' gets an empty date with HasValue False.
+            Dim _Corte As Date? = Nothing
+            Dim _CorteValue As Date
+            If Date.TryParse(Convert.ToString(Row("FECHA_CORTE").ToString), _CorteValue) Then _Corte = _CorteValue
+            Dim _Generacion As Date? = Nothing
+            Dim _GeneracionValue As Date
+            If Date.TryParse(Convert.ToString(Row("FECHA_GENERACION").ToString), _GeneracionValue) Then _Generacion = _GeneracionValue
 
             Return New CLS_VisoresSATDataInfo With {
                         .Id = Integer.Parse(Row("NUM_DOC").ToString),
