@@ -85,7 +85,7 @@ Namespace DataLayer.CatalogoSAT
                     CLS_FileAccess.WriteFile(FullPathCatalogo, My.Resources.CatalogosSAT)
                 End If
 
-                Dim Zip = ZipFile.Read(FullPathCatalogo)
+                Using Zip = ZipFile.Read(FullPathCatalogo)
                 ' The trailing separator makes the prefix test exact. With base "C:\app\Temp\", an
                 ' entry resolving to "C:\app\Temp2\x" or "C:\app\x" fails StartsWith.
                 Dim BaseFolder As String = Path.GetFullPath(AppFolder).TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar) & Path.DirectorySeparatorChar
@@ -104,7 +104,7 @@ Namespace DataLayer.CatalogoSAT
                 Next
                 ' Files left in Temp by an earlier run are overwritten without prompting.
                 Zip.ExtractAll(AppFolder, ExtractExistingFileAction.OverwriteSilently)
-                Zip.Dispose()
+                End Using
                 If File.Exists(FullPathCatalogo) Then File.Delete(FullPathCatalogo)
 
                 Return True
@@ -172,6 +172,7 @@ Namespace DataLayer.CatalogoSAT
                 If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
 
                 Return New CLS_CodigoPostalInfo With {
+                    .Id = CInt(Row("NUM_DOC")),
                     .C_CodigoPostal = CStr(Row("c_CodigoPostal")),
                     .C_Estado = CStr(Row("c_Estado")),
                     .C_Localidad = CStr(Row("c_Localidad")),
