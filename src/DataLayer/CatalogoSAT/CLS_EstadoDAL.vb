@@ -32,7 +32,7 @@ Public Class CLS_EstadoDAL
         From {
          New CLS_FieldValues("c_Estado", ObjInfo.C_Estado, CoreFoundation.eBOOK.DataLayer.FieldType.Str),
          New CLS_FieldValues("c_Pais", ObjInfo.C_Pais, CoreFoundation.eBOOK.DataLayer.FieldType.Str),
-         New CLS_FieldValues("NombreEstado", ObjInfo.NombreEstado, CoreFoundation.eBOOK.DataLayer.FieldType.Int)
+         New CLS_FieldValues("NombreEstado", ObjInfo.NombreEstado, CoreFoundation.eBOOK.DataLayer.FieldType.Str)
          }
     End Function
 
@@ -82,12 +82,13 @@ Public Class CLS_EstadoDAL
     End Function
 
     ''' <summary>
-    ''' NUM_DOC is not mapped, so the returned entities keep the default Id.
+    ''' NUM_DOC is mapped to Id, so the returned entities can be passed to Update.
     ''' </summary>
     Public Function GetEntityObject(Row As DataRow) As CLS_EstadoInfo
         Try
             If Row Is Nothing Then Throw New Exception("Sin datos en DataRow")
             Return New CLS_EstadoInfo() With {
+            .Id = CInt(Row("NUM_DOC")),
             .C_Pais = CStr(Row("c_Pais")),
             .C_Estado = CStr(Row("c_Estado")),
             .NombreEstado = CStr(Row("NombreEstado"))
