@@ -118,6 +118,7 @@ Public Class CLS_LocalidadDAL
                 Throw New Exception("Sin datos en DataRow")
             End If
             Return New EntityObjects.CatalogoSAT.CLS_LocalidadInfo With {
+                .Id = Row("NUM_DOC"),
                 .C_Estado = Row("c_Estado"),
                 .C_Localidad = Row("c_Localidad"),
                 .Descripcion = Row("Descripcion")
