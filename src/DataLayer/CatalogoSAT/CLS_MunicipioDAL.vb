@@ -118,6 +118,7 @@ Public Class CLS_MunicipioDAL
                 Throw New Exception("Sin datos en DataRow")
             End If
             Return New EntityObjects.CatalogoSAT.CLS_MunicipioInfo With {
+                .Id = Row("NUM_DOC"),
                 .C_Estado = Row("c_Estado"),
                 .C_Municipio = Row("c_Municipio"),
                 .Descripcion = Row("Descripcion")
