@@ -161,9 +161,9 @@ Namespace DataLayer.Complementos
                     End With
                     'Aquí comienzan los datos para el detalle
                     Dim oFieldValueDetail As New List(Of List(Of Common.DataLayer.CLS_FieldValues))
-                    ' Detalle must not be Nothing here either. The detail lines are sent again in
+                    ' A Detalle of Nothing is sent as no detail lines. The detail lines are sent again in
                     ' full with the header.
-                    For Each item As CLS_ValesDeDespensaDET_Info In ValesDeDespensaInfo.Detalle
+                    For Each item As CLS_ValesDeDespensaDET_Info In If(ValesDeDespensaInfo.Detalle, New List(Of CLS_ValesDeDespensaDET_Info))
                         Dim oFieldValueList As New List(Of Common.DataLayer.CLS_FieldValues)
                         With item
                             oFieldValueList.Add(New Common.DataLayer.CLS_FieldValues("identificador", .identificador, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
@@ -212,7 +212,7 @@ Namespace DataLayer.Complementos
                     If DataTable.Rows.Count > 0 Then
                         Dim oListDet As New List(Of CLS_ValesDeDespensaDET_Info)
                         For Each Row As DataRow In DataTable.Rows
-                            ' A row that fails to map comes back as Nothing and is still added to
+                            ' A row that fails to map raises an error instead of being added to
                             ' the list.
                             oListDet.Add(GetDetailEntityObject(Row))
                         Next
@@ -220,9 +220,11 @@ Namespace DataLayer.Complementos
                     End If
                 End If
             Catch ex As Exception
-                ' Any failure here gives Nothing, as does an empty result below, so callers never
+                ' Any failure here is passed on; an empty result below gives Nothing, so callers never
                 ' get an empty list.
-                Return Nothing
+                Dim msg As String = String.Format("CLS_ValesDeDespensa_DAL.GetDetalle: {0}", ex.Message)
+                Console.WriteLine(msg)
+                Throw New Exception(msg)
             End Try
             Return Nothing
         End Function
@@ -243,8 +245,10 @@ Namespace DataLayer.Complementos
                 End With
                 Return oValesDeDespensaDetail
             Catch ex As Exception
-                ' Any failure, such as a missing column, yields Nothing instead of an exception.
-                Return Nothing
+                ' Any failure, such as a missing column, is passed on as an exception.
+                Dim msg As String = String.Format("CLS_ValesDeDespensa_DAL.GetDetailEntityObject: {0}", ex.Message)
+                Console.WriteLine(msg)
+                Throw New Exception(msg)
             End Try
         End Function
 
