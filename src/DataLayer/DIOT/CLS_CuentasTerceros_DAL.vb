@@ -272,7 +272,7 @@ Public Class CLS_CuentasTerceros_DAL
                     query.AppendLine(String.Format("FROM {0} DET ", _header.GetDetailTableName("Aud_CatalogoCuenta")))
                     ' Only the details of one catalog header take part: the first row that this
                     ' ordering returns.
-                    query.AppendLine(String.Format("INNER JOIN (SELECT TOP 1 NUM_DOC FROM {0} ORDER BY ANIOSAT, MESSAT DESC) ENC ON ENC.NUM_DOC = DET.NUM_DOC", _header.GetHeaderTableName("Aud_CatalogoCuenta")))
+                    query.AppendLine(String.Format("INNER JOIN (SELECT TOP 1 NUM_DOC FROM {0} ORDER BY ANIOSAT DESC, MESSAT DESC) ENC ON ENC.NUM_DOC = DET.NUM_DOC", _header.GetHeaderTableName("Aud_CatalogoCuenta")))
                     query.AppendLine(String.Format("INNER JOIN {0} CUENTA ON CUENTA.NUMEROCUENTA = DET.NUMCTA ", HeaderTableName))
                     query.AppendLine(String.Format("WHERE CUENTA.NUM_DOC > 0 AND CUENTA.ORIGEN = '{0}' ", EscapeSql(origen)))
             End Select
