@@ -171,7 +171,7 @@ Public Class CLS_DIOT_DAL
                 Case "AUDITANET"
                     strSql.AppendLine("SELECT CAST(DET.CodAgrup AS FLOAT) AS CodigoAgrupador, DET.[Desc] AS Descripcion, DET.NUMCTA As NumeroCuenta ")
                     strSql.AppendLine(String.Format("FROM {0} DET ", MaestraDAL.GetDetailTableName("Aud_CatalogoCuenta")))
-                    strSql.AppendLine(String.Format("INNER JOIN (SELECT TOP 1 NUM_DOC FROM {0} ORDER BY ANIOSAT, MESSAT DESC) ENC ON ENC.NUM_DOC = DET.NUM_DOC", MaestraDAL.GetHeaderTableName("Aud_CatalogoCuenta")))
+                    strSql.AppendLine(String.Format("INNER JOIN (SELECT TOP 1 NUM_DOC FROM {0} ORDER BY ANIOSAT DESC, MESSAT DESC) ENC ON ENC.NUM_DOC = DET.NUM_DOC", MaestraDAL.GetHeaderTableName("Aud_CatalogoCuenta")))
                     strSql.AppendLine(String.Format("LEFT OUTER JOIN {0} CUENTA ON CUENTA.NUMEROCUENTA = DET.NUMCTA", MaestraDAL.GetHeaderTableName("gCuentasTerceros")))
                     strSql.AppendLine("WHERE CUENTA.NUMEROCUENTA Is NULL")
                 Case "CONTANET"
