@@ -70,6 +70,7 @@ Public Class CLS_DiferenciasContribucionesPedimento_DAL
 
             If Not Row Is Nothing Then
                 With oDiferenciasContribucionesPedimento
+                    If Not IsDBNull(Row("NUM_DOC")) Then .Id = CInt(Row("NUM_DOC"))
                     If Not IsDBNull(Row("Clave")) Then .Clave = CType(Row("Clave"), String)
                     If Not IsDBNull(Row("Patente")) Then .Patente = CType(Row("Patente"), String)
                     If Not IsDBNull(Row("Pedimento")) Then .Pedimento = CType(Row("Pedimento"), String)
