@@ -173,7 +173,7 @@ Public Class CLS_Facturas_DAL
                     NewFieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("Patente", .Patente, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.EnteroLargo))
                     NewFieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("Pedimento", .Pedimento, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.EnteroLargo))
                     NewFieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("SeccionAduanera", .SeccionAduanera, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.EnteroLargo))
-                    If .SeccionAduanera.Equals(Date.MinValue) Then
+                    If Not .FechaFacturacion.Equals(Date.MinValue) Then
                         NewFieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FechaFacturacion", .FechaFacturacion, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Texto))
                     Else
                         NewFieldValues.Add(New CoreFoundation.Common.DataLayer.CLS_FieldValues("FechaFacturacion", Nothing, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Texto))
