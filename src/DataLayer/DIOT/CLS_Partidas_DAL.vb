@@ -245,8 +245,8 @@ Namespace DataLayer.DIOT
                         Head.Add(New CLS_FieldValues("UnidadMedidaTarifa", .UnidadMedidaTarifa, FieldType.text))
                         Head.Add(New CLS_FieldValues("ValorAgregado", .ValorAgregado, FieldType.Numeric))
                         Head.Add(New CLS_FieldValues("ClaveVinculacion", .ClaveVinculacion, FieldType.text))
-                        Head.Add(New CLS_FieldValues("MetodoValorizacion", .MetodoValorizacion, FieldType.Numeric))
-                        Head.Add(New CLS_FieldValues("CodigoMercanciaProducto", .CodigoMercanciaProducto, FieldType.Numeric))
+                        Head.Add(New CLS_FieldValues("MetodoValorizacion", .MetodoValorizacion, FieldType.text))
+                        Head.Add(New CLS_FieldValues("CodigoMercanciaProducto", .CodigoMercanciaProducto, FieldType.text))
                         Head.Add(New CLS_FieldValues("MarcaMercanciaProducto", .MarcaMercanciaProducto, FieldType.text))
                         Head.Add(New CLS_FieldValues("ModeloMercanciaProducto", .ModeloMercanciaProducto, FieldType.text))
                         Head.Add(New CLS_FieldValues("PaisOrigenDestino", .PaisOrigenDestino, FieldType.text))
@@ -255,8 +255,8 @@ Namespace DataLayer.DIOT
                         Head.Add(New CLS_FieldValues("EntidadFedDestino", .EntidadFedDestino, FieldType.text))
                         Head.Add(New CLS_FieldValues("EntidadFedComprador", .EntidadFedComprador, FieldType.text))
                         Head.Add(New CLS_FieldValues("EntidadFedVendedor", .EntidadFedVendedor, FieldType.text))
-                        Head.Add(New CLS_FieldValues("TipoOperacion", .TipoOperacion, FieldType.Numeric))
-                        Head.Add(New CLS_FieldValues("ClaveDocumento", .ClaveDocumento, FieldType.Numeric))
+                        Head.Add(New CLS_FieldValues("TipoOperacion", .TipoOperacion, FieldType.text))
+                        Head.Add(New CLS_FieldValues("ClaveDocumento", .ClaveDocumento, FieldType.text))
                         Head.Add(New CLS_FieldValues("FechaPagoReal", .FechaPagoReal, FieldType.DateTime))
                     End With
 
