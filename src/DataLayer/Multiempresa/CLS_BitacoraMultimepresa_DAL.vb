@@ -95,6 +95,7 @@ Namespace DataLayer.Multiempresa
 
                     With BitacoraMultiempresa
                         HeaderList.Add(New CLS_FieldValues("FechaEjecucion", CStr(.FechaEjecucion), FieldType.Date))
+                        HeaderList.Add(New CLS_FieldValues("FechaTerminacion", CStr(.FechaTerminacion), FieldType.Date))
                         HeaderList.Add(New CLS_FieldValues("FechaInicio", CStr(.FechaInicio), FieldType.Date))
                         HeaderList.Add(New CLS_FieldValues("FechaFin", CStr(.FechaFin), FieldType.Date))
                         HeaderList.Add(New CLS_FieldValues("RFC", CStr(.RFC), FieldType.Char))
@@ -104,6 +105,7 @@ Namespace DataLayer.Multiempresa
                     End With
 
                     DetailList = New List(Of List(Of CLS_FieldValues))
+                    If Not BitacoraMultiempresa.details Is Nothing Then
                     For Each infoDeatil As CLS_BitacoraMultiempresa_Info.detailsInfo In BitacoraMultiempresa.details
                         Dim myList = New List(Of CLS_FieldValues)
 
@@ -117,6 +119,7 @@ Namespace DataLayer.Multiempresa
 
                         DetailList.Add(myList)
                     Next
+                    End If
 
                     Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, HeaderList, DetailList, CLng(BitacoraMultiempresa.Id), Me.ConnectionString)
                 Else
