@@ -6,8 +6,8 @@ Namespace EntityObjects
     Public Class CLS_DomicilioInfo
 #Region " Variables "
         ''' <summary>
-        ''' These fields start as "" only because the constructor sets them. The setters store
-        ''' whatever Value they receive, including "" or Nothing.
+        ''' These fields start as "" only because the constructor sets them. The setters replace
+        ''' "" or Nothing with a placeholder default before storing it.
         ''' </summary>
         Private m_calle As String
         Private m_noExterior As String
@@ -30,7 +30,7 @@ Namespace EntityObjects
                 Return Me.m_calle
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_calle = Value
             End Set
         End Property
@@ -43,7 +43,7 @@ Namespace EntityObjects
                 Return Me.m_noExterior
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, "0", Value)
+                Value = CStr(IIf(Value = String.Empty, "0", Value))
                 Me.m_noExterior = Value
             End Set
         End Property
@@ -56,7 +56,7 @@ Namespace EntityObjects
                 Return Me.m_noInterior
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, "0", Value)
+                Value = CStr(IIf(Value = String.Empty, "0", Value))
                 Me.m_noInterior = Value
             End Set
         End Property
@@ -69,7 +69,7 @@ Namespace EntityObjects
                 Return Me.m_colonia
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_colonia = Value
             End Set
         End Property
@@ -82,7 +82,7 @@ Namespace EntityObjects
                 Return Me.m_localidad
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_localidad = Value
             End Set
         End Property
@@ -95,7 +95,7 @@ Namespace EntityObjects
                 Return Me.m_referencia
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_referencia = Value
             End Set
         End Property
@@ -108,7 +108,7 @@ Namespace EntityObjects
                 Return Me.m_municipio
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_municipio = Value
             End Set
         End Property
@@ -121,7 +121,7 @@ Namespace EntityObjects
                 Return Me.m_estado
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, ".", Value)
+                Value = CStr(IIf(Value = String.Empty, ".", Value))
                 Me.m_estado = Value
             End Set
         End Property
@@ -134,7 +134,7 @@ Namespace EntityObjects
                 Return Me.m_pais
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, "MEXICO", Value)
+                Value = CStr(IIf(Value = String.Empty, "MEXICO", Value))
                 Me.m_pais = Value
             End Set
         End Property
@@ -147,7 +147,7 @@ Namespace EntityObjects
                 Return Me.m_codigoPostal
             End Get
             Set(ByVal Value As String)
-                IIf(Value = String.Empty, "0", Value)
+                Value = CStr(IIf(Value = String.Empty, "0", Value))
                 Me.m_codigoPostal = Value
             End Set
         End Property
