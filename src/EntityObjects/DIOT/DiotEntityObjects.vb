@@ -207,8 +207,11 @@ Namespace EntityObjects.DIOT
                 Dim stream As Stream
                 ' File.Create creates the file or truncates an existing one.
                 stream = File.Create(path)
-                serializer.Serialize(stream, configInfo)
-                stream.Close()
+                Try
+                    serializer.Serialize(stream, configInfo)
+                Finally
+                    stream.Close()
+                End Try
                 Return True
             Catch e As Exception
                 Throw New Exception($"Deserialize: {e.Message}")
