@@ -73,7 +73,7 @@ Namespace EntityObjects.cfdv3_3
                 ' the empty tail of the stream.
                 ms.Seek(0, SeekOrigin.Begin)
 
-                reader = New StreamReader(ms)
+                reader = New StreamReader(ms, encoding)
                 Serialize = reader.ReadToEnd()
             Finally
                 If reader IsNot Nothing Then
@@ -163,7 +163,7 @@ Namespace EntityObjects.cfdv3_3
             Dim writer As StreamWriter = Nothing
             Try
                 Dim xmlString As String = Serialize(encoding)
-                writer = New StreamWriter(fileName, False, System.Text.Encoding.UTF8)
+                writer = New StreamWriter(fileName, False, encoding)
                 writer.WriteLine(xmlString)
                 writer.Close()
             Finally
