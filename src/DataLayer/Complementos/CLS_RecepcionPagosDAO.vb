@@ -133,6 +133,7 @@ Public Class CLS_RecepcionPagosDAO
             End If
 
         Catch ex As Exception
+            Throw ex
         End Try
 
         Return result
@@ -150,13 +151,13 @@ Public Class CLS_RecepcionPagosDAO
                 Dim queryBookSerie As String = String.Format("SELECT fechapago FROM {0} WHERE NUM_DOC={1}", BookNamePago, ID)
                 Dim lo_resultBookSerie As DataTable = Me.ExecuteDatatable(queryBookSerie)
                 If lo_resultBookSerie IsNot Nothing AndAlso lo_resultBookSerie.Rows.Count > 0 Then
-                    yearMonthPAgo = lo_resultBookSerie.Rows(0)
+                    Dim lo_FechaPago As DataRow = lo_resultBookSerie.Rows(0)
 
-                    Dim queryBook As String = String.Format("select cve_bloq from dbconf_bloq where rtrim(des_bloq) = 'eFact_Cfds{0}{1}' and estatus = 'A'", Year(yearMonthPAgo("fechapago")), Format(Month(yearMonthPAgo("fechapago")), "0#"))
+                    Dim queryBook As String = String.Format("select cve_bloq from dbconf_bloq where rtrim(des_bloq) = 'eFact_Cfds{0}{1}' and estatus = 'A'", Year(lo_FechaPago("fechapago")), Format(Month(lo_FechaPago("fechapago")), "0#"))
                     Dim lo_resultBook As DataTable = Me.ExecuteDatatable(queryBook)
                     If lo_resultBook IsNot Nothing AndAlso lo_resultBook.Rows.Count > 0 Then
-                        yearMonthPAgo = lo_resultBook.Rows(0)
-                        Dim queryDatosDoc As String = String.Format("SELECT C.NUM_DOC,{0}  AS BOOKID,C.FOLIOSERIES FROM {1} PR LEFT OUTER JOIN {2} PP ON PR.OPERACIONID=PP.NUM_DOC LEFT OUTER JOIN DBENC{3} C ON PR.IdDocumento=C.UUID WHERE PP.NUM_DOC={4} ", yearMonthPAgo("cve_bloq"), BookNameDocRel, BookNamePago, yearMonthPAgo("cve_bloq"), ID)
+                        Dim lo_Bloque As DataRow = lo_resultBook.Rows(0)
+                        Dim queryDatosDoc As String = String.Format("SELECT C.NUM_DOC,{0}  AS BOOKID,C.FOLIOSERIES FROM {1} PR LEFT OUTER JOIN {2} PP ON PR.OPERACIONID=PP.NUM_DOC LEFT OUTER JOIN DBENC{3} C ON PR.IdDocumento=C.UUID WHERE PP.NUM_DOC={4} ", lo_Bloque("cve_bloq"), BookNameDocRel, BookNamePago, lo_Bloque("cve_bloq"), ID)
                         Dim LO_ComprobanteDocRel As DataTable = Me.ExecuteDatatable(queryDatosDoc)
                         If LO_ComprobanteDocRel IsNot Nothing AndAlso LO_ComprobanteDocRel.Rows.Count > 0 Then
                             yearMonthPAgo = LO_ComprobanteDocRel.Rows(0)
@@ -187,11 +188,14 @@ Public Class CLS_RecepcionPagosDAO
             If (Not String.IsNullOrEmpty(BookName)) Then
                 Dim query As String = String.Format("Select CuentaPago from {0} where NUM_DOC = {1}", BookName, ID)
                 Dim lo_CuentaPago As DataTable = ExecuteDatatable(query)
-                ls_Cuenta = CStr(lo_CuentaPago.Rows(0)("CuentaPago"))
+                If lo_CuentaPago IsNot Nothing AndAlso lo_CuentaPago.Rows.Count > 0 AndAlso Not IsDBNull(lo_CuentaPago.Rows(0)("CuentaPago")) Then
+                    ls_Cuenta = CStr(lo_CuentaPago.Rows(0)("CuentaPago"))
+                End If
             End If
 
 
         Catch ex As Exception
+            Throw ex
         End Try
 
         Return ls_Cuenta
@@ -220,6 +224,8 @@ Public Class CLS_RecepcionPagosDAO
 
                 Dim sb As New Text.StringBuilder
 
+                sb.AppendLine("SET XACT_ABORT ON")
+                sb.AppendLine("BEGIN TRANSACTION")
                 sb.AppendLine(String.Format("DECLARE @ComprobanteId AS int = (SELECT ComprobanteId FROM {0} WHERE NUM_DOC = {1})", BookNamePago, ID))
                 sb.AppendLine(String.Format("DECLARE @FolioNumber AS int = (SELECT top 1 FolioNumber FROM {0} M INNER JOIN {1} PA ON M.NUM_DOC = PA.ComprobanteId WHERE M.NUM_DOC = @ComprobanteId)", BookNameCfd, BookNamePago))
                 sb.AppendLine(String.Format("UPDATE {0} SET NUM_DOC = (NUM_DOC * -1) WHERE NUM_DOC = {1}", BookNamePago, ID))
@@ -228,6 +234,7 @@ Public Class CLS_RecepcionPagosDAO
                 sb.AppendLine(String.Format("UPDATE M SET M.NUM_DOC = (M.NUM_DOC * -1) FROM {0} M INNER JOIN {1} PA ON M.NUM_DOC = PA.ComprobanteId WHERE M.NUM_DOC = @ComprobanteId", BookNameCfd, BookNamePago))
                 sb.AppendLine(String.Format("UPDATE PF SET PF.NUM_DOC = (PF.NUM_DOC * -1) FROM {0} PF INNER JOIN {1} M ON PF.FolioNumber = M.FolioNumber WHERE PF.FolioNumber = @FolioNumber", BookNameFol, BookNameCfd))
                 sb.AppendLine(String.Format("UPDATE EP SET EP.NUM_DOC = (EP.NUM_DOC * -1) FROM {0} EP INNER JOIN {1} PF ON EP.FolioPoliza = PF.cxcFolioPoliza WHERE PF.FolioNumber = @FolioNumber", BookNamePoliza, BookNameFol))
+                sb.AppendLine("COMMIT TRANSACTION")
 
                 Dim oData As String = sb.ToString()
                 PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(oData, ConnectionString)
@@ -255,10 +262,10 @@ Public Class CLS_RecepcionPagosDAO
             If Not String.IsNullOrEmpty(BookNameEncFact) And Not String.IsNullOrEmpty(BookNameRecPag) Then
                 Dim queryConsecutivo As String = String.Format("Select P.ComprobanteBookId,P.ComprobanteId from {0} P  where P.NUM_DOC = {1}", BookNameRecPag, IdP)
                 Dim lo_resultConsecutivo As DataTable = Me.ExecuteDatatable(queryConsecutivo)
-                If lo_resultConsecutivo IsNot Nothing And lo_resultConsecutivo.Rows.Count > 0 Then
-                    Emailrecep = lo_resultConsecutivo.Rows(0)
-                    Dim ComprobanteBookId As String = Emailrecep("ComprobanteBookId")
-                    Dim ComprobanteId As String = Emailrecep("ComprobanteId")
+                If lo_resultConsecutivo IsNot Nothing AndAlso lo_resultConsecutivo.Rows.Count > 0 Then
+                    Dim lo_Pago As DataRow = lo_resultConsecutivo.Rows(0)
+                    Dim ComprobanteBookId As String = lo_Pago("ComprobanteBookId")
+                    Dim ComprobanteId As String = lo_Pago("ComprobanteId")
 
                     Dim query As String = String.Format("select C.NUM_DOC, Cli.Email,C.OperationType,C.FolioSeries,C.ReceptorRFC,{0} as ComprobanteBookID from dbENC{1} C left outer join {2} Cli on C.ReceptorRFC = Cli.RFC where C.NUM_DOC = {3}", ComprobanteBookId, ComprobanteBookId, BookNameCliente, ComprobanteId)
                     Dim lo_result As DataTable = Me.ExecuteDatatable(query)
@@ -521,6 +528,7 @@ Public Class CLS_RecepcionPagosDAO
                     lo_result = ExecuteDatatable(query)
                 Catch ex As Exception
                     lo_result = Nothing
+                    Throw ex
                 End Try
                 If ((Not lo_result Is Nothing)) Then
                     If (lo_result.Rows.Count > 0) Then
@@ -535,7 +543,7 @@ Public Class CLS_RecepcionPagosDAO
                         retVal.Columns.Add("IsCancelled", Type.GetType("System.String"))
 
                         For Each row As DataRow In lo_result.Rows()
-                            If (Not row("ComprobanteBookId").ToString().Trim() = "") Then
+                            If (Not row("ComprobanteBookId").ToString().Trim() = "" AndAlso Not row("ComprobanteBookId").ToString().Trim() = "0") Then
 
                                 query = String.Format("select UUID, InvoiceDate, FolioSeries, FolioNumber, IsCancelled from dbENC{0} where num_doc ={1}", row("ComprobanteBookId"), row("ComprobanteId"))
                                 Dim lo_resultPago As DataTable = ExecuteDatatable(query)
@@ -818,15 +826,15 @@ Public Class CLS_RecepcionPagosDAO
             retVal = New CLS_DoctoRelacionado()
             retVal.Id = CType(row("NUM_DOC"), Integer)
             retVal.IdDocumento = CType(row("IdDocumento"), String)
-            retVal.Serie = CType(row("Serie"), String)
-            retVal.Folio = CType(row("Folio"), String)
-            retVal.MonedaDR = CType(row("MonedaDR"), String)
+            retVal.Serie = row("Serie").ToString()
+            retVal.Folio = row("Folio").ToString()
+            retVal.MonedaDR = row("MonedaDR").ToString()
             retVal.TipoCambioDR = IIf((Not IsDBNull(row("TipoCambioDR"))), row("TipoCambioDR"), "")
-            retVal.MetodoDePagoDR = CType(row("MetodoDePagoDR"), String)
+            retVal.MetodoDePagoDR = row("MetodoDePagoDR").ToString()
             retVal.NumParcialidad = IIf((Not IsDBNull(row("NumParcialidad"))), row("NumParcialidad"), "")
-            retVal.ImpSaldoAnt = CType(row("ImpSaldoAnt"), String)
-            retVal.ImpPagado = CType(row("ImpPagado"), String)
-            retVal.ImpSaldoInsoluto = CType(row("ImpSaldoInsoluto"), String)
+            retVal.ImpSaldoAnt = row("ImpSaldoAnt").ToString()
+            retVal.ImpPagado = row("ImpPagado").ToString()
+            retVal.ImpSaldoInsoluto = row("ImpSaldoInsoluto").ToString()
             retVal.OperacionId = CType(row("OperacionId"), Integer)
             retVal.PropinaAnt = IIf((Not IsDBNull(row("PropinaAnt"))), row("PropinaAnt"), "0")
             retVal.PropinaPagada = IIf((Not IsDBNull(row("PropinaPagada"))), row("PropinaPagada"), "0")
@@ -1509,7 +1517,7 @@ Public Class CLS_RecepcionPagosDAO
             sb.AppendLine("Declare @IDDOCUMENTO NVARCHAR(50)")
             sb.AppendLine("Declare @UUID_P NVARCHAR(50)")
             sb.AppendLine("Declare @FECHAPAGO DATETIME")
-            sb.AppendLine("Declare @IMPPAGADO DECIMAL")
+            sb.AppendLine("Declare @IMPPAGADO FLOAT")
             sb.AppendLine("Declare @FOLIOSERIES NVARCHAR(50)")
             sb.AppendLine("Declare @FOLIONUMBER NVARCHAR(50)")
             sb.AppendLine("Declare @ISCANCELLED BIT")
@@ -1522,7 +1530,7 @@ Public Class CLS_RecepcionPagosDAO
             sb.AppendLine("Set @FOLIONUMBER =''")
             sb.AppendLine("Set @ISCANCELLED =0")
             sb.AppendLine("CREATE TABLE #TEMP (BOOKID INT, NUM_DOC INT, UUID NVARCHAR(50), INVOICEDATE DATETIME, FOLIOSERIES NVARCHAR(100), FOLIONUMBER NVARCHAR(100), ISCANCELLED BIT)")
-            sb.AppendLine("CREATE TABLE #CONCENTRADO (UUID NVARCHAR(50),PUUID NVARCHAR(50),PFECHA DATETIME, PIMPORTE Decimal,FOLIOSERIES NVARCHAR(50),FOLIONUMBER NVARCHAR(50),ISCANCELLED BIT,PBOOKID INT,PID INT)")
+            sb.AppendLine("CREATE TABLE #CONCENTRADO (UUID NVARCHAR(50),PUUID NVARCHAR(50),PFECHA DATETIME, PIMPORTE FLOAT,FOLIOSERIES NVARCHAR(50),FOLIONUMBER NVARCHAR(50),ISCANCELLED BIT,PBOOKID INT,PID INT)")
             sb.AppendLine("CREATE TABLE  #DOCREL (IdDocumento NVARCHAR(100),FHA_ALTA DATETIME, ComprobanteId INT, ComprobanteBookId INT,ImpPagado FLOAT,FechaPago  DATETIME)")
 
             sb.AppendLine("Set @QUERY='INSERT INTO #DOCREL SELECT B.IDDOCUMENTO,A.FHA_ALTA, ISNULL(A.COMPROBANTEID, 0) AS COMPROBANTEID, ")
@@ -1579,8 +1587,7 @@ Public Class CLS_RecepcionPagosDAO
             Comprobantes = sb.ToString()
 
         Catch ex As Exception
-
-
+            Throw ex
         End Try
         Return Comprobantes
     End Function
