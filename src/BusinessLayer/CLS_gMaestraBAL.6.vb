@@ -393,8 +393,8 @@ Namespace BusinessLayer
                     ' attachment's IdSec takes the same Id.
                     gMaestraInfo.ID = Id 'Obtiene el Id, para generar la ruta del archivo PDF
                     ' The PDF is expected next to the XML under the same name, for example
-                    ' C:\in\A1.xml gives C:\in\A1.pdf. Only lowercase ".xml" is replaced.
-                    If Not String.IsNullOrEmpty(FullFileNAme) AndAlso (Id > 0 Or Transaction IsNot Nothing) AndAlso IO.File.Exists(FullFileNAme.Replace(".xml", ".pdf")) Then
+                    ' C:\in\A1.xml gives C:\in\A1.pdf. Only the extension is replaced.
+                    If Not String.IsNullOrEmpty(FullFileNAme) AndAlso (Id > 0 Or Transaction IsNot Nothing) AndAlso IO.File.Exists(IO.Path.ChangeExtension(FullFileNAme, ".pdf")) Then
                         Dim bllFileAttach As New CoreFoundation.eBook.BusinessLayer.CLS_FileAttach With {.ConnectionString = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString}
                         Dim infoFileAttach As New CoreFoundation.eBook.EntityObjects.CLS_FileAttachInfo
                         infoFileAttach.AttachDate = Now.Date
@@ -403,9 +403,9 @@ Namespace BusinessLayer
 
                         ' The file name is the part after the last backslash with the extension
                         ' switched, for example "A1.pdf".
-                        infoFileAttach.FileName = FullFileNAme.Split("\"c).Last.Replace(".xml", ".pdf")
+                        infoFileAttach.FileName = IO.Path.ChangeExtension(FullFileNAme, ".pdf").Split("\"c).Last
                         ' The whole PDF is read into memory.
-                        infoFileAttach.FileData = IO.File.ReadAllBytes(FullFileNAme.Replace(".xml", ".pdf"))
+                        infoFileAttach.FileData = IO.File.ReadAllBytes(IO.Path.ChangeExtension(FullFileNAme, ".pdf"))
                         infoFileAttach.ContentType = "PDF"
                         Dim IdFile = bllFileAttach.Save(infoFileAttach)
                         ' IdPDF is set only when Save returned a positive id.
