@@ -1485,9 +1485,9 @@ Public Class CLS_RecepcionPagosDAO
 
             parameters.Add("@UUID", UUIDs)
 
-            Dim query As String = String.Format("exec usp_RPT_VALIDANET_PAGOSRECIBIDAS {0}", UUIDs)
+            Dim query As String = "exec usp_RPT_VALIDANET_PAGOSRECIBIDAS @UUID"
 
-            retVal = ExecuteDatatable(query)
+            retVal = ExecuteDatatable(query, New String() {"@UUID"}, New Object() {UUIDs})
 
         Catch ex As Exception
             Throw ex
