@@ -61,7 +61,6 @@ Public Class CLS_AdditionalComponentsBAL
                         End Try
                     End If
                 Next
-                Throw New Exception("Proceso terminado.")
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message)
