@@ -224,16 +224,15 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Creates the DAO without copying ConnectionString. The check and the write therefore use
-        ''' whatever connection string a new CLS_ComprobanteDAO starts with, and this DAO stays on
-        ''' the instance for later calls.
+        ''' Rebuilds the DAO with the current ConnectionString and hands the caller's transaction to
+        ''' the insert or the update. This DAO stays on the instance for later calls.
         ''' </summary>
         Public Function Save(ByVal ComprobanteInfo As CLS_ComprobanteInfo, ByVal Book_Name As String, ByVal Transaction As CLS_SqlCommandWithTransaction) As Integer
-            m_ComprobanteDAO = New CLS_ComprobanteDAO
+            m_ComprobanteDAO = New CLS_ComprobanteDAO With {.ConnectionString = ConnectionString}
             If Not (ExisteComprobante(ComprobanteInfo, Book_Name)) Then
-                Return m_ComprobanteDAO.Insert(ComprobanteInfo, Book_Name)
+                Return m_ComprobanteDAO.Insert(ComprobanteInfo, Book_Name, Transaction)
             Else
-                Return m_ComprobanteDAO.Update(ComprobanteInfo, Book_Name)
+                Return m_ComprobanteDAO.Update(ComprobanteInfo, Book_Name, Transaction)
             End If
         End Function
 
