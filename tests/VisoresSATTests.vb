@@ -23,6 +23,8 @@ Public Class VisoresSATTests
     Public Sub VisoresSATAreSavedFoundDeletedAndDestroyed()
         Dim bal As New CLS_VisoresSATBAL
         Install(bal.GetBookStructure("Guardata"))
+        Dim fields = bal.GetTemplateFieldCollection().Cast(Of CLS_Template_Fields).ToList
+        Assert.Equal(fields.Count, fields.Select(Function(f) f.BaseField).Distinct.Count)
         Dim v As CLS_VisoresSATInfo = Visor("Emitidas", "Ingreso", 2023)
         v.Vigentes = 3 : v.Total = 1500.5
         Dim id As Integer = bal.Save(v), id2 As Integer = bal.Save(Visor("Recibidas", "Egreso", 2024))

@@ -706,8 +706,8 @@ Namespace BusinessLayer
             Collection.Add(FieldInfo)
 
             FieldInfo = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
-            FieldInfo.BaseField = 16
-            FieldInfo.TabIndex = 16
+            FieldInfo.BaseField = 32
+            FieldInfo.TabIndex = 32
             FieldInfo.Coord_X = 5
             FieldInfo.Coord_Y = 380
             FieldInfo.Description = "Importe pagado sin impuestos"
@@ -722,8 +722,8 @@ Namespace BusinessLayer
             Collection.Add(FieldInfo)
 
             FieldInfo = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
-            FieldInfo.BaseField = 17
-            FieldInfo.TabIndex = 17
+            FieldInfo.BaseField = 33
+            FieldInfo.TabIndex = 33
             FieldInfo.Coord_X = 5
             FieldInfo.Coord_Y = 405
             FieldInfo.Description = "Importe Pagado"
