@@ -617,7 +617,7 @@ Namespace BusinessLayer.Importacion
                             gAddendaNumOrden -= 1
 
                             For Each row As DataRow In dataToImport.Tables("AddendaNumOrden").Rows
-                                row("NUM_DOC") = gAddendaNumOrden + If(row("NUM_DOC") <> DBNull.Value, Convert.ToInt32(row("NUM_DOC").ToString()), 0)
+                                row("NUM_DOC") = gAddendaNumOrden + If(Not IsDBNull(row("NUM_DOC")), Convert.ToInt32(row("NUM_DOC").ToString()), 0)
                             Next
                             Exit Select
                         Case "ComercioExterior"
@@ -696,6 +696,7 @@ Namespace BusinessLayer.Importacion
                             Exit Select
                         Case "UUIDRelacionadoCFDI"
                             gUUIDRelacionadoCFDI = _gMaestraDAL.GetFolioOnly(config.BookDestino, connection, transacConnection)
+                            gUUIDRelacionadoCFDI -= 1
 
                             For Each row As DataRow In dataToImport.Tables("UUIDRelacionadoCFDI").Rows
                                 row("NUM_DOC") = gUUIDRelacionadoCFDI + Convert.ToInt32(row("NUM_DOC").ToString())
@@ -981,7 +982,7 @@ Namespace BusinessLayer.Importacion
 
                                     ' A non-empty first cell returned by the procedure is taken as
                                     ' its error message.
-                                    If resultSP IsNot Nothing AndAlso resultSP.Rows.Count > 0 AndAlso resultSP.Rows(0)(0) <> DBNull.Value AndAlso Not String.IsNullOrEmpty(resultSP.Rows(0)(0).ToString()) Then
+                                    If resultSP IsNot Nothing AndAlso resultSP.Rows.Count > 0 AndAlso Not IsDBNull(resultSP.Rows(0)(0)) AndAlso Not String.IsNullOrEmpty(resultSP.Rows(0)(0).ToString()) Then
                                         Throw New Exception(resultSP.Rows(0)(0).ToString())
                                     End If
                                 Else
