@@ -515,10 +515,10 @@ Namespace BusinessLayer
             Dim ReportName As String = String.Empty
 
             If Satellite = 0 Then
-                ReportName = GetGenericComprobantes_GDT
+                ReportName = GetGenericReporteFacturasDetallado_GDT
             End If
             If Satellite = 1 Then
-                ReportName = GetGenericComprobantes_AUD
+                ReportName = GetGenericReporteFacturasDetallado_AUD
             End If
 
 
