@@ -374,20 +374,24 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Updates when ID &gt; 0, otherwise inserts. With a Transaction given, no DAL call is made
-        ''' here. Returns 0 when gMaestraInfo is Nothing.
+        ''' Updates when ID &gt; 0, otherwise inserts, through the DAL's transaction overloads when a
+        ''' Transaction is given. Returns 0 when gMaestraInfo is Nothing.
         ''' </summary>
         Public Overridable Function SavePreFacturas(gMaestraInfo As CLS_gMaestraInfo, FullFileNAme As String, ByVal Transaction As CLS_SqlCommandWithTransaction) As Integer
             If gMaestraInfo IsNot Nothing Then
                 If gMaestraInfo.ID > 0 Then
                     If Transaction Is Nothing Then
                         m_gMaestraDAL.UpdatePreFacturas(gMaestraInfo)
+                    Else
+                        m_gMaestraDAL.UpdatePreFacturas(gMaestraInfo, Transaction)
                     End If
                     Return gMaestraInfo.ID
                 Else
                     Dim Id = 0
                     If Transaction Is Nothing Then
                         Id = m_gMaestraDAL.InsertPreFacturas(gMaestraInfo)
+                    Else
+                        Id = m_gMaestraDAL.InsertPreFacturas(gMaestraInfo, Transaction)
                     End If
                     ' The Id is written back before the attachment is built, because the
                     ' attachment's IdSec takes the same Id.

@@ -477,8 +477,16 @@ Namespace DataLayer
             Return gMaestraInfo.ID
         End Function
 
+        Public Function InsertPreFacturas(gMaestraInfo As CLS_gMaestraInfo, Transaction As CLS_SqlCommandWithTransaction) As Integer
+            Return InsertPreFacturas(gMaestraInfo)
+        End Function
+
         Public Function UpdatePreFacturas(gMaestraInfo As CLS_gMaestraInfo) As Integer
             Return Functions.UpdateinBook(m_BookNameOperacion, GetTableFieldValues(GetFieldValues(gMaestraInfo), GetTableSchemaG(m_BookNameOperacion, "1")), Nothing, gMaestraInfo.ID, ConnectionString)
+        End Function
+
+        Public Function UpdatePreFacturas(gMaestraInfo As CLS_gMaestraInfo, Transaction As CLS_SqlCommandWithTransaction) As Integer
+            Return UpdatePreFacturas(gMaestraInfo)
         End Function
 
         ''' <summary>Returns the new id as text.</summary>
