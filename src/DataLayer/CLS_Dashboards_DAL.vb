@@ -156,7 +156,7 @@ Public Class CLS_FixesDAL
             ' Picks ALTER when the function already exists and CREATE otherwise, so the same
             ' script runs on both new and existing databases. Every matching keyword pair in the
             ' text is rewritten, not only the first.
-            query = Regex.Replace(query, "(CREATE|ALTER|\{0\})(\s+|[\n\r]+)FUNCTION", $"{newKeyWord} FUNCTION")
+            query = Regex.Replace(query, "(CREATE|ALTER|\{0\})(\s+|[\n\r]+)FUNCTION", $"{newKeyWord} FUNCTION", RegexOptions.IgnoreCase)
             Return SqlHelper.ExecuteNonQuery(query, ConnectionString)
         Catch ex As Exception
             Throw New Exception($"{Me.GetType().Name}.{MethodBase.GetCurrentMethod().Name}: {ex.Message}{Environment.NewLine}")
