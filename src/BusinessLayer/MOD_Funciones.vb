@@ -361,10 +361,9 @@ Namespace BusinessLayer
                     If id < 0 Then
                         Throw New Exception("Ocurrió un problema por lo cual no se pudo crear la plantilla.")
                     Else
-                        ' The book is saved through the system connection string and always as
-                        ' non-internal. ConnectionString is used here only for the existence
-                        ' check. A template saved above remains if this call throws.
-                        Return CreateBook(BookName, Description, IsForModule, Template, False, CONFIG.SystemConnectionString)
+                        ' The book is saved through the given connection string with the given
+                        ' Interno flag. A template saved above remains if this call throws.
+                        Return CreateBook(BookName, Description, IsForModule, Template, Interno, ConnectionString)
                     End If
                 Else
                     Throw New Exception("Ya existe un book con ese nombre.")
