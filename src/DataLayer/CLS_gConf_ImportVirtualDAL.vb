@@ -481,6 +481,9 @@ Namespace DataLayer
                     Next
                     'Obtener campos
                     CamposText = GetCamposOrigenInsertUpdate(ID_Conf)
+                    ' #IMP_V_GM keeps the origin column names, so the UUID filters below use the
+                    ' origin column mapped to UUID.
+                    Dim UUIDOrigen As String = SqlIdent(GetEntityObjectDET(ID_Conf, New CLS_gMaestraInfo.FieldNames().uuid).Origin_Field)
                     'Insertar
                     lSql = "DECLARE @primeraAct int" & vbNewLine &
                            "DECLARE @Actualizados int" & vbNewLine &
@@ -516,11 +519,11 @@ Namespace DataLayer
                     ' position. GetCamposDetino and GetCamposOrigenInsertUpdate2 must therefore
                     ' emit their fields in the same order and the same number.
                     lSql += String.Format("    INSERT {0} ({1})  ", DestinoH, GetCamposDetino(ID_Conf)) & vbNewLine
-                    lSql += String.Format("    SELECT {0} FROM #IMP_V_GM V where V.UUID not in  (select UUID from {1})", GetCamposOrigenInsertUpdate2(ID_Conf), DestinoH) & vbNewLine
+                    lSql += String.Format("    SELECT {0} FROM #IMP_V_GM V where V.[{2}] not in  (select UUID from {1})", GetCamposOrigenInsertUpdate2(ID_Conf), DestinoH, UUIDOrigen) & vbNewLine
                     ' @@RowCount is reset by every statement, so this assignment must stay
                     ' directly after the INSERT it counts.
                     lSql += "    SET @Actualizados = @@RowCount" & vbNewLine
-                    lSql += String.Format("    UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}' ", DestinoH, BookidDestino, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
+                    lSql += String.Format("    UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}' WHERE ISNULL(NUM_DOC, 0) = 0", DestinoH, BookidDestino, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
                     ' FOL_ACT grows by the number of inserted rows only; updated rows do not
                     ' count. Example: FOL_ACT 100 with 7 new UUIDs becomes 107.
                     lSql += String.Format("    UPDATE dbCONF_BLOQ SET FOL_ACT = (FOL_ACT+ @Actualizados) WHERE CVE_BLOQ = {0}", BookidDestino) & vbNewLine
@@ -534,9 +537,9 @@ Namespace DataLayer
                     ' inserted count rather than increased by it.
                     lSql += "END ELSE BEGIN" & vbNewLine
                     lSql += String.Format("    INSERT {0} ({1})  ", DestinoH, GetCamposDetino(ID_Conf)) & vbNewLine
-                    lSql += String.Format("    SELECT {0} FROM #IMP_V_GM V where V.UUID not in  (select UUID from dbENC{1})", GetCamposOrigenInsertUpdate2(ID_Conf), BookidDestino) & vbNewLine
+                    lSql += String.Format("    SELECT {0} FROM #IMP_V_GM V where V.[{2}] not in  (select UUID from dbENC{1})", GetCamposOrigenInsertUpdate2(ID_Conf), BookidDestino, UUIDOrigen) & vbNewLine
                     lSql += "    SET @Actualizados = @@RowCount" & vbNewLine
-                    lSql += String.Format("    UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}' ", DestinoH, BookidDestino, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
+                    lSql += String.Format("    UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}' WHERE ISNULL(NUM_DOC, 0) = 0", DestinoH, BookidDestino, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
                     lSql += String.Format("    UPDATE dbCONF_BLOQ SET FOL_ACT =  @Actualizados WHERE CVE_BLOQ = {0}", BookidDestino) & vbNewLine
                     lSql = If(lSql, "")
                     lSql += GetErroresFenreVik(ID_Conf)
@@ -660,7 +663,6 @@ Namespace DataLayer
                                 r("Destination_Field").ToString = FN.MontoPago Or
                                 r("Destination_Field").ToString = FN.PolizaGenerada Or
                                r("Destination_Field").ToString = FN.IdPDF Or
-                             r("Destination_Field").ToString = FN.Año Or
                                 r("Destination_Field").ToString = FN.IsValid Or
                               r("Destination_Field").ToString = FN.CanceladoContabilizado Or
                              r("Destination_Field").ToString = FN.Sucursal Then
@@ -674,7 +676,6 @@ Namespace DataLayer
                                r("Destination_Field").ToString = FN.Serie Or
                              r("Destination_Field").ToString = FN.uuid Or
                             r("Destination_Field").ToString = FN.XML Or
-                           r("Destination_Field").ToString = FN.Mes Or
                           r("Destination_Field").ToString = FN.Moneda Or
                          r("Destination_Field").ToString = FN.Informacion Or
                          r("Destination_Field").ToString = FN.ClaveNomina Or
@@ -1060,7 +1061,7 @@ Namespace DataLayer
                         ' Must follow the INSERT directly, because @@RowCount is reset by each
                         ' statement.
                         Lsql = Lsql & "SET @SegActualizados = @@RowCount" & vbNewLine
-                        Lsql = Lsql & String.Format("UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}'", gMaestraObservaciones, MO, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
+                        Lsql = Lsql & String.Format("UPDATE {0} Set NUM_DOC = CVE_ENC, CVE_BLOQ ={1},USUARIO ='{2}' WHERE ISNULL(NUM_DOC, 0) = 0", gMaestraObservaciones, MO, SqlText(LORVAVEX.PROCNASA.GLOBAL.gUsuario.Login)) & vbNewLine
                         ' The observations book's FOL_ACT is set to this run's count, not
                         ' increased by it.
                         Lsql = Lsql & String.Format("UPDATE dbCONF_BLOQ SET FOL_ACT =  @SegActualizados WHERE CVE_BLOQ = {0}", MO) & vbNewLine
