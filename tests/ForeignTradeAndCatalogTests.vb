@@ -36,6 +36,7 @@ Public Class ForeignTradeAndCatalogTests
             .Subdivision = 0, .TipoCambioUSD = 17.05D, .TotalUSD = 1000D, .OperacionId = 41}
         ce.Emisor.Domicilio.Calle = "AV. REFORMA" : ce.Receptor.NumRegIdTrib = "987654321" : ce.Destinatario.Nombre = "ACME TECHNOLOGY INC"
         Assert.True(bal.Save_ComercioExterior(ce, 7) > 0)
+        Assert.ThrowsAny(Of InvalidOperationException)(Function() bal.Save_ComercioExterior(New CLS_ComercioExteriorInfo With {.OperacionId = 42}, 7))
         Dim m As New CLS_Mercancia With {.NoIdentificacion = "LAP-01", .FraccionArancelaria = "84713001", .CantidadAduana = 10, .ValorUnitarioAduana = 100, .ValorDolares = 1000, .OperacionId = ce.Id}
         Assert.True(bal.Save_Mercancia(m, ce.Id) > 0)
         Assert.True(bal.Save_DescripcionEspecifica(New CLS_DescripcionEspecifica With {.Marca = "ACME", .Modelo = "X1", .NumeroSerie = "SN-1", .OperacionId = m.Id}, m.Id) > 0)

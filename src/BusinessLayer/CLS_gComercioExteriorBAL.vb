@@ -88,17 +88,17 @@ Public Class CLS_gComercioExteriorBAL
             Return _BookName3
         End Get
     End Property
-    Public Overridable ReadOnly Property FieldNames() As CLS_ComercioExteriorInfo
+    Public Overridable ReadOnly Property FieldNames() As CLS_ComercioExteriorInfo.FieldNames
         Get
             Return m_FieldName
         End Get
     End Property
-    Public Overridable ReadOnly Property FieldNames2() As CLS_Mercancia
+    Public Overridable ReadOnly Property FieldNames2() As CLS_Mercancia.FieldNames
         Get
             Return m_FieldName2
         End Get
     End Property
-    Public Overridable ReadOnly Property FieldNames3() As CLS_DescripcionEspecifica
+    Public Overridable ReadOnly Property FieldNames3() As CLS_DescripcionEspecifica.FieldNames
         Get
             Return m_FieldName3
         End Get

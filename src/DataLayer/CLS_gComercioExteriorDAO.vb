@@ -435,7 +435,7 @@ Public Class CLS_gComercioExteriorDAO
                 Info = Nothing
             End If
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
 
@@ -468,7 +468,7 @@ Public Class CLS_gComercioExteriorDAO
                 Info = Nothing
             End If
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
 
@@ -498,7 +498,7 @@ Public Class CLS_gComercioExteriorDAO
                 Info = Nothing
             End If
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
 
