@@ -270,9 +270,11 @@ Public Class BulkImportTests
     <Fact>
     Public Sub ImportsWithStatusAndMultiCompanyLog()
         InstallImportBooks(m_Conn)
-        Dim files = Folder("cfdi33.xml", "ioxml/received33.xml")
+        Dim files = Folder("cfdi33.xml", "ioxml/received33.xml", "ioxml/ieps33.xml")
         Dim bal As New CLS_IoXMLBAL With {.ListXMLImport = New List(Of String), .ListXMLError = New List(Of String)}
-        bal.ImportarXMLBULKAndStatus(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, New Dictionary(Of FileInfo, String) From {{files(0), "1"}, {files(1), "0"}}, False)
+        ' A cancellation flag that is neither a number nor a boolean fails that file alone.
+        bal.ImportarXMLBULKAndStatus(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack, New Dictionary(Of FileInfo, String) From {{files(2), "x"}, {files(0), "1"}, {files(1), "0"}}, False)
+        Assert.Equal({"ieps33.xml"}, bal.ListXMLError)
         Assert.Equal(2, bal.ListXMLImport.Count)
         Assert.Equal({"1", "0"}, Rows("gMaestra", "Cancelado"))
         Assert.Equal({"Clientes", "Proveedores"}, Rows("gMaestra", "Origen"))

@@ -226,6 +226,7 @@ Partial Public Class CLS_IoXMLBAL
                             For Each dr As DataRow In dtSourceGuardataUUIDStatus.Rows
                                 Dim Mensaje As String = String.Empty
                                 Dim detalleDTO = New EntityObjects.Multiempresa.CLS_BitacoraMultiempresa_Info.detailsInfo
+                                drComprobante = Nothing
                                 Try
                                     detalleDTO.Archivo = dr("File")
                                     detalleDTO.RealizadoPor = PROCNASA.[GLOBAL].gUsuario.Nombre
@@ -686,6 +687,13 @@ Partial Public Class CLS_IoXMLBAL
                                     ' with sqlEscape. It is written into the row and the log
                                     ' detail.
                                     Mensaje = PROCNASA.Funciones.sqlEscape(PROCNASA.Funciones.StringLimit(ex.Message, 100, "..."))
+                                    If drComprobante Is Nothing Then
+                                        drComprobante = dtSource.NewRow
+                                        drComprobante("FileName") = IO.Path.GetFileName(CStr(dr("File")))
+                                        drComprobante("FullFileName") = CStr(dr("File"))
+                                        drComprobante("IsValid") = 2
+                                        Callback.FireEvent(New PROCNASA.BackgroundTask.CLS_BackgroundResponseInfo With {.StepCustom = "NEWROW", .Obj = drComprobante})
+                                    End If
                                     drComprobante("ResultMessage") = Mensaje
                                 Finally
                                     ' Status starts as ERROR and becomes OK only when no exception
