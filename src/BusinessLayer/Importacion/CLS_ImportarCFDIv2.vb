@@ -353,10 +353,10 @@ Namespace BusinessLayer.Importacion
 
                 For Each rowSuccess In filesSuccess
                     Dim fileNameSuccess = rowSuccess("FileName").ToString()
-                    ' Files are matched by suffix. If several paths end with the same name, the
-                    ' first in the list is used. With no match, File.OpenRead receives Nothing and
+                    ' Files are matched by name. If several paths have the same name, the first
+                    ' in the list is used. With no match, File.OpenRead receives Nothing and
                     ' throws.
-                    Dim xmlFilePath = filePaths.Find(Function(x) x.EndsWith(fileNameSuccess))
+                    Dim xmlFilePath = filePaths.Find(Function(x) Path.GetFileName(x) = fileNameSuccess)
                     Dim uuidSuccess = rowSuccess("UUID").ToString()
                     ' This throws when no gMaestra row has the UUID. Any failure stops the
                     ' remaining uploads for this batch, after the database rows have already been
