@@ -259,7 +259,7 @@ Public Class CLS_ImpuestoProducto_DAL
             sentence.AppendLine("begin try ")
 
             sentence.AppendLine("declare @NextFolio int;")
-            sentence.AppendLine($"select @NextFolio = fol_act from dbconf_bloq where des_bloq = '{BookName}' and estatus = 'A';")
+            sentence.AppendLine($"select @NextFolio = fol_act from dbconf_bloq with (updlock) where des_bloq = '{BookName}' and estatus = 'A';")
 
             If Not String.IsNullOrEmpty(InsertScript.ToString) Then
                 sentence.AppendLine(InsertScript.ToString)

@@ -127,9 +127,10 @@ Namespace DataLayer
                     strSQL.AppendLine("declare @NextFolio int;")
                     strSQL.AppendLine("declare @Cve_bloq int;")
                     strSQL.AppendLine("begin tran")
-                    ' Only an active ('A') counter row for this book is read. Its cve_bloq is
-                    ' reused both for the new row and for the counter update.
-                    strSQL.AppendLine(String.Format("select @NextFolio = fol_act, @Cve_bloq = cve_bloq from dbconf_bloq where des_bloq = '{0}' and estatus = 'A';", BookName))
+                    ' Only an active ('A') counter row for this book is read, under an update lock
+                    ' held to the commit, so a concurrent insert waits instead of reading the same
+                    ' number. Its cve_bloq is reused both for the new row and for the counter update.
+                    strSQL.AppendLine(String.Format("select @NextFolio = fol_act, @Cve_bloq = cve_bloq from dbconf_bloq with (updlock) where des_bloq = '{0}' and estatus = 'A';", BookName))
                     strSQL.AppendLine("if @@error > 0 rollback tran;")
                     strSQL.AppendLine(String.Format("insert into {0} (Cve_bloq, Num_doc, Fha_alta, Usuario, {1}, {2}, {3}, {4}) values (@Cve_bloq, @NextFolio, getdate(), @Usuario, @ComprobanteBookId, @ComprobanteId, @Direction, @QRCode)", tblQRCode, "ComprobanteBookId", "ComprobanteId", "Direction", "QRCode"))
                     strSQL.AppendLine("if @@error > 0 rollback tran;")

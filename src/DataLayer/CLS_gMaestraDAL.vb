@@ -891,7 +891,7 @@ Namespace DataLayer
 
         ''' <summary>Next free folio of a book (dbCONF_BLOQ.fol_act).</summary>
         Public Function GetFolioOnly(Book As String, Connection As SqlConnection, transacConnection As SqlTransaction) As Integer
-            Dim Dt = Run(Connection, transacConnection, "SELECT fol_act FROM dbCONF_BLOQ WHERE des_bloq = @B AND estatus = 'A'", "@B", Book)
+            Dim Dt = Run(Connection, transacConnection, "SELECT fol_act FROM dbCONF_BLOQ WITH (UPDLOCK) WHERE des_bloq = @B AND estatus = 'A'", "@B", Book)
             Return If(Dt.Rows.Count > 0 AndAlso Not IsDBNull(Dt.Rows(0)(0)), CInt(Dt.Rows(0)(0)), 1)
         End Function
 
